@@ -1,0 +1,119 @@
+-- WELNONO database (PostgreSQL). Tables and columns take the names the screens' DataSets use,
+-- quoted to keep their case. Every screen value is text.
+
+-- Framework: menus, the unauthorised (maker/checker) store, drafts, sequences, list items.
+CREATE TABLE "SAM_tMenu" (
+    "MnuId" varchar(40) PRIMARY KEY,
+    "MnuName" varchar(200),
+    "ApprvLvls" integer NOT NULL DEFAULT 0,     -- approvals a change needs; 0: none
+    "IsHistory" varchar(1) NOT NULL DEFAULT 'N' -- Y: the menu keeps its records' history
+);
+
+CREATE TABLE "SAM_tUnAuth" (
+    "PKID" serial PRIMARY KEY,
+    "MnuId" varchar(40) NOT NULL,
+    "TblVal" varchar(400) NOT NULL,             -- the record's key, e.g. ScrID|OprtnID
+    "BrId" varchar(40),
+    "ExtVal" varchar(400),
+    "ScreenXml" text,
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "ApprvCnt" integer NOT NULL DEFAULT 0,
+    "ApprvdBy" varchar(400) NOT NULL DEFAULT ''  -- approvers so far, each followed by |
+);
+
+CREATE TABLE "SAM_tDraft" (
+    "PKID" serial PRIMARY KEY,
+    "MnuId" varchar(40) NOT NULL,
+    "TblVal" varchar(400),
+    "BrId" varchar(40),
+    "ExtVal" varchar(400),
+    "ScreenXml" text,
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tSeqInitial" (
+    "Purpose" varchar(40) NOT NULL,
+    "BrId" varchar(40) NOT NULL DEFAULT '',
+    "Prefix" varchar(40) NOT NULL DEFAULT '',
+    "Suffix" varchar(40) NOT NULL DEFAULT '',
+    "IncrBy" bigint NOT NULL DEFAULT 1,
+    "CurrVal" bigint NOT NULL DEFAULT 1,
+    PRIMARY KEY ("Purpose", "BrId")
+);
+
+-- The query of each list purpose; @name marks a parameter the screen passes.
+CREATE TABLE "SAM_tListItem" (
+    "Purpose" varchar(40) PRIMARY KEY,
+    "QryText" text NOT NULL
+);
+
+-- Bank settings.
+CREATE TABLE "SAM_tBanksysInit" (
+    "BnkName" varchar(100) PRIMARY KEY,
+    "BussDt" varchar(20),
+    "PrdDescr" varchar(200),
+    "VerNo" varchar(20),
+    "RevisionNo" varchar(20),
+    "BnkCurr" varchar(10),
+    "CmpName" varchar(200),
+    "CurrRndFormat" varchar(20),
+    "IsDenmReq" varchar(1)
+);
+
+-- Screen data source: screens, their fields, business operations and their heads.
+CREATE TABLE "SAM_tScrMst" (
+    "ScrID" varchar(40) PRIMARY KEY,
+    "ScrName" varchar(200)
+);
+
+CREATE TABLE "SAM_tScrFldMst" (
+    "ScrID" varchar(40) NOT NULL REFERENCES "SAM_tScrMst",
+    "FldID" varchar(100) NOT NULL,
+    "FldName" varchar(200),
+    PRIMARY KEY ("ScrID", "FldID")
+);
+
+CREATE TABLE "SAM_tBusnsOprtnMst" (
+    "OprtnId" varchar(40) PRIMARY KEY,
+    "OprtnName" varchar(200),
+    "MnuId" varchar(40)
+);
+
+CREATE TABLE "SAM_tBusnsOprtnDetls" (
+    "OprtnId" varchar(40) NOT NULL REFERENCES "SAM_tBusnsOprtnMst",
+    "HeadName" varchar(100) NOT NULL,
+    PRIMARY KEY ("OprtnId", "HeadName")
+);
+
+CREATE TABLE "SAM_tBOGrdDetls" (
+    "ScrID" varchar(40) NOT NULL,
+    "OprtnID" varchar(40) NOT NULL,
+    "XMLID" varchar(200),
+    "XMLDet1" text,
+    "XMLDet2" text,
+    "XMLDet3" text,
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    "RVersion" varchar(40),
+    PRIMARY KEY ("ScrID", "OprtnID")
+);
+
+CREATE TABLE "SAM_tBOGrdDetls_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBOGrdDetls"
+);
+
+-- List purposes.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BANKNAME', 'SELECT "BnkName", "CmpName" FROM "SAM_tBanksysInit" ORDER BY "BnkName"');
