@@ -69,7 +69,7 @@ Namespace FRW.TTUnAuthorized
             If ds.Tables(0).Rows.Count = 0 Then Return {"3", ""}
             Dim dr As DataRow = ds.Tables(0).Rows(0)
             If dr("CrtdBy") & "" = StrApprvBy Then Return {"4", ""}
-            If (dr("ApprvdBy") & "").Split("|"c).Contains(StrApprvBy) Then Return {"5", ""}
+            If CStr(dr("ApprvdBy")).Split("|"c).Contains(StrApprvBy) Then Return {"5", ""}
             Dim StrLvls() As String = FnChkApprv(StrUnqId, StrMnuId)
             If StrLvls(0) = "-1" AndAlso CInt(dr("ApprvCnt")) + 1 < CInt(StrLvls(1)) Then
                 objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUnAuth"" SET ""ApprvCnt"" = ""ApprvCnt"" + 1, ""ApprvdBy"" = ""ApprvdBy"" || $2 || '|' WHERE ""PKID"" = $1", dr("PKID"), StrApprvBy)
