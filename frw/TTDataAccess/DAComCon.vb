@@ -107,9 +107,12 @@ Namespace FRW.TTDataAccess
         ''' parameters $1, $2 ... in order; Nothing is sent as NULL.
         ''' </summary>
         Public Function FuncGetCommand(ByVal StrUnqId As String, ByVal StrSql As String, ByVal ParamArray ObjValues() As Object) As NpgsqlCommand
-            Dim objCmd As New NpgsqlCommand(StrSql, ColnConn(StrUnqId & ""))
-            Dim objTxn As NpgsqlTransaction = Nothing
-            If ColnTxn.TryGetValue(StrUnqId & "", objTxn) Then objCmd.Transaction = objTxn
+            Dim objCmd As NpgsqlCommand
+            SyncLock ColnConn
+                objCmd = New NpgsqlCommand(StrSql, ColnConn(StrUnqId & ""))
+                Dim objTxn As NpgsqlTransaction = Nothing
+                If ColnTxn.TryGetValue(StrUnqId & "", objTxn) Then objCmd.Transaction = objTxn
+            End SyncLock
             For Each ObjValue As Object In ObjValues
                 objCmd.Parameters.Add(New NpgsqlParameter With {.Value = If(ObjValue, DBNull.Value)})
             Next
