@@ -19,7 +19,7 @@ Public Class FrameworkTests
         Dim StrErr As String = Nothing
         objXMLMsg.FuncGetXMLString("<DETAIL><T1 A=""1""><B>x &amp; y</B><G><R k=""v""/></G></T1><T1 A=""2""/><ENTVAR><evUsrId>U1</evUsrId></ENTVAR><ERRMSG><MSG/></ERRMSG></DETAIL>", ColnEntVar, ds, StrErr)
         Assert.Equal("<ERRMSG></ERRMSG>", StrErr)
-        Assert.Equal("u1".ToUpper, New WELNONO.WELNONOGEN.clsWELNONOGEN().FnRtnEntColValue(ColnEntVar, "EVUSRID"))
+        Assert.Equal("U1", New WELNONO.WELNONOGEN.clsWELNONOGEN().FnRtnEntColValue(ColnEntVar, "EVUSRID"))
         Assert.Equal(2, ds.Tables("T1").Rows.Count)
         Assert.Equal("x & y", CStr(ds.Tables("T1").Rows(0)("B")))
         Assert.Equal("<R k=""v"" />", CStr(ds.Tables("T1").Rows(0)("G")))

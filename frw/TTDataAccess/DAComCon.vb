@@ -40,29 +40,21 @@ Namespace FRW.TTDataAccess
         ''' already had an open connection, which is then kept.
         ''' </summary>
         Public Function FuncCreateConnection(ByVal StrUnqId As String, ByVal StrConn As String) As Boolean
-            Try
-                SyncLock ColnConn
-                    If ColnConn.ContainsKey(StrUnqId & "") Then Return False
-                    Dim objConn As New NpgsqlConnection(StrConn)
-                    objConn.Open()
-                    ColnConn(StrUnqId & "") = objConn
-                    Return True
-                End SyncLock
-            Catch
-                Throw
-            End Try
+            SyncLock ColnConn
+                If ColnConn.ContainsKey(StrUnqId & "") Then Return False
+                Dim objConn As New NpgsqlConnection(StrConn)
+                objConn.Open()
+                ColnConn(StrUnqId & "") = objConn
+                Return True
+            End SyncLock
         End Function
 
         Public Function FuncBeginTransaction(ByVal StrUnqId As String, Optional ByVal UdtLevel As UdtTransactionLevel = UdtTransactionLevel.ReadCommitted) As Boolean
-            Try
-                SyncLock ColnConn
-                    If ColnTxn.ContainsKey(StrUnqId & "") Then Return False
-                    ColnTxn(StrUnqId & "") = ColnConn(StrUnqId & "").BeginTransaction(CType(UdtLevel, IsolationLevel))
-                    Return True
-                End SyncLock
-            Catch
-                Throw
-            End Try
+            SyncLock ColnConn
+                If ColnTxn.ContainsKey(StrUnqId & "") Then Return False
+                ColnTxn(StrUnqId & "") = ColnConn(StrUnqId & "").BeginTransaction(CType(UdtLevel, IsolationLevel))
+                Return True
+            End SyncLock
         End Function
 
         ''' <summary>Commits the key's transaction; a key with none is left as it is.</summary>
