@@ -6,3 +6,21 @@ INSERT INTO "SAM_tScrMst" VALUES ('SCR01', 'Deposit entry');
 INSERT INTO "SAM_tScrFldMst" VALUES ('SCR01', 'TXTAcctId', 'Account'), ('SCR01', 'TXTAmt', 'Amount');
 INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('OP01', 'Cash deposit', 'M_DATASRC'), ('OP02', 'Cash withdrawal', 'M_DATASRC');
 INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP02', 'Amt');
+
+-- == issue 5 ==
+
+-- == issue 6 ==
+
+-- == issue 7 ==
+
+-- == issue 8 ==
+
+-- == issue 9 ==
+
+-- == issue 10 ==
+
+-- == issue 11 ==
+
+-- == issue 12 ==
+
+-- == issue 13 ==

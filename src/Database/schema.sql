@@ -114,6 +114,38 @@ CREATE TABLE "SAM_tBOGrdDetls_H" (
     LIKE "SAM_tBOGrdDetls"
 );
 
+-- Tables several screens share. Each has one owning issue that may add columns (nullable or with
+-- a default) to it; the other screens only use the columns already here.
+-- Users (owner: issue 5, user administration); every screen's evUsrId names one of them.
+CREATE TABLE "SAM_tUsr" (
+    "UsrId" varchar(40) PRIMARY KEY,
+    "UsrName" varchar(200)
+);
+
+-- Branches (owner: issue 9, branch entity); evBrId and the branch list items name them.
+CREATE TABLE "SAM_tBrMst" (
+    "BrId" varchar(40) PRIMARY KEY,
+    "BrName" varchar(200)
+);
+
 -- List purposes.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BANKNAME', 'SELECT "BnkName", "CmpName" FROM "SAM_tBanksysInit" ORDER BY "BnkName"');
+
+-- == issue 5 ==
+
+-- == issue 6 ==
+
+-- == issue 7 ==
+
+-- == issue 8 ==
+
+-- == issue 9 ==
+
+-- == issue 10 ==
+
+-- == issue 11 ==
+
+-- == issue 12 ==
+
+-- == issue 13 ==
