@@ -73,7 +73,6 @@ Public Class FrameworkTests
             objuna.FnUpdateUnAuth(StrKey, StrMnu, "K1", "BR01", "", "<y/>", "MAKER", "D3")
             Assert.Equal("2", objuna.FnApprove(StrKey, StrMnu, "K1", "BR01", "C1", "D4")(0))
             Assert.Equal("-1", objuna.FnReject(StrKey, StrMnu, "K1", "BR01")(0))
-            objuna.FnDelUnAuthRecs(StrKey, StrMnu, "K1", "en-US")
             Assert.Equal("3", objuna.FnApprove(StrKey, StrMnu, "K1", "BR01", "C2", "D4")(0))
             Assert.Equal("0", objuna.FnReject(StrKey, StrMnu, "K1", "BR01")(0))
             Assert.Equal("Y", WELNONO.FnIsHistory(StrKey, "", "M_DATASRC"))

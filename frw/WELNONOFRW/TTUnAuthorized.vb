@@ -78,9 +78,11 @@ Namespace FRW.TTUnAuthorized
             Return {"1", objTDll.FnDSToXML(ds)}
         End Function
 
-        ''' <summary>"-1" when the record has a pending entry to reject, else "0". The caller deletes the entry.</summary>
+        ''' <summary>Drops the record's pending entry: "-1" when it had one, else "0".</summary>
         Public Function FnReject(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrTblVal As String, ByVal StrBrId As String, Optional ByVal StrMode As String = "", Optional ByVal StrScreenXml As String = "", Optional ByVal StrRejBy As String = "", Optional ByVal StrRejDt As String = "") As String()
-            Return {FnFetchFrmUnAuth(StrUnqId, StrMnuId, StrTblVal, StrBrId)(0), ""}
+            Dim StrRet() As String = FnFetchFrmUnAuth(StrUnqId, StrMnuId, StrTblVal, StrBrId)
+            If StrRet(0) = "-1" Then FnDeleteUnAuth(StrUnqId, StrMnuId, StrTblVal, StrBrId)
+            Return {StrRet(0), ""}
         End Function
 
         Private Function FnRtnRec(ByVal ds As DataSet) As String()
