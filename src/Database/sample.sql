@@ -14,6 +14,8 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 7 ==
 
 -- == issue 8 ==
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_STREST', 'Menu time restriction', 1, 'Y'), ('M_UTREST', 'User time restriction', 1, 'Y');
+INSERT INTO "SAM_tUsr" ("UsrId", "UsrName") VALUES ('U8A', 'Teller one'), ('U8B', 'Teller two') ON CONFLICT DO NOTHING;
 
 -- == issue 9 ==
 

@@ -139,6 +139,62 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 7 ==
 
 -- == issue 8 ==
+-- Menu and user time restrictions: a header row per menu (user), its time windows, and the
+-- windows replaced by each change under one HistPKID.
+CREATE TABLE "SAM_tScrTimeRstrctHdr" (
+    "Menu_Id" varchar(40) PRIMARY KEY,
+    "Approve" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tScrTimeRstrctDtl" (
+    "Menu_Id" varchar(40) NOT NULL REFERENCES "SAM_tScrTimeRstrctHdr",
+    "FromTime" varchar(5) NOT NULL,
+    "ToTime" varchar(5) NOT NULL
+);
+
+CREATE TABLE "SAM_tScrTimeRstrctHist" (
+    "HistPKID" integer NOT NULL,
+    "Menu_Id" varchar(40) NOT NULL,
+    "FromTime" varchar(5),
+    "ToTime" varchar(5),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tUsrTimeRstrct_h" (
+    "UsrId" varchar(40) PRIMARY KEY,
+    "AllowHolidayAccess" varchar(1),
+    "Approve" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tUsrTimeRstrctDtl" (
+    "UsrId" varchar(40) NOT NULL REFERENCES "SAM_tUsrTimeRstrct_h",
+    "FromTime" varchar(5) NOT NULL,
+    "ToTime" varchar(5) NOT NULL
+);
+
+CREATE TABLE "SAM_tUsrTimeRstrctHist" (
+    "HistPKID" integer NOT NULL,
+    "UsrId" varchar(40) NOT NULL,
+    "FromTime" varchar(5),
+    "ToTime" varchar(5),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40)
+);
 
 -- == issue 9 ==
 
