@@ -37,11 +37,11 @@ Namespace FRW.TTDataAccess
 
         ''' <summary>
         ''' Opens a connection under the key. Returns True when it opened one, False when the key
-        ''' already had an open connection, which is then kept.
+        ''' already had an open connection, which is then kept, or when no connection string is given.
         ''' </summary>
         Public Function FuncCreateConnection(ByVal StrUnqId As String, ByVal StrConn As String) As Boolean
             SyncLock ColnConn
-                If ColnConn.ContainsKey(StrUnqId & "") Then Return False
+                If ColnConn.ContainsKey(StrUnqId & "") OrElse String.IsNullOrEmpty(StrConn) Then Return False
                 Dim objConn As New NpgsqlConnection(StrConn)
                 objConn.Open()
                 ColnConn(StrUnqId & "") = objConn
