@@ -449,7 +449,7 @@ Partial Public Class OM_ChrgBOLnk
             strPrdID = ds.Tables(0).Rows(0).Item(1)
             StrVrsnNum = ds.Tables(0).Rows(0).Item(3)
             strPKID = strPrdID & "|" & StrVrsnNum
-            objTxn.FuncCreateConnection(StrUnqId, StrConnStr)
+            objTxn.FuncCreateConnection(StrUnqId, objBConfg.GetCnStr)
             objTxn.FuncBeginTransaction(StrUnqId, DAComCon.UdtTransactionLevel.ReadCommitted)
 
             objDAL.ScrXmlSchema = ScrXmlSchema
@@ -596,12 +596,12 @@ Partial Public Class OM_ChrgBOLnk
                 Case "GC"
                     'Check the User Rights for Mod Add
                     ReturnString = ObjBL.FnChkPrd(UniqueId, strPrdID, StrVrsno, StrErrMsg, StrLang, True)
-                    If ReturnString(0) = "-1" Then
+                    If ReturnString(0) = "0" Then
                         ReturnString(0) = "0"
                         StrErrMsg = ReturnString(1)
                         ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Detailds, StrErrMsg)
                         Return ReturnString
-                    ElseIf ReturnString(0) = "0" Then
+                    ElseIf ReturnString(0) = "-1" Then
                         FnDraftConfirm()
                         ReturnString(0) = "-1"
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")

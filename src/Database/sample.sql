@@ -17,6 +17,9 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_STREST', 'Menu time restriction', 1, 'Y'), ('M_UTREST', 'User time restriction', 1, 'Y');
 INSERT INTO "SAM_tUsr" ("UsrId", "UsrName") VALUES ('U8A', 'Teller one'), ('U8B', 'Teller two') ON CONFLICT DO NOTHING;
 
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_CHRGBO', 'Charges of business operations', 1, 'Y');
+INSERT INTO "SAM_tChargeEntity" VALUES ('CH01', 'Cheque book charge'), ('CH02', 'SMS alert charge');
+
 -- == issue 9 ==
 
 -- == issue 10 ==

@@ -196,6 +196,47 @@ CREATE TABLE "SAM_tUsrTimeRstrctHist" (
     "CrtdDt" varchar(40)
 );
 
+-- Charges linked to a business operation, by version: the link, its charges, and the charges a
+-- change replaced (ChrgDetls_GrdXml as the screen shows them). SAM_tChargeEntity: the charges.
+CREATE TABLE "SAM_tChargeEntity" (
+    "ChrgID" varchar(40) PRIMARY KEY,
+    "ChrgName" varchar(200)
+);
+
+CREATE TABLE "SAM_tChrgBOLnk" (
+    "BrId" varchar(40),
+    "OprtnId" varchar(40) NOT NULL,
+    "OprtnName" varchar(200),
+    "VrsnNo" varchar(20) NOT NULL,
+    "Approve" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("OprtnId", "VrsnNo")
+);
+
+CREATE TABLE "SAM_tChrgBOLnkDtl" (
+    "OprtnId" varchar(40) NOT NULL,
+    "VrsnNo" varchar(20) NOT NULL,
+    "ChrgID" varchar(40) NOT NULL REFERENCES "SAM_tChargeEntity",
+    "ChrgAmt" varchar(20),
+    PRIMARY KEY ("OprtnId", "VrsnNo", "ChrgID"),
+    FOREIGN KEY ("OprtnId", "VrsnNo") REFERENCES "SAM_tChrgBOLnk"
+);
+
+CREATE TABLE "SAM_tChrgBOLnk_H" (
+    "HistPKID" serial PRIMARY KEY,
+    "OprtnId" varchar(40) NOT NULL,
+    "VrsnNo" varchar(20) NOT NULL,
+    "ChrgDetls_GrdXml" text,
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40)
+);
+
 -- == issue 9 ==
 
 -- == issue 10 ==
