@@ -19,6 +19,9 @@ INSERT INTO "SAM_tUsr" ("UsrId", "UsrName") VALUES ('U8A', 'Teller one'), ('U8B'
 
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_CHRGBO', 'Charges of business operations', 1, 'Y');
 INSERT INTO "SAM_tChargeEntity" VALUES ('CH01', 'Cheque book charge'), ('CH02', 'SMS alert charge');
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BODET', 'Business operation details', 1, 'N');
+INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('OP81', 'Cheque deposit', 'M_BODET');
+INSERT INTO "SAM_tBrMst" ("BrId", "BrName") VALUES ('BR81', 'Issue 8 branch');
 
 -- == issue 9 ==
 

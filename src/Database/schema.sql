@@ -237,6 +237,33 @@ CREATE TABLE "SAM_tChrgBOLnk_H" (
     "CrtdDt" varchar(40)
 );
 
+-- Business-operation details: the profile of an operation at an operating branch and its rows.
+CREATE TABLE "SAM_tBusnsOprtnBrchProfile" (
+    "OprtngBrId" varchar(40) NOT NULL,
+    "OprtnId" varchar(40) NOT NULL,
+    "Approve" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("OprtngBrId", "OprtnId")
+);
+
+CREATE TABLE "SAM_tBusnsOprtnBrchProfileDtl" (
+    "OprtngBrId" varchar(40) NOT NULL,
+    "OprtnId" varchar(40) NOT NULL,
+    "PrdId" varchar(40) NOT NULL,
+    "MaxAmt" varchar(20),
+    PRIMARY KEY ("OprtngBrId", "OprtnId", "PrdId"),
+    FOREIGN KEY ("OprtngBrId", "OprtnId") REFERENCES "SAM_tBusnsOprtnBrchProfile"
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BOOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = @p_MnuID AND EXISTS (SELECT 1 FROM "SAM_tBrMst" WHERE "BrId" = @p_BrID) ORDER BY "OprtnId"');
+
 -- == issue 9 ==
 
 -- == issue 10 ==
