@@ -22,5 +22,13 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 11 ==
 
 -- == issue 12 ==
+-- Upload menus, each needing one approval (FUTMRK: future marking posted by its maker at once);
+-- the upload purposes.
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_FAUPLD', 'Fixed asset upload', 1, 'N'),
+    ('M_FUTMRK', 'Future marking upload', 1, 'N'), ('FUTMRK', 'Future marking upload, direct', 0, 'N'), ('M_HIGHEDU', 'Higher education upload', 1, 'N'),
+    ('M_LSWANT', 'LS want upload', 1, 'N'), ('M_MICR', 'MICR upload', 1, 'N'), ('M_NHBCLM', 'NHB claim upload', 1, 'N'), ('M_NACH', 'NACH upload', 1, 'N');
+INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('FA', 'Fixed asset upload', 'M_FAUPLD'), ('FUTMRK', 'Future marking upload', 'M_FUTMRK'),
+    ('HIGHEDU', 'Higher education upload', 'M_HIGHEDU'), ('LSWANT', 'LS want upload', 'M_LSWANT'), ('MICR', 'MICR upload', 'M_MICR'),
+    ('NHB', 'NHB claim upload', 'M_NHBCLM'), ('NACH', 'NACH upload', 'M_NACH');
 
 -- == issue 13 ==

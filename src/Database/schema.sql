@@ -147,5 +147,106 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 11 ==
 
 -- == issue 12 ==
+-- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr, made here as there
+-- where issue 11's section has not made it; each screen's rows go to a table of its own, keyed by
+-- the batch and the row's place in it.
+CREATE TABLE IF NOT EXISTS "SAM_tUpldHdr" (
+    "BatchNo" serial PRIMARY KEY,
+    "MnuId" varchar(40) NOT NULL,
+    "Purpose" varchar(40),
+    "ValueDt" varchar(20),
+    "FileName" varchar(400),
+    "TotRows" varchar(20),
+    "TotAmt" varchar(40),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40)
+);
+
+-- Fixed assets.
+CREATE TABLE "SAM_tFAUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "AssetId" varchar(40),
+    "AssetDesc" varchar(200),
+    "BrId" varchar(40),
+    "PurchDt" varchar(20),
+    "Amount" varchar(40),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- Future markings on accounts.
+CREATE TABLE "SAM_tFutMrkUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40),
+    "MarkAmt" varchar(40),
+    "MarkDt" varchar(20),
+    "Remarks" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- Higher education postings (GL head, account, debit or credit).
+CREATE TABLE "SAM_tHighEduUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "GLHeadId" varchar(40),
+    "Acctid" varchar(40),
+    "DrCr" varchar(1),
+    "Amount" varchar(40),
+    "Narration" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- LS want rows by account and branch.
+CREATE TABLE "SAM_tLSWantUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40),
+    "BrId" varchar(40),
+    "Amount" varchar(40),
+    "Remarks" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- MICR cheques posted to GL heads.
+CREATE TABLE "SAM_tMicrUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "GLHeadId" varchar(40),
+    "MicrCode" varchar(20),
+    "ChqNo" varchar(20),
+    "DrCr" varchar(1),
+    "Amount" varchar(40),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- NHB refinance claims.
+CREATE TABLE "SAM_tNHBClaimUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40),
+    "ClaimAmt" varchar(40),
+    "ClaimDt" varchar(20),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- NACH mandates; the UMRN is posted once.
+CREATE TABLE "SAM_tNachUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Umrn" varchar(40) NOT NULL,
+    "Acctid" varchar(40),
+    "Amount" varchar(40),
+    "DueDt" varchar(20),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- The upload screens' lists (as issue 11's section makes them): upload purposes and currencies.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
+    ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"')
+    ON CONFLICT DO NOTHING;
 
 -- == issue 13 ==
