@@ -28,7 +28,7 @@ Namespace DAL_SysAdmin
         ''' batch, as table SAM_tFutMrkUpldDtl: "-1" and the rows, or "0" when there are none.
         ''' </summary>
         Public Function FnExport(ByVal StrXml As String, ByVal StrPrdType As String, ByVal StrMnuId As String, ByVal StrUnqId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT d.* FROM ""SAM_tFutMrkUpldDtl"" d JOIN ""SAM_tUpldHdr"" h ON h.""BatchNo"" = d.""BatchNo"" WHERE h.""Purpose"" = $1 AND h.""MnuId"" = $2 ORDER BY d.""BatchNo"", d.""RowNumber""", StrPrdType, StrMnuId)
+            Dim ds As DataSet = FnExecuteOwnDS(StrUnqId, "SELECT d.* FROM ""SAM_tFutMrkUpldDtl"" d JOIN ""SAM_tUpldHdr"" h ON h.""BatchNo"" = d.""BatchNo"" WHERE h.""Purpose"" = $1 AND h.""MnuId"" = $2 ORDER BY d.""BatchNo"", d.""RowNumber""", StrPrdType, StrMnuId)
             ds.Tables(0).TableName = "SAM_tFutMrkUpldDtl"
             Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
         End Function

@@ -12,7 +12,7 @@ Namespace DAL_SysAdmin
 
         ''' <summary>The number of batches already posted from the file of that name with rows of the branch.</summary>
         Public Overloads Function FnFilepathValidation(ByVal StrUnqId As String, ByVal StrFilePath As String, ByVal StrBrId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT count(*) FROM ""SAM_tUpldHdr"" h WHERE h.""FileName"" = $1 AND EXISTS (SELECT 1 FROM ""SAM_tLSWantUpldDtl"" d WHERE d.""BatchNo"" = h.""BatchNo"" AND d.""BrId"" = $2)", StrFilePath, StrBrId)
+            Dim ds As DataSet = FnExecuteOwnDS(StrUnqId, "SELECT count(*) FROM ""SAM_tUpldHdr"" h WHERE h.""FileName"" = $1 AND EXISTS (SELECT 1 FROM ""SAM_tLSWantUpldDtl"" d WHERE d.""BatchNo"" = h.""BatchNo"" AND d.""BrId"" = $2)", StrFilePath, StrBrId)
             Return {CStr(ds.Tables(0).Rows(0)(0)), ""}
         End Function
     End Class

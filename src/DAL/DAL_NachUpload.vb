@@ -25,6 +25,7 @@ Namespace DAL_SysAdmin
     Public Class DAL_NachUpload
         Protected objtxn As New DAComCon
         Protected objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Private objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
         Private Const StrRowTbl As String = "SAM_tBrMst"
         Private ReadOnly StrDtlTbl, StrKeyCol, StrAmtCol As String
         Private ReadOnly BlnUnqKey As Boolean
@@ -123,8 +124,21 @@ Namespace DAL_SysAdmin
 
         ''' <summary>The number of batches already posted to the screen's table from the file of that name.</summary>
         Public Function FnFilepathValidation(ByVal StrUnqId As String, ByVal StrFilePath As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT count(*) FROM ""SAM_tUpldHdr"" h WHERE h.""FileName"" = $1 AND EXISTS (SELECT 1 FROM """ & StrDtlTbl & """ d WHERE d.""BatchNo"" = h.""BatchNo"")", StrFilePath)
+            Dim ds As DataSet = FnExecuteOwnDS(StrUnqId, "SELECT count(*) FROM ""SAM_tUpldHdr"" h WHERE h.""FileName"" = $1 AND EXISTS (SELECT 1 FROM """ & StrDtlTbl & """ d WHERE d.""BatchNo"" = h.""BatchNo"")", StrFilePath)
             Return {CStr(ds.Tables(0).Rows(0)(0)), ""}
+        End Function
+
+        ''' <summary>
+        ''' Runs a query on the key's connection; a key with no open connection (a handler that asks
+        ''' for these calls before any other sets no key) gets one for this query alone.
+        ''' </summary>
+        Protected Function FnExecuteOwnDS(ByVal StrUnqId As String, ByVal StrSql As String, ByVal ParamArray ObjValues() As Object) As DataSet
+            Dim BlnOwn As Boolean = objtxn.FuncCreateConnection(StrUnqId, objBConfg.GetCnStr)
+            Try
+                Return objtxn.FuncExecuteDS(StrUnqId, StrSql, ObjValues)
+            Finally
+                If BlnOwn Then objtxn.FuncCloseConnection(StrUnqId)
+            End Try
         End Function
     End Class
 End Namespace
