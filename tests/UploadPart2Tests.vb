@@ -90,15 +90,10 @@ Public Class UploadPart2Tests
     End Sub
 
     <Fact>
-    Public Sub HighEduKeepsItsBatchUnderTheFileNameAndPostsIt()
+    Public Sub HighEduAndMicrKeepTheirBatchUnderTheFileNameAndPostIt()
         Assert.Equal({"0", "GLHeadId:GL9|Row Number:1"}, FnView(New OM_HighEdu(), FnUpReq("M_HIGHEDU", "HIGHEDU", "he", FnRows("GLHeadId", "", "GL9"), "U", "MAKER")))
         Assert.Equal("P003", FnUploadApprove(Function() New OM_HighEdu(), "M_HIGHEDU", "HIGHEDU", "he", FnRows("GLHeadId", "Amount", "GL1", "GL1")))
-        Assert.Equal(2L, FnPosted("SAM_tHighEduUpldDtl", "he"))
-        Assert.Equal(0L, FnPending("he"))
-    End Sub
-
-    <Fact>
-    Public Sub MicrViewReportsAnUploadStillPending()
+        Assert.Equal({2L, 0L}, {FnPosted("SAM_tHighEduUpldDtl", "he"), FnPending("he")})
         Dim StrReq As String = FnUpReq("M_MICR", "MICR", "mi", FnRows("GLHeadId", "Amount", "GL5"), "U", "MAKER")
         Assert.Equal({"-1"}, FnView(New OM_Micrupload(), StrReq))
         FnUi(New OM_Micrupload(), StrReq, "BTNBtnUpload")
@@ -108,14 +103,14 @@ Public Class UploadPart2Tests
     End Sub
 
     <Fact>
-    Public Sub FutureMarkingViewApprovalDirectMenuAndExport()
-        Assert.Equal({"0", "Message:Invalid Acctid S9 (row 1)"}, FnView(New OM_FutureMarkingUpld(), FnUpReq("M_FUTMRK", "FUTMRK", "fm", FnRows("Acctid", "", "S9"), "U", "MAKER")))
-        Assert.Equal("P020", FnUploadApprove(Function() New OM_FutureMarkingUpld(), "M_FUTMRK", "FUTMRK", "fm", FnRows("Acctid", "MarkAmt", "S1", "S2")))
-        Assert.Equal(2L, FnPosted("SAM_tFutMrkUpldDtl", "fm"))
+    Public Sub FutureMarkingDirectMenuExportViewAndApproval()
         FnUi(New OM_FutureMarkingUpld(), FnUpReq("FUTMRK", "FUTMRK" & StrRun, "fd", FnRows("Acctid", "MarkAmt", "S3"), "U", "MAKER"), "BTNBtnUpload")
         Assert.Equal("P020", FnMsgCodes(New OM_FutureMarkingUpld().FnSetToDB(FnUpReq("FUTMRK", "FUTMRK" & StrRun, "fd", "", "N", "MAKER"), False)(1)))
         Dim StrRet() As String = New OM_FutureMarkingUpld().FnExport("", "FUTMRK" & StrRun, "FUTMRK")
         Assert.Equal("-1", StrRet(0))
         Assert.Contains("<Acctid>S3</Acctid>", StrRet(1))
+        Assert.Equal({"0", "Message:Invalid Acctid S9 (row 1)"}, FnView(New OM_FutureMarkingUpld(), FnUpReq("M_FUTMRK", "FUTMRK", "fm", FnRows("Acctid", "", "S9"), "U", "MAKER")))
+        Assert.Equal("P020", FnUploadApprove(Function() New OM_FutureMarkingUpld(), "M_FUTMRK", "FUTMRK", "fm", FnRows("Acctid", "MarkAmt", "S1", "S2")))
+        Assert.Equal(2L, FnPosted("SAM_tFutMrkUpldDtl", "fm"))
     End Sub
 End Class
