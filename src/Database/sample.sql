@@ -20,6 +20,9 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 10 ==
 
 -- == issue 11 ==
+-- Upload menus, each needing one approval; the upload purposes.
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRSUPLD', 'Bank statement upload', 1, 'N');
+INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('BRS', 'Bank statement upload', 'M_BRSUPLD');
 
 -- == issue 12 ==
 

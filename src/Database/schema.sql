@@ -145,6 +145,38 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 10 ==
 
 -- == issue 11 ==
+-- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
+-- go to a table of its own, keyed by the batch and the row's place in it.
+CREATE TABLE "SAM_tUpldHdr" (
+    "BatchNo" serial PRIMARY KEY,
+    "MnuId" varchar(40) NOT NULL,
+    "Purpose" varchar(40),
+    "ValueDt" varchar(20),
+    "FileName" varchar(400),
+    "TotRows" varchar(20),
+    "TotAmt" varchar(40),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40)
+);
+
+-- Bank statement rows.
+CREATE TABLE "SAM_tBRSUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "REF_CHQ_NO" varchar(40) NOT NULL,
+    "TxnDt" varchar(20),
+    "Narration" varchar(200),
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2) NOT NULL,
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- Upload purposes (the business operations) and currencies of the upload screens' lists.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
+    ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"');
 
 -- == issue 12 ==
 
