@@ -18,7 +18,7 @@ Namespace DAL_SysAdmin
     ''' approver from the request) and the copy's rows to StrDtlTbl (BatchNo, RowNumber and the
     ''' screen's columns), and answers "-1" with the number of rows (message P023); "0" when no
     ''' pending copy or no rows (the handler rolls back). The handler then deletes the pending copy.</item>
-    ''' <item>Rejection (R): FnInsertHdrDetl deletes the pending copy: "-1", or "0" when there was none.</item>
+    ''' <item>Rejection (R): FnReject has dropped the pending copy; FnInsertHdrDetl answers "-1" so that the handler commits.</item>
     ''' <item>Fetch U: the handler reads the pending copy by its PKID (no SQL here).</item>
     ''' </list>
     ''' The Purpose names the upload (list BSOPR), so "Purpose|DPurpose" finds one screen's batch.
@@ -26,25 +26,44 @@ Namespace DAL_SysAdmin
     Public Class DAL_BRSUpload
         Protected objtxn As New DAComCon
         Protected objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private ReadOnly StrRowTbl, StrDtlTbl, StrKeyCol, StrAmtCol As String
+        Private ReadOnly StrRowTbl, StrDtlTbl, StrKeyCol, StrAmtCol, StrKnownSql As String
         Private ReadOnly StrCols() As String
+        Private ReadOnly BlnOnce As Boolean
 
         Public Sub New()
-            Me.New("SAM_tBrMst", "SAM_tBRSUpldDtl", "REF_CHQ_NO", "Amount", {"REF_CHQ_NO", "TxnDt", "Narration", "DrCr", "Amount"})
+            Me.New("SAM_tBrMst", "SAM_tBRSUpldDtl", "REF_CHQ_NO", "Amount", {"REF_CHQ_NO", "TxnDt", "Narration", "DrCr", "Amount"}, True, "")
         End Sub
 
         ''' <summary>
         ''' An upload screen's tables: the rows' table in the screen XML, the table approval posts
-        ''' them to, the key column its View reports (not empty, once in a batch and not yet posted),
-        ''' the amount column ("" for none; a number above zero) and the columns posted.
+        ''' them to, the key column its View reports (not empty and once in a batch; with BlnOnce, not
+        ''' yet posted either; with StrKnownSql, one of the values that query answers), the amount
+        ''' column ("" for none; a number above zero) and the columns posted.
         ''' </summary>
-        Protected Sub New(ByVal StrRowTbl As String, ByVal StrDtlTbl As String, ByVal StrKeyCol As String, ByVal StrAmtCol As String, ByVal StrCols() As String)
+        Protected Sub New(ByVal StrRowTbl As String, ByVal StrDtlTbl As String, ByVal StrKeyCol As String, ByVal StrAmtCol As String, ByVal StrCols() As String, ByVal BlnOnce As Boolean, ByVal StrKnownSql As String)
             Me.StrRowTbl = StrRowTbl
             Me.StrDtlTbl = StrDtlTbl
             Me.StrKeyCol = StrKeyCol
             Me.StrAmtCol = StrAmtCol
             Me.StrCols = StrCols
+            Me.BlnOnce = BlnOnce
+            Me.StrKnownSql = StrKnownSql
         End Sub
+
+        ''' <summary>The uploaded rows of a screen XML, with every posted column (an empty table when it has none).</summary>
+        Protected Function FnRows(ByVal StrXml As String) As DataTable
+            Dim ds As DataSet = objTDll.FnXMLToDS(StrXml)
+            Dim dt As DataTable = If(ds.Tables.Contains(StrRowTbl), ds.Tables(StrRowTbl), New DataTable(StrRowTbl))
+            For Each StrCol As String In StrCols.Where(Function(StrC) Not dt.Columns.Contains(StrC))
+                dt.Columns.Add(StrCol)
+            Next
+            Return dt
+        End Function
+
+        ''' <summary>The values of the first column of a query's rows.</summary>
+        Protected Function FnKeys(ByVal StrUnqId As String, ByVal StrSql As String, ByVal ParamArray ObjValues() As Object) As HashSet(Of String)
+            Return New HashSet(Of String)(objtxn.FuncExecuteDS(StrUnqId, StrSql, ObjValues).Tables(0).Rows.Cast(Of DataRow).Select(Function(dr) Convert.ToString(dr(0))))
+        End Function
 
         ''' <summary>"-1" when the value date is a date not after the bank's business date, else "0".</summary>
         Public Function FnBRS_schkValueDate(ByVal StrUnqId As String, ByVal StrValueDt As String) As String()
@@ -56,56 +75,55 @@ Namespace DAL_SysAdmin
 
         ''' <summary>
         ''' The rows' check: "-1", or "0" and the bad rows as table "Table" (the key column and
-        ''' RowNumber, counted from 1): an empty or repeated key, a key already posted, or an amount
-        ''' that is not a number above zero.
+        ''' RowNumber, counted from 1): the key's checks of the constructor, an amount that is not a
+        ''' number above zero, and the screen's own (FnMoreBadRows).
         ''' </summary>
         Public Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim ds As DataSet = objTDll.FnXMLToDS(StrXml)
             Dim dtBad As New DataTable("Table")
             dtBad.Columns.Add(StrKeyCol)
             dtBad.Columns.Add("RowNumber")
-            If ds.Tables.Contains(StrRowTbl) Then
-                Dim dsPosted As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT """ & StrKeyCol & """ FROM """ & StrDtlTbl & """")
-                Dim LstSeen As New HashSet(Of String)(dsPosted.Tables(0).Rows.Cast(Of DataRow).Select(Function(dr) CStr(dr(0))))
-                Dim IntRow As Integer = 0
-                For Each dr As DataRow In ds.Tables(StrRowTbl).Rows
-                    IntRow += 1
-                    Dim StrKey As String = Trim(dr(StrKeyCol) & "")
-                    Dim DecAmt As Decimal = 1
-                    If StrAmtCol <> "" AndAlso Not Decimal.TryParse(dr(StrAmtCol) & "", DecAmt) Then DecAmt = 0
-                    If Not LstSeen.Add(StrKey) Or StrKey = "" Or DecAmt <= 0 Then dtBad.Rows.Add(StrKey, CStr(IntRow))
-                Next
-            End If
+            Dim LstSeen As HashSet(Of String) = If(BlnOnce, FnKeys(StrUnqId, "SELECT """ & StrKeyCol & """ FROM """ & StrDtlTbl & """"), New HashSet(Of String))
+            Dim LstKnown As HashSet(Of String) = If(StrKnownSql = "", Nothing, FnKeys(StrUnqId, StrKnownSql))
+            Dim IntRow As Integer = 0
+            For Each dr As DataRow In FnRows(StrXml).Rows
+                IntRow += 1
+                Dim StrKey As String = Trim(dr(StrKeyCol) & "")
+                Dim DecAmt As Decimal = 1
+                If StrAmtCol <> "" AndAlso Not Decimal.TryParse(dr(StrAmtCol) & "", DecAmt) Then DecAmt = 0
+                If Not LstSeen.Add(StrKey) Or StrKey = "" Or DecAmt <= 0 OrElse (LstKnown IsNot Nothing AndAlso Not LstKnown.Contains(StrKey)) Then dtBad.Rows.Add(StrKey, CStr(IntRow))
+            Next
+            FnMoreBadRows(StrXml, StrUnqId, dtBad)
             If dtBad.Rows.Count = 0 Then Return {"-1", ""}
             Dim dsBad As New DataSet
             dsBad.Tables.Add(dtBad)
             Return {"0", objTDll.FnDSToXML(dsBad)}
         End Function
 
+        ''' <summary>A screen's own bad rows beyond those of FnValidationchk; this screen has none.</summary>
+        Protected Overridable Sub FnMoreBadRows(ByVal StrXml As String, ByVal StrUnqId As String, ByVal dtBad As DataTable)
+        End Sub
+
         ''' <summary>
-        ''' "A" posts the pending batch of Purpose|FileName (header and rows), "R" drops it; see the
+        ''' "A" posts the pending batch of Purpose|FileName (header and rows), "R" has nothing to do; see the
         ''' class. Element 1 of a posting is the number of rows posted.
         ''' </summary>
-        Public Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDt As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrFileName As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String) As String()
+        Public Overridable Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDt As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrFileName As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String) As String()
             Return FnPostPending(StrUnqId, StrPurpose & "|" & StrFileName, StrUsrId, StrDt, StrPurpose, StrValueDt, StrFileName, StrTotRows, StrTotAmt, StrMode)
         End Function
 
-        ''' <summary>The posting or drop of FnInsertHdrDetl, for the pending batch kept under StrTblVal.</summary>
-        Protected Function FnPostPending(ByVal StrUnqId As String, ByVal StrTblVal As String, ByVal StrUsrId As String, ByVal StrDt As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrFileName As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String) As String()
-            If StrMode = "R" Then
-                Dim IntDel As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrTblVal)
-                Return {If(IntDel > 0, "-1", "0"), ""}
-            End If
+        ''' <summary>The posting of FnInsertHdrDetl, for the pending batch kept under StrTblVal.</summary>
+        Protected Function FnPostPending(ByVal StrUnqId As String, ByVal StrTblVal As String, ByVal StrUsrId As String, ByVal StrDt As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrFileName As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String, Optional ByVal StrTotDrAmt As String = Nothing) As String()
+            If StrMode = "R" Then Return {"-1", ""}
             Dim dsUna As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""MnuId"", ""ScreenXml"", ""CrtdBy"", ""CrtdDt"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1 ORDER BY ""PKID"" LIMIT 1", StrTblVal)
             If dsUna.Tables(0).Rows.Count = 0 Then Return {"0", ""}
             Dim drUna As DataRow = dsUna.Tables(0).Rows(0)
-            Dim dsRows As DataSet = objTDll.FnXMLToDS(drUna("ScreenXml"))
-            If Not dsRows.Tables.Contains(StrRowTbl) OrElse dsRows.Tables(StrRowTbl).Rows.Count = 0 Then Return {"0", ""}
-            Dim ObjBatch As Object = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tUpldHdr"" (""MnuId"", ""Purpose"", ""ValueDt"", ""FileName"", ""TotRows"", ""TotAmt"", ""CrtdBy"", ""CrtdDt"", ""ApprvdBy"", ""ApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10) RETURNING ""BatchNo""",
-                                                     drUna("MnuId"), StrPurpose, StrValueDt, StrFileName, StrTotRows, StrTotAmt, drUna("CrtdBy"), drUna("CrtdDt"), StrUsrId, StrDt).Tables(0).Rows(0)(0)
+            Dim dtRows As DataTable = FnRows(drUna("ScreenXml"))
+            If dtRows.Rows.Count = 0 Then Return {"0", ""}
+            Dim ObjBatch As Object = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tUpldHdr"" (""MnuId"", ""Purpose"", ""ValueDt"", ""FileName"", ""TotRows"", ""TotAmt"", ""TotDrAmt"", ""CrtdBy"", ""CrtdDt"", ""ApprvdBy"", ""ApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10, $11) RETURNING ""BatchNo""",
+                                                     drUna("MnuId"), StrPurpose, StrValueDt, StrFileName, StrTotRows, StrTotAmt, StrTotDrAmt, drUna("CrtdBy"), drUna("CrtdDt"), StrUsrId, StrDt).Tables(0).Rows(0)(0)
             Dim StrSql As String = "INSERT INTO """ & StrDtlTbl & """ (""BatchNo"", ""RowNumber"", """ & String.Join(""", """, StrCols) & """) VALUES ($1, $2, " & String.Join(", ", StrCols.Select(Function(StrCol, IntI) "$" & (IntI + 3))) & ")"
             Dim IntRow As Integer = 0
-            For Each dr As DataRow In dsRows.Tables(StrRowTbl).Rows
+            For Each dr As DataRow In dtRows.Rows
                 IntRow += 1
                 Dim LstValues As New List(Of Object) From {ObjBatch, IntRow}
                 LstValues.AddRange(StrCols.Select(Function(StrCol) If(Not dr.Table.Columns.Contains(StrCol), Nothing, If(StrCol = StrAmtCol, CObj(CDec(dr(StrCol))), dr(StrCol)))))

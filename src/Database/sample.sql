@@ -21,8 +21,15 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 
 -- == issue 11 ==
 -- Upload menus, each needing one approval; the upload purposes.
-INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRSUPLD', 'Bank statement upload', 1, 'N');
-INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('BRS', 'Bank statement upload', 'M_BRSUPLD');
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRSUPLD', 'Bank statement upload', 1, 'N'),
+    ('M_BRPOST', 'Branch posting upload', 1, 'N'), ('M_CLOSEUP', 'Account closure upload', 1, 'N'), ('M_COROUP', 'Corporate account upload', 1, 'N'),
+    ('M_DIFFINT', 'Interest difference upload', 1, 'N'), ('M_EDUCESS', 'Education cess upload', 1, 'N'), ('M_ECSUPLD', 'ECS upload', 1, 'N');
+INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('BRS', 'Bank statement upload', 'M_BRSUPLD'), ('BRPOST', 'Branch posting', 'M_BRPOST'),
+    ('CLOSE', 'Account closure', 'M_CLOSEUP'), ('CORP', 'Corporate account', 'M_COROUP'), ('DIFFINT', 'Interest difference', 'M_DIFFINT'),
+    ('ECS', 'ECS debit', 'M_ECSUPLD');
+INSERT INTO "SAM_tUpldAcct" VALUES ('SB1001', 'BR01', 'Anil Rao', 'A'), ('SB1002', 'BR01', 'Meena Iyer', 'A'), ('SB2001', 'BR02', 'Ravi Das', 'A'),
+    ('SB1003', 'BR01', 'Old account', 'C');
+INSERT INTO "SAM_tUpldGLHead" VALUES ('GL100', 'Education cess payable'), ('GL200', 'Branch adjustments'), ('GL300', 'Interest paid');
 
 -- == issue 12 ==
 

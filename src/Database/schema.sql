@@ -155,6 +155,7 @@ CREATE TABLE "SAM_tUpldHdr" (
     "FileName" varchar(400),
     "TotRows" varchar(20),
     "TotAmt" varchar(40),
+    "TotDrAmt" varchar(40),
     "CrtdBy" varchar(40),
     "CrtdDt" varchar(40),
     "ApprvdBy" varchar(40),
@@ -171,6 +172,83 @@ CREATE TABLE "SAM_tBRSUpldDtl" (
     "DrCr" varchar(1),
     "Amount" numeric(18, 2) NOT NULL,
     PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- Account closures, corporate accounts, interest differences, education cess, ECS and branch
+-- postings: one table a screen.
+CREATE TABLE "SAM_tCloseAcctUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40) NOT NULL,
+    "CloseDt" varchar(20),
+    "Reason" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tCorpAcctUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40) NOT NULL,
+    "CorpId" varchar(40),
+    "CorpName" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tDiffIntUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40) NOT NULL,
+    "FromDt" varchar(20),
+    "ToDt" varchar(20),
+    "DrCr" varchar(1),
+    "IntDiff" numeric(18, 2) NOT NULL,
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tCessUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "GLHeadId" varchar(40) NOT NULL,
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2) NOT NULL,
+    "Narration" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tECSUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Consumercode" varchar(40) NOT NULL,
+    "AcctId" varchar(40),
+    "DueDt" varchar(20),
+    "Amount" numeric(18, 2) NOT NULL,
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tBrPostUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "BrId" varchar(40),
+    "AcctId" varchar(40),
+    "GLHeadId" varchar(40),
+    "Consumercode" varchar(40) NOT NULL,
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2) NOT NULL,
+    "Narration" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- The accounts (A: open, C: closed) and GL heads that the upload screens' rows name.
+CREATE TABLE "SAM_tUpldAcct" (
+    "AcctId" varchar(40) PRIMARY KEY,
+    "BrId" varchar(40) NOT NULL,
+    "AcctName" varchar(200),
+    "Status" varchar(1) NOT NULL DEFAULT 'A'
+);
+
+CREATE TABLE "SAM_tUpldGLHead" (
+    "GLHeadId" varchar(40) PRIMARY KEY,
+    "HeadName" varchar(200)
 );
 
 -- Upload purposes (the business operations) and currencies of the upload screens' lists.
