@@ -60,4 +60,82 @@ Public Class UploadTests
         Assert.Equal("P004", FnMsgCodes(New OM_BRSUpload().FnSetToDB(FnUpReq("M_BRSUPLD", "BRS", "r", "", "R", "CHECKER"), False)(1)))
         Assert.Equal(0L, FnPending("BRS|r"))
     End Sub
+
+    ''' <summary>Two accounts of branch BR01 for this run, which the account screens' rows name.</summary>
+    Public Sub New()
+        For Each StrAcct As String In {"A1" & StrRun, "A2" & StrRun}
+            FnSql("INSERT INTO ""SAM_tUpldAcct"" VALUES ($1, 'BR01', 'Test account', 'A') ON CONFLICT DO NOTHING", StrAcct)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' One screen's flow: View reports the bad rows given (first line of the file as given), the
+    ''' good rows are uploaded and a second user's approval posts both to the screen's table; a
+    ''' second upload is rejected and leaves nothing pending.
+    ''' </summary>
+    Friend Shared Sub FnUploadFlow(ByVal FnOM As Func(Of Object), ByVal StrMnu As String, ByVal StrGood As String, ByVal StrBad As String, ByVal StrBadLine As String, ByVal StrDtlTbl As String)
+        Dim StrFile As String = IO.Path.GetTempFileName
+        Dim StrPur As String = "P" & StrRun & StrMnu
+        Assert.Equal("0", FnUi(FnOM(), FnUpReq(StrMnu, StrPur, "b", StrBad, "U", "MAKER"), "BTNBtnView", StrFile)(0))
+        Assert.Equal(StrBadLine, IO.File.ReadAllLines(StrFile)(0))
+        Assert.Equal("-1", FnUi(FnOM(), FnUpReq(StrMnu, StrPur, "g", StrGood, "U", "MAKER"), "BTNBtnView", StrFile)(0))
+        FnUi(FnOM(), FnUpReq(StrMnu, StrPur, "g", StrGood, "U", "MAKER"), "BTNBtnUpload")
+        Assert.Equal("-1", CType(FnOM().FnSetToDB(FnUpReq(StrMnu, StrPur, "g", "", "A", "CHECKER"), False), String())(0))
+        Assert.Equal(2L, CLng(FnSql("SELECT count(*) FROM """ & StrDtlTbl & """ JOIN ""SAM_tUpldHdr"" USING (""BatchNo"") WHERE ""FileName"" = $1 AND ""MnuId"" = $2", "g" & StrRun, StrMnu)))
+        FnUi(FnOM(), FnUpReq(StrMnu, StrPur, "r", StrGood, "U", "MAKER"), "BTNBtnUpload")
+        Assert.Equal("-1", CType(FnOM().FnSetToDB(FnUpReq(StrMnu, StrPur, "r", "", "R", "CHECKER"), False), String())(0))
+        Assert.Equal(0L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = $1 AND ""TblVal"" LIKE '%r' || $2", StrMnu, StrRun)))
+    End Sub
+
+    <Fact>
+    Public Sub CloseacctPostsClosuresOfOpenAccountsOnce()
+        FnUploadFlow(Function() New OM_CloseacctUp, "M_CLOSEUP", FnRows("Acctid", "", "A1" & StrRun, "A2" & StrRun), FnRows("Acctid", "", "SB1003"), "Acctid:SB1003|Row Number:1", "SAM_tCloseAcctUpldDtl")
+        Assert.Equal("0", FnUi(New OM_CloseacctUp, FnUpReq("M_CLOSEUP", "P" & StrRun & "M_CLOSEUP", "x", FnRows("Acctid", "", "A1" & StrRun), "U", "MAKER"), "BTNBtnView", IO.Path.GetTempFileName)(0))
+    End Sub
+
+    <Fact>
+    Public Sub CoroacctPostsKnownAccounts()
+        FnUploadFlow(Function() New OM_CoroacctUp, "M_COROUP", FnRows("Acctid", "", "A1" & StrRun, "A2" & StrRun), FnRows("Acctid", "", "NO" & StrRun), "Acctid:NO" & StrRun & "|Row Number:1", "SAM_tCorpAcctUpldDtl")
+    End Sub
+
+    <Fact>
+    Public Sub DiffintereRefusesADifferenceNotAboveZero()
+        FnUploadFlow(Function() New OM_DiffintereUp, "M_DIFFINT", FnRows("Acctid", "IntDiff", "A1" & StrRun, "A2" & StrRun), "<SAM_tBrMst><Acctid>A1" & StrRun & "</Acctid><IntDiff>0</IntDiff></SAM_tBrMst>", "Acctid:A1" & StrRun & "|Row Number:1", "SAM_tDiffIntUpldDtl")
+    End Sub
+
+    <Fact>
+    Public Sub EduCessPostsKnownGLHeadsOnceABatch()
+        FnUploadFlow(Function() New OM_EduCess, "M_EDUCESS", FnRows("GLHeadId", "Amount", "GL100", "GL300"), FnRows("GLHeadId", "Amount", "GL100", "GL100"), "GLHeadId:GL100|Row Number:2", "SAM_tCessUpldDtl")
+    End Sub
+
+    <Fact>
+    Public Sub ECSReportsABatchStillWaitingForApproval()
+        FnUploadFlow(Function() New OM_ECSUpload, "M_ECSUPLD", FnRows("Consumercode", "Amount", "E1" & StrRun, "E2" & StrRun), FnRows("Consumercode", "Amount", "", "E3" & StrRun), "Consumer Code:|Row Number:1", "SAM_tECSUpldDtl")
+        FnUi(New OM_ECSUpload, FnUpReq("M_ECSUPLD", "P" & StrRun & "M_ECSUPLD", "w", FnRows("Consumercode", "Amount", "E4" & StrRun), "U", "MAKER"), "BTNBtnUpload")
+        Dim StrFile As String = IO.Path.GetTempFileName
+        FnUi(New OM_ECSUpload, FnUpReq("M_ECSUPLD", "P" & StrRun & "M_ECSUPLD", "w2", FnRows("Consumercode", "Amount", "E5" & StrRun), "U", "MAKER"), "BTNBtnView", StrFile)
+        Assert.Equal({"Consumer Code:0|Row Number:0"}, IO.File.ReadAllLines(StrFile))
+    End Sub
+
+    ''' <summary>A branch posting row of this run's account A1 (branch BR01).</summary>
+    Private Shared Function FnBrRow(ByVal StrCode As String, Optional ByVal StrBr As String = "BR01", Optional ByVal StrAcct As String = "A1", Optional ByVal StrGL As String = "GL200", Optional ByVal StrAmt As String = "15") As String
+        Return "<SAM_tBrMst><BrId>" & StrBr & "</BrId><AcctId>" & StrAcct & StrRun & "</AcctId><GLHeadId>" & StrGL & "</GLHeadId><Consumercode>" & StrCode & StrRun & "</Consumercode><Amount>" & StrAmt & "</Amount></SAM_tBrMst>"
+    End Function
+
+    <Fact>
+    Public Sub BranchPostingPostsCheckedRows()
+        FnUploadFlow(Function() New OM_BranchPosting, "M_BRPOST", FnBrRow("B1") & FnBrRow("B2"), FnBrRow("B3") & FnBrRow("B3"), "Consumer Code:B3" & StrRun & "|Row Number:2", "SAM_tBrPostUpldDtl")
+    End Sub
+
+    <Fact>
+    Public Sub BranchPostingChecksAccountsBranchesGLHeadsAmountsAndTheFile()
+        For Each StrCase() As String In {({FnBrRow("C1", , "NO"), "NO" & StrRun & " and RowNumber - 1,"}), ({FnBrRow("C1", "BR02"), "BrID and AcctID"}), ({FnBrRow("C1", , , "GL999"), "GlheadID"}),
+                                         ({FnBrRow("C1", , , , "-1"), "Negative Amount"})}
+            Dim StrRet() As String = FnUi(New OM_BranchPosting, FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "c", StrCase(0), "U", "MAKER"), "BTNBtnView")
+            Assert.Equal("0", StrRet(0))
+            Assert.Contains(StrCase(1), StrRet(1))
+        Next
+        FnUi(New OM_BranchPosting, FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "f", FnBrRow("C2"), "U", "MAKER"), "BTNBtnUpload")
+        Assert.Contains("Excel Already Exists", FnUi(New OM_BranchPosting, FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "f", FnBrRow("C3"), "U", "MAKER"), "BTNBtnView")(1))
+    End Sub
 End Class
