@@ -18,10 +18,14 @@ Namespace DAL_SysAdmin
     ''' approver from the request) and the copy's rows to StrDtlTbl (BatchNo, RowNumber and the
     ''' screen's columns), and answers "-1" with the number of rows (message P023); "0" when no
     ''' pending copy or no rows (the handler rolls back). The handler then deletes the pending copy.</item>
-    ''' <item>Rejection (R): FnReject has dropped the pending copy; FnInsertHdrDetl answers "-1" so that the handler commits.</item>
+    ''' <item>Rejection (R): FnReject has dropped the pending copy; FnInsertHdrDetl answers "-1" so that
+    ''' the handler commits.</item>
     ''' <item>Fetch U: the handler reads the pending copy by its PKID (no SQL here).</item>
     ''' </list>
-    ''' The Purpose names the upload (list BSOPR), so "Purpose|DPurpose" finds one screen's batch.
+    ''' The Purpose names the upload (list BSOPR), so "Purpose|DPurpose" finds one screen's batch. An
+    ''' upload screen's DAL inherits this class and names its tables and checks in the protected
+    ''' constructor. A refused approval (FnApprove "2" to "5") leaves the handler's transaction open on
+    ''' its key, holding the pending row's lock until the process ends.
     ''' </summary>
     Public Class DAL_BRSUpload
         Protected objtxn As New DAComCon
