@@ -269,6 +269,116 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 10 ==
 
 -- == issue 11 ==
+-- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
+-- go to a table of its own, keyed by the batch and the row's place in it.
+CREATE TABLE "SAM_tUpldHdr" (
+    "BatchNo" serial PRIMARY KEY,
+    "MnuId" varchar(40) NOT NULL,
+    "Purpose" varchar(40),
+    "ValueDt" varchar(20),
+    "FileName" varchar(400),
+    "TotRows" varchar(20),
+    "TotAmt" varchar(40),
+    "TotDrAmt" varchar(40),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40)
+);
+
+-- Bank statement rows.
+CREATE TABLE "SAM_tBRSUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "REF_CHQ_NO" varchar(40) NOT NULL,
+    "TxnDt" varchar(20),
+    "Narration" varchar(200),
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2) NOT NULL,
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- Account closures, corporate accounts, interest differences, education cess, ECS and branch
+-- postings: one table a screen.
+CREATE TABLE "SAM_tCloseAcctUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40) NOT NULL,
+    "CloseDt" varchar(20),
+    "Reason" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tCorpAcctUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40) NOT NULL,
+    "CorpId" varchar(40),
+    "CorpName" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tDiffIntUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Acctid" varchar(40) NOT NULL,
+    "FromDt" varchar(20),
+    "ToDt" varchar(20),
+    "DrCr" varchar(1),
+    "IntDiff" numeric(18, 2) NOT NULL,
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tCessUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "GLHeadId" varchar(40) NOT NULL,
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2) NOT NULL,
+    "Narration" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tECSUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "Consumercode" varchar(40) NOT NULL,
+    "AcctId" varchar(40),
+    "DueDt" varchar(20),
+    "Amount" numeric(18, 2) NOT NULL,
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+CREATE TABLE "SAM_tBrPostUpldDtl" (
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
+    "BrId" varchar(40),
+    "AcctId" varchar(40),
+    "GLHeadId" varchar(40),
+    "Consumercode" varchar(40) NOT NULL,
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2) NOT NULL,
+    "Narration" varchar(200),
+    PRIMARY KEY ("BatchNo", "RowNumber")
+);
+
+-- The accounts (A: open, C: closed) and GL heads that the upload screens' rows name.
+CREATE TABLE "SAM_tUpldAcct" (
+    "AcctId" varchar(40) PRIMARY KEY,
+    "BrId" varchar(40) NOT NULL,
+    "AcctName" varchar(200),
+    "Status" varchar(1) NOT NULL DEFAULT 'A'
+);
+
+CREATE TABLE "SAM_tUpldGLHead" (
+    "GLHeadId" varchar(40) PRIMARY KEY,
+    "HeadName" varchar(200)
+);
+
+-- Upload purposes (the business operations) and currencies of the upload screens' lists.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
+    ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"');
 
 -- == issue 12 ==
 -- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr, made here as there
