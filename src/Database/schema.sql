@@ -141,6 +141,33 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 8 ==
 
 -- == issue 9 ==
+-- Addresses of branches ("BRAN"), customers ("CUS") and other entities, one row an address type,
+-- kept by purpose, key and sub key; the upper-case names are those the screens' address XML uses.
+CREATE TABLE "SAM_tAddDetl" (
+    "PURPOSE" varchar(10) NOT NULL,
+    "ID" varchar(40) NOT NULL,
+    "SUBID" varchar(40) NOT NULL DEFAULT '',
+    "ADDTYPE" varchar(10) NOT NULL DEFAULT '',
+    "ADDR1" varchar(200),
+    "ADDR2" varchar(200),
+    "ADDR3" varchar(200),
+    "CITY" varchar(100),
+    "STATE" varchar(100),
+    "COUNTRY" varchar(100),
+    "PINCODE" varchar(20),
+    "PHONE" varchar(40),
+    "EMAIL" varchar(100),
+    "CRTDBY" varchar(40),
+    "CRTDDT" varchar(40),
+    "LSTMODBY" varchar(40),
+    "LSTMODDT" varchar(40),
+    "LSTAPPRVDBY" varchar(40),
+    "LSTAPPRVDDT" varchar(40),
+    "APPROVE" varchar(1),
+    "REJECT" varchar(1),
+    "SENDTOEDIT" varchar(1),
+    PRIMARY KEY ("PURPOSE", "ID", "SUBID", "ADDTYPE")
+);
 
 -- == issue 10 ==
 
