@@ -125,7 +125,35 @@ CREATE TABLE "SAM_tUsr" (
 -- Branches (owner: issue 9, branch entity); evBrId and the branch list items name them.
 CREATE TABLE "SAM_tBrMst" (
     "BrId" varchar(40) PRIMARY KEY,
-    "BrName" varchar(200)
+    "BrName" varchar(200),
+    "BrType" varchar(20),
+    "Category" varchar(20),
+    "Grade" varchar(20),
+    "IsParent" varchar(40),                     -- the parent branch's BrId; empty at the top
+    "HLevel" varchar(10),                       -- hierarchy level: 1 at the top, larger below
+    "LowLevel" varchar(1),                      -- Y: the lowest level, a branch that does business
+    "BrRefCode" varchar(40),
+    "BrLimit" varchar(30),
+    "BrLCy" varchar(10),
+    "BrMICR" varchar(20),
+    "StatutoryId" varchar(40),
+    "BrManager" varchar(100),
+    "Designation" varchar(100),
+    "DtofBegin" varchar(20),
+    "AlterBrId" varchar(40),
+    "GLHeadId" varchar(40),
+    "BusinessDate" varchar(20),
+    "CBSMigDate" varchar(20),
+    "TBAType" varchar(20),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 -- List purposes.
@@ -168,6 +196,15 @@ CREATE TABLE "SAM_tAddDetl" (
     "SENDTOEDIT" varchar(1),
     PRIMARY KEY ("PURPOSE", "ID", "SUBID", "ADDTYPE")
 );
+
+-- Branch history: the branch as it was before each approved change.
+CREATE TABLE "SAM_tBrMst_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBrMst"
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"');
 
 -- == issue 10 ==
 

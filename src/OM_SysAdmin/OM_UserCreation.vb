@@ -4,7 +4,6 @@ Imports System.Math
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONOFRW
 Imports WELNONOFRW.FRW
-Imports WELNONOFRW.FRW.CBS_Config
 Imports WELNONOFRW.FRW.TTDraft
 Imports WELNONOFRW.FRW.TTDeveloper
 Imports WELNONOFRW.FRW.TTSeqCreator

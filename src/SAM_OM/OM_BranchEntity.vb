@@ -4,7 +4,6 @@ Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.CBS_Config.CBS_Config
-Imports WELNONOFRW.FRW.TTUnAuthorized
 
 Imports WELNONO.SAM_BL
 Imports WELNONO.SAM.DAL
