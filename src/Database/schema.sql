@@ -203,6 +203,48 @@ CREATE TABLE "SAM_tBrMst_H" (
     LIKE "SAM_tBrMst"
 );
 
+-- Bank start-up: what the start-up screen keeps of a bank beyond its SAM_tBanksysInit row, with
+-- its first branch and its approval state (a bank without a row here counts as approved).
+CREATE TABLE "SAM_tBanksysInitDetl" (
+    "BnkName" varchar(100) PRIMARY KEY REFERENCES "SAM_tBanksysInit",
+    "BankLogo" varchar(200),
+    "EnableNewAcctId" varchar(1),
+    "AcctBridLength" varchar(5),
+    "AcctPridLength" varchar(5),
+    "AcctSeqidLength" varchar(5),
+    "AcctSeqidGenSP" varchar(100),
+    "IsDDAutoGen" varchar(1),
+    "FirstBrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+-- The bank's start-up record as it was before each approved change.
+CREATE TABLE "SAM_tBanksysInit_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBanksysInit",
+    "BankLogo" varchar(200),
+    "EnableNewAcctId" varchar(1),
+    "AcctBridLength" varchar(5),
+    "AcctPridLength" varchar(5),
+    "AcctSeqidLength" varchar(5),
+    "AcctSeqidGenSP" varchar(100),
+    "IsDDAutoGen" varchar(1),
+    "FirstBrId" varchar(40),
+    "Approve" varchar(1),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"');
 
