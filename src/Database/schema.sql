@@ -245,6 +245,23 @@ CREATE TABLE "SAM_tBanksysInit_H" (
     "LstApprvdDt" varchar(40)
 );
 
+-- User creation: the employee behind each user (the user itself is its SAM_tUsr row).
+CREATE TABLE "SAM_tUsrEmp" (
+    "EmpId" varchar(40) PRIMARY KEY,
+    "UsrID" varchar(40) NOT NULL UNIQUE,
+    "BrId" varchar(40),
+    "EmpLName" varchar(200),
+    "DOB" varchar(20),
+    "DOJ" varchar(20),
+    "Desgn" varchar(100),
+    "Grade" varchar(20),
+    "DefaultRoleId" varchar(40),
+    "Gender" varchar(1),
+    "StatFlg" varchar(10),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N'
+);
+
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"');
 
