@@ -19,12 +19,14 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- The branch menu needs one approval; a head office and a branch below it.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRANCH', 'Branches', 1, 'Y'),
     ('M_BANKINIT', 'Bank start-up', 1, 'Y'), ('M_BRCREATE', 'Branch setup', 1, 'N'),
-    ('M_USRCREATE', 'User creation', 1, 'N');
+    ('M_USRCREATE', 'User creation', 1, 'N'), ('M_GENERAL', 'General codes', 1, 'N');
 INSERT INTO "SAM_tBrMst" ("BrId", "BrName", "IsParent", "HLevel", "LowLevel", "GLHeadId", "CrtdBy", "LstApprvdBy") VALUES
     ('HO01', 'Head office', '', '1', 'N', 'GL100', 'SYSTEM', 'SYSTEM'),
     ('BR02', 'Market road', 'HO01', '2', 'Y', 'GL102', 'SYSTEM', 'SYSTEM') ON CONFLICT DO NOTHING;
 INSERT INTO "SAM_tAddDetl" ("PURPOSE", "ID", "ADDTYPE", "ADDR1", "CITY", "PINCODE", "CRTDBY", "APPROVE") VALUES
     ('BRAN', 'HO01', 'R', '1 Bank street', 'Pune', '411001', 'SYSTEM', 'Y') ON CONFLICT DO NOTHING;
+INSERT INTO "BRS_tInstrAcctLink" VALUES ('HO01', 'OP01', 'AC001', 'Meera Joshi');
+INSERT INTO "BRS_tBillsReceivDet" VALUES ('HO01', 'BP01', 'AC001', 'SBIN', 'Bills purchased', 'Meera Joshi', 'State Bank');
 
 -- == issue 10 ==
 

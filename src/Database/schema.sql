@@ -262,6 +262,52 @@ CREATE TABLE "SAM_tUsrEmp" (
     "SendToEdit" varchar(1) NOT NULL DEFAULT 'N'
 );
 
+-- General codes: a code with its items (the screen's ITEMDET grid rows).
+CREATE TABLE "SAM_tGeneral" (
+    "Code" varchar(40) PRIMARY KEY,
+    "DCode" varchar(200),
+    "BrID" varchar(40),
+    "BRDID" varchar(40),                        -- the code's own number within its branch
+    "IsActive" varchar(1) NOT NULL DEFAULT 'Y', -- N: deleted
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tGeneralDet" (
+    "Code" varchar(40) NOT NULL REFERENCES "SAM_tGeneral",
+    "ItemCode" varchar(40) NOT NULL,
+    "ItemDesc" varchar(200),
+    PRIMARY KEY ("Code", "ItemCode")
+);
+
+-- Instrument look-ups of the general codes screen: the accounts linked to an operation for
+-- instruments, with their customer's name, and the bills receivable entries.
+CREATE TABLE "BRS_tInstrAcctLink" (
+    "BrID" varchar(40) NOT NULL,
+    "OprtnID" varchar(40) NOT NULL,
+    "AcctID" varchar(40) NOT NULL,
+    "CusName" varchar(200),
+    PRIMARY KEY ("BrID", "OprtnID", "AcctID")
+);
+
+CREATE TABLE "BRS_tBillsReceivDet" (
+    "BrID" varchar(40) NOT NULL,
+    "BRSPrdId" varchar(40) NOT NULL,
+    "BRSAcctID" varchar(40) NOT NULL,
+    "DrawnBnk" varchar(40) NOT NULL,
+    "BRSPrdDesc" varchar(200),
+    "BRSAcctName" varchar(200),
+    "BankName" varchar(200),
+    PRIMARY KEY ("BrID", "BRSPrdId", "BRSAcctID", "DrawnBnk")
+);
+
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"');
 
