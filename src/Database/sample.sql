@@ -19,7 +19,10 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- The branch menu needs one approval; a head office and a branch below it.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRANCH', 'Branches', 1, 'Y'),
     ('M_BANKINIT', 'Bank start-up', 1, 'Y'), ('M_BRCREATE', 'Branch setup', 1, 'N'),
-    ('M_USRCREATE', 'User creation', 1, 'N'), ('M_GENERAL', 'General codes', 1, 'N');
+    ('M_USRCREATE', 'User creation', 1, 'N'), ('M_GENERAL', 'General codes', 1, 'N'),
+    ('M_TARGET', 'Targets', 1, 'Y');
+INSERT INTO "SAM_tGeneral" ("Code", "DCode", "BrID", "BRDID", "Approve", "CrtdBy") VALUES ('TARGETPURPOSE', 'Target purposes', 'HO01', '0', 'Y', 'SYSTEM');
+INSERT INTO "SAM_tGeneralDet" VALUES ('TARGETPURPOSE', 'DEP', 'Deposits'), ('TARGETPURPOSE', 'LOAN', 'Loans');
 INSERT INTO "SAM_tBrMst" ("BrId", "BrName", "IsParent", "HLevel", "LowLevel", "GLHeadId", "CrtdBy", "LstApprvdBy") VALUES
     ('HO01', 'Head office', '', '1', 'N', 'GL100', 'SYSTEM', 'SYSTEM'),
     ('BR02', 'Market road', 'HO01', '2', 'Y', 'GL102', 'SYSTEM', 'SYSTEM') ON CONFLICT DO NOTHING;

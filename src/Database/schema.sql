@@ -308,8 +308,39 @@ CREATE TABLE "BRS_tBillsReceivDet" (
     PRIMARY KEY ("BrID", "BRSPrdId", "BRSAcctID", "DrawnBnk")
 );
 
+-- Targets: a branch's target for a purpose over a month of a year (TargetID from sequence
+-- purpose TETargetID), with its history.
+CREATE TABLE "SAM_tTargetEnt" (
+    "TargetID" varchar(40) PRIMARY KEY,
+    "BrID" varchar(40),
+    "Month" varchar(2),
+    "Year" varchar(4),
+    "Purpose" varchar(40),
+    "FreqOption" varchar(10),                   -- the duration the target covers, e.g. M, Q, Y
+    "TargetAmt" varchar(30),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Deleted" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "RVersion" varchar(40),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tTargetEnt_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tTargetEnt"
+);
+
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
-    ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"');
+    ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"'),
+    ('TARGETPURPOSE', 'SELECT "ItemCode", "ItemDesc" FROM "SAM_tGeneralDet" WHERE "Code" = ''TARGETPURPOSE'' ORDER BY "ItemCode"');
 
 -- == issue 10 ==
 
