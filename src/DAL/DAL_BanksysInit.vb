@@ -1,5 +1,6 @@
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.SAM.DAL.clsDAL_BranchEntity
 ''' <summary>
 ''' Data access of the bank start-up screen: the bank (SAM_tBanksysInit), what the screen keeps of
 ''' it beyond that with its approval state (SAM_tBanksysInitDetl, by BnkName), its history
@@ -104,11 +105,6 @@ Public Class DAL_BanksysInit
 
     Private Function FnMsg(ByVal StrErrMsg As String, ByVal StrCode As String, ByVal StrParam As String, ByVal StrLang As String) As String
         Return objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrParam, objTDll.FNReadResource(StrCode, StrLang, "MSG")), "")
-    End Function
-
-    Private Function FnVal(ByVal dr As DataRow, ByVal StrCol As String) As Object
-        If Not dr.Table.Columns.Contains(StrCol) OrElse IsDBNull(dr(StrCol)) Then Return Nothing
-        Return CStr(dr(StrCol))
     End Function
 
     Public Property ScrXmlSchema() As String

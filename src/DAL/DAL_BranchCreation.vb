@@ -57,10 +57,10 @@ Namespace DAL_SysAdmin
             Return objuna.FnDeleteUnAuth(StrUnqId, StrMnuId, StrScrMnVal, StrBrId)
         End Function
 
-        ''' <summary>The values of the screen's TBLCONTROL row in the order of the branch columns.</summary>
-        Private Function FnScrValues(ByVal dsScr As DataSet) As Object()
+        ''' <summary>The values of the screen's TBLCONTROL row in the order of the columns given (the branch columns when none are).</summary>
+        Friend Shared Function FnScrValues(ByVal dsScr As DataSet, Optional ByVal StrColList() As String = Nothing) As Object()
             Dim dr As DataRow = dsScr.Tables("TBLCONTROL").Rows(0)
-            Return StrScrCols.Select(Function(StrCol) If(dr.Table.Columns.Contains(StrCol) AndAlso Not IsDBNull(dr(StrCol)), CStr(dr(StrCol)), Nothing)).ToArray
+            Return If(StrColList, StrScrCols).Select(Function(StrCol) If(dr.Table.Columns.Contains(StrCol) AndAlso Not IsDBNull(dr(StrCol)), CStr(dr(StrCol)), Nothing)).ToArray
         End Function
     End Class
 End Namespace

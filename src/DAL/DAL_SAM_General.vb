@@ -131,7 +131,7 @@ Namespace DAL_SAM_General
         End Function
 
         ''' <summary>Adds the columns of the list that the row carries (any case), with their values.</summary>
-        Private Sub FnAddCols(ByVal lstCols As List(Of String), ByVal lstValues As List(Of Object), ByVal dr As DataRow, ByVal StrCols As IEnumerable(Of String))
+        Friend Shared Sub FnAddCols(ByVal lstCols As List(Of String), ByVal lstValues As List(Of Object), ByVal dr As DataRow, ByVal StrCols As IEnumerable(Of String))
             For Each StrCol As String In StrCols.Where(Function(StrC) dr.Table.Columns.Contains(StrC))
                 lstCols.Add(StrCol)
                 lstValues.Add(If(IsDBNull(dr(StrCol)), Nothing, CStr(dr(StrCol))))

@@ -29,7 +29,7 @@ Namespace DAL_SysAdmin
         ''' or "0" and nothing stored when the user ID is taken.
         ''' </summary>
         Public Function FunCRT_sInterest_Concession(ByVal StrXml As String, ByVal StrUnqId As String, ByVal dsScr As DataSet) As String()
-            Dim ObjValues() As Object = FnScrValues(dsScr)
+            Dim ObjValues() As Object = DAL_BranchCreation.FnScrValues(dsScr, StrScrCols)
             If FuncCRT_sCheckUsrId(StrUnqId, ObjValues(1) & "", False) <> "" Then Return {"0", ""}
             objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, $2)", ObjValues(1), ObjValues(3))
             objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tUsrEmp"" (""" & String.Join(""", """, StrCols) & """) VALUES (" & String.Join(", ", StrCols.Select(Function(StrCol, IntI) "$" & (IntI + 1))) & ")", ObjValues)
@@ -41,7 +41,7 @@ Namespace DAL_SysAdmin
         ''' the number marked, or "-1" when the employee is not on file.
         ''' </summary>
         Public Function FuncCRT_smodUser(ByVal StrXml As String, ByVal StrUnqId As String, ByVal dsScr As DataSet) As String()
-            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsrEmp"" SET ""SendToEdit"" = 'Y' WHERE ""EmpId"" = $1", FnScrValues(dsScr)(0))
+            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsrEmp"" SET ""SendToEdit"" = 'Y' WHERE ""EmpId"" = $1", DAL_BranchCreation.FnScrValues(dsScr, StrScrCols)(0))
             Return {If(IntRows > 0, CStr(IntRows), "-1"), ""}
         End Function
 
@@ -50,7 +50,7 @@ Namespace DAL_SysAdmin
         ''' approved, or "-1" when the employee is not on file.
         ''' </summary>
         Public Function FuncCRT_sApproveUser(ByVal StrXml As String, ByVal StrUnqId As String, ByVal dsScr As DataSet) As String()
-            Dim ObjValues() As Object = FnScrValues(dsScr)
+            Dim ObjValues() As Object = DAL_BranchCreation.FnScrValues(dsScr, StrScrCols)
             Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsrEmp"" SET " & String.Join(", ", StrCols.Skip(2).Select(Function(StrCol, IntI) """" & StrCol & """ = $" & (IntI + 3))) & ", ""Approve"" = 'Y', ""SendToEdit"" = 'N' WHERE ""EmpId"" = $1 AND ""UsrID"" = $2", ObjValues)
             If IntRows = 0 Then Return {"-1", ""}
             objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsr"" SET ""UsrName"" = $2 WHERE ""UsrId"" = $1", ObjValues(1), ObjValues(3))
@@ -72,12 +72,6 @@ Namespace DAL_SysAdmin
         Private Function FnFirstCell(ByVal ds As DataSet) As String
             If ds.Tables(0).Rows.Count = 0 Then Return ""
             Return CStr(ds.Tables(0).Rows(0)(0))
-        End Function
-
-        ''' <summary>The values of the screen's TBLCONTROL row in the order of the employee columns.</summary>
-        Private Function FnScrValues(ByVal dsScr As DataSet) As Object()
-            Dim dr As DataRow = dsScr.Tables("TBLCONTROL").Rows(0)
-            Return StrScrCols.Select(Function(StrCol) If(dr.Table.Columns.Contains(StrCol) AndAlso Not IsDBNull(dr(StrCol)), CStr(dr(StrCol)), Nothing)).ToArray
         End Function
     End Class
 End Namespace

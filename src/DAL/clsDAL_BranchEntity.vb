@@ -91,7 +91,8 @@ Namespace SAM.DAL
             Return {If(ds.Tables(0).Rows.Count > 0, "0", "-1"), ""}
         End Function
 
-        Private Function FnVal(ByVal dr As DataRow, ByVal StrCol As String) As Object
+        ''' <summary>The cell as text, Nothing when the row lacks the column or the cell is empty.</summary>
+        Friend Shared Function FnVal(ByVal dr As DataRow, ByVal StrCol As String) As Object
             If Not dr.Table.Columns.Contains(StrCol) OrElse IsDBNull(dr(StrCol)) Then Return Nothing
             Return CStr(dr(StrCol))
         End Function

@@ -1,5 +1,6 @@
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_SAM_General.DAL_SAM_General
 ''' <summary>
 ''' Data access of the target screen: the targets (SAM_tTargetEnt, one row a TargetID) and their
 ''' history (SAM_tTargetEnt_H). The screen adds its approval and audit columns to the first table
@@ -108,12 +109,4 @@ Public Class clsDAL_SAM_TargetEntity
         ds.Tables(0).TableName = StrTbl
         Return {"-1", objTDll.FnDSToXML(ds)}
     End Function
-
-    ''' <summary>Adds the columns of the list that the row carries (any case), with their values.</summary>
-    Private Sub FnAddCols(ByVal lstCols As List(Of String), ByVal lstValues As List(Of Object), ByVal dr As DataRow, ByVal StrColList As IEnumerable(Of String))
-        For Each StrCol As String In StrColList.Where(Function(StrC) dr.Table.Columns.Contains(StrC))
-            lstCols.Add(StrCol)
-            lstValues.Add(If(IsDBNull(dr(StrCol)), Nothing, CStr(dr(StrCol))))
-        Next
-    End Sub
 End Class

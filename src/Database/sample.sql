@@ -16,7 +16,9 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 8 ==
 
 -- == issue 9 ==
--- The branch menu needs one approval; a head office and a branch below it.
+-- The menus of the six screens, each needing one approval (a test names a menu missing here,
+-- such as M_BRANCH_AUTO, to save without approval); a head office with its address and a branch
+-- below it; the target purposes; one instrument link and one bills receivable entry.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRANCH', 'Branches', 1, 'Y'),
     ('M_BANKINIT', 'Bank start-up', 1, 'Y'), ('M_BRCREATE', 'Branch setup', 1, 'N'),
     ('M_USRCREATE', 'User creation', 1, 'N'), ('M_GENERAL', 'General codes', 1, 'N'),
