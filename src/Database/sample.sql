@@ -24,6 +24,22 @@ INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('OP81', 'Cheque deposit', 'M_BODET');
 INSERT INTO "SAM_tBrMst" ("BrId", "BrName") VALUES ('BR81', 'Issue 8 branch');
 
 -- == issue 9 ==
+-- The menus of the six screens, each needing one approval (a test names a menu missing here,
+-- such as M_BRANCH_AUTO, to save without approval); a head office with its address and a branch
+-- below it; the target purposes; one instrument link and one bills receivable entry.
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRANCH', 'Branches', 1, 'Y'),
+    ('M_BANKINIT', 'Bank start-up', 1, 'Y'), ('M_BRCREATE', 'Branch setup', 1, 'N'),
+    ('M_USRCREATE', 'User creation', 1, 'N'), ('M_GENERAL', 'General codes', 1, 'N'),
+    ('M_TARGET', 'Targets', 1, 'Y');
+INSERT INTO "SAM_tGeneral" ("Code", "DCode", "BrID", "BRDID", "Approve", "CrtdBy") VALUES ('TARGETPURPOSE', 'Target purposes', 'HO01', '0', 'Y', 'SYSTEM');
+INSERT INTO "SAM_tGeneralDet" VALUES ('TARGETPURPOSE', 'DEP', 'Deposits'), ('TARGETPURPOSE', 'LOAN', 'Loans');
+INSERT INTO "SAM_tBrMst" ("BrId", "BrName", "IsParent", "HLevel", "LowLevel", "GLHeadId", "CrtdBy", "LstApprvdBy") VALUES
+    ('HO01', 'Head office', '', '1', 'N', 'GL100', 'SYSTEM', 'SYSTEM'),
+    ('BR02', 'Market road', 'HO01', '2', 'Y', 'GL102', 'SYSTEM', 'SYSTEM') ON CONFLICT DO NOTHING;
+INSERT INTO "SAM_tAddDetl" ("PURPOSE", "ID", "ADDTYPE", "ADDR1", "CITY", "PINCODE", "CRTDBY", "APPROVE") VALUES
+    ('BRAN', 'HO01', 'R', '1 Bank street', 'Pune', '411001', 'SYSTEM', 'Y') ON CONFLICT DO NOTHING;
+INSERT INTO "BRS_tInstrAcctLink" VALUES ('HO01', 'OP01', 'AC001', 'Meera Joshi');
+INSERT INTO "BRS_tBillsReceivDet" VALUES ('HO01', 'BP01', 'AC001', 'SBIN', 'Bills purchased', 'Meera Joshi', 'State Bank');
 
 -- == issue 10 ==
 

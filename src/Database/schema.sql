@@ -125,7 +125,35 @@ CREATE TABLE "SAM_tUsr" (
 -- Branches (owner: issue 9, branch entity); evBrId and the branch list items name them.
 CREATE TABLE "SAM_tBrMst" (
     "BrId" varchar(40) PRIMARY KEY,
-    "BrName" varchar(200)
+    "BrName" varchar(200),
+    "BrType" varchar(20),
+    "Category" varchar(20),
+    "Grade" varchar(20),
+    "IsParent" varchar(40),                     -- the parent branch's BrId; empty at the top
+    "HLevel" varchar(10),                       -- hierarchy level: 1 at the top, larger below
+    "LowLevel" varchar(1),                      -- Y: the lowest level, a branch that does business
+    "BrRefCode" varchar(40),
+    "BrLimit" varchar(30),
+    "BrLCy" varchar(10),
+    "BrMICR" varchar(20),
+    "StatutoryId" varchar(40),
+    "BrManager" varchar(100),
+    "Designation" varchar(100),
+    "DtofBegin" varchar(20),
+    "AlterBrId" varchar(40),
+    "GLHeadId" varchar(40),
+    "BusinessDate" varchar(20),
+    "CBSMigDate" varchar(20),
+    "TBAType" varchar(20),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 -- List purposes.
@@ -265,6 +293,178 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BOOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = @p_MnuID AND EXISTS (SELECT 1 FROM "SAM_tBrMst" WHERE "BrId" = @p_BrID) ORDER BY "OprtnId"');
 
 -- == issue 9 ==
+-- Addresses of branches ("BRAN"), customers ("CUS") and other entities, one row an address type,
+-- kept by purpose, key and sub key; the upper-case names are those the screens' address XML uses.
+CREATE TABLE "SAM_tAddDetl" (
+    "PURPOSE" varchar(10) NOT NULL,
+    "ID" varchar(40) NOT NULL,
+    "SUBID" varchar(40) NOT NULL DEFAULT '',
+    "ADDTYPE" varchar(10) NOT NULL DEFAULT '',
+    "ADDR1" varchar(200),
+    "ADDR2" varchar(200),
+    "ADDR3" varchar(200),
+    "CITY" varchar(100),
+    "STATE" varchar(100),
+    "COUNTRY" varchar(100),
+    "PINCODE" varchar(20),
+    "PHONE" varchar(40),
+    "EMAIL" varchar(100),
+    "CRTDBY" varchar(40),
+    "CRTDDT" varchar(40),
+    "LSTMODBY" varchar(40),
+    "LSTMODDT" varchar(40),
+    "LSTAPPRVDBY" varchar(40),
+    "LSTAPPRVDDT" varchar(40),
+    "APPROVE" varchar(1),
+    "REJECT" varchar(1),
+    "SENDTOEDIT" varchar(1),
+    PRIMARY KEY ("PURPOSE", "ID", "SUBID", "ADDTYPE")
+);
+
+-- Branch history: the branch as it was before each approved change.
+CREATE TABLE "SAM_tBrMst_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBrMst"
+);
+
+-- Bank start-up: what the start-up screen keeps of a bank beyond its SAM_tBanksysInit row, with
+-- its first branch and its approval state (a bank without a row here counts as approved).
+CREATE TABLE "SAM_tBanksysInitDetl" (
+    "BnkName" varchar(100) PRIMARY KEY REFERENCES "SAM_tBanksysInit",
+    "BankLogo" varchar(200),
+    "EnableNewAcctId" varchar(1),
+    "AcctBridLength" varchar(5),
+    "AcctPridLength" varchar(5),
+    "AcctSeqidLength" varchar(5),
+    "AcctSeqidGenSP" varchar(100),
+    "IsDDAutoGen" varchar(1),
+    "FirstBrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+-- The bank's start-up record as it was before each approved change.
+CREATE TABLE "SAM_tBanksysInit_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBanksysInit",
+    "BankLogo" varchar(200),
+    "EnableNewAcctId" varchar(1),
+    "AcctBridLength" varchar(5),
+    "AcctPridLength" varchar(5),
+    "AcctSeqidLength" varchar(5),
+    "AcctSeqidGenSP" varchar(100),
+    "IsDDAutoGen" varchar(1),
+    "FirstBrId" varchar(40),
+    "Approve" varchar(1),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+-- User creation: the employee behind each user (the user itself is its SAM_tUsr row).
+CREATE TABLE "SAM_tUsrEmp" (
+    "EmpId" varchar(40) PRIMARY KEY,
+    "UsrID" varchar(40) NOT NULL UNIQUE,
+    "BrId" varchar(40),
+    "EmpLName" varchar(200),
+    "DOB" varchar(20),
+    "DOJ" varchar(20),
+    "Desgn" varchar(100),
+    "Grade" varchar(20),
+    "DefaultRoleId" varchar(40),
+    "Gender" varchar(1),
+    "StatFlg" varchar(10),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N'
+);
+
+-- General codes: a code with its items (the screen's ITEMDET grid rows).
+CREATE TABLE "SAM_tGeneral" (
+    "Code" varchar(40) PRIMARY KEY,
+    "DCode" varchar(200),
+    "BrID" varchar(40),
+    "BRDID" varchar(40),                        -- the code's own number within its branch
+    "IsActive" varchar(1) NOT NULL DEFAULT 'Y', -- N: deleted
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tGeneralDet" (
+    "Code" varchar(40) NOT NULL REFERENCES "SAM_tGeneral",
+    "ItemCode" varchar(40) NOT NULL,
+    "ItemDesc" varchar(200),
+    PRIMARY KEY ("Code", "ItemCode")
+);
+
+-- Instrument look-ups of the general codes screen: the accounts linked to an operation for
+-- instruments, with their customer's name, and the bills receivable entries.
+CREATE TABLE "BRS_tInstrAcctLink" (
+    "BrID" varchar(40) NOT NULL,
+    "OprtnID" varchar(40) NOT NULL,
+    "AcctID" varchar(40) NOT NULL,
+    "CusName" varchar(200),
+    PRIMARY KEY ("BrID", "OprtnID", "AcctID")
+);
+
+CREATE TABLE "BRS_tBillsReceivDet" (
+    "BrID" varchar(40) NOT NULL,
+    "BRSPrdId" varchar(40) NOT NULL,
+    "BRSAcctID" varchar(40) NOT NULL,
+    "DrawnBnk" varchar(40) NOT NULL,
+    "BRSPrdDesc" varchar(200),
+    "BRSAcctName" varchar(200),
+    "BankName" varchar(200),
+    PRIMARY KEY ("BrID", "BRSPrdId", "BRSAcctID", "DrawnBnk")
+);
+
+-- Targets: a branch's target for a purpose over a month of a year (TargetID from sequence
+-- purpose TETargetID), with its history.
+CREATE TABLE "SAM_tTargetEnt" (
+    "TargetID" varchar(40) PRIMARY KEY,
+    "BrID" varchar(40),
+    "Month" varchar(2),
+    "Year" varchar(4),
+    "Purpose" varchar(40),
+    "FreqOption" varchar(10),                   -- the duration the target covers, e.g. M, Q, Y
+    "TargetAmt" varchar(30),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Deleted" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1),
+    "SendToEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "RVersion" varchar(40),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tTargetEnt_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tTargetEnt"
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"'),
+    ('TARGETPURPOSE', 'SELECT "ItemCode", "ItemDesc" FROM "SAM_tGeneralDet" WHERE "Code" = ''TARGETPURPOSE'' ORDER BY "ItemCode"');
 
 -- == issue 10 ==
 
