@@ -13,9 +13,9 @@ Namespace FRW.TTDraft
             Return {"-1", CStr(ds.Tables(0).Rows(0)(0))}
         End Function
 
-        ''' <summary>"-1" and the draft (its first cell the screen XML), or "0" and an empty table.</summary>
+        ''' <summary>"-1" and the draft (its first cell the screen XML, again as XmlStr, the name the screens read), or "0" and an empty table.</summary>
         Public Function FnGetDraft(ByVal StrUnqId As String, ByVal StrPKID As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""ScreenXml"", ""PKID"", ""MnuId"", ""TblVal"", ""BrId"", ""CrtdBy"", ""CrtdDt"" FROM ""SAM_tDraft"" WHERE ""PKID""::text = $1", StrPKID)
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""ScreenXml"", ""PKID"", ""MnuId"", ""TblVal"", ""BrId"", ""CrtdBy"", ""CrtdDt"", ""ScreenXml"" AS ""XmlStr"" FROM ""SAM_tDraft"" WHERE ""PKID""::text = $1", StrPKID)
             Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
         End Function
 

@@ -2,13 +2,14 @@ Namespace FRW.TTUnAuthorized
     ''' <summary>
     ''' The unauthorised store (table SAM_tUnAuth): a record's pending screen XML, kept by menu and
     ''' record key until a second user approves or rejects it. A menu needs approval when its
-    ''' SAM_tMenu row has ApprvLvls above 0, and is approved after that many users.
+    ''' SAM_tMenu row has ApprvLvls above 0, and is approved after that many users. A pending record's
+    ''' screen XML comes as its first cell and again as XmlStr, the name the screens read.
     ''' Every call runs on the connection and transaction of the key given.
     ''' </summary>
     Public Class TTUnAuthorized
         Private objtxn As New DAComCon
         Private objTDll As New TTDeveloper.StrManip
-        Private Const StrSelect As String = "SELECT ""ScreenXml"", ""PKID"", ""MnuId"", ""TblVal"", ""BrId"", ""CrtdBy"", ""CrtdDt"", ""ApprvCnt"", ""ApprvdBy"" FROM ""SAM_tUnAuth"" "
+        Private Const StrSelect As String = "SELECT ""ScreenXml"", ""PKID"", ""MnuId"", ""TblVal"", ""BrId"", ""CrtdBy"", ""CrtdDt"", ""ApprvCnt"", ""ApprvdBy"", ""ScreenXml"" AS ""XmlStr"" FROM ""SAM_tUnAuth"" "
 
         ''' <summary>Nothing to set up: each call takes its connection from DAComCon by key.</summary>
         Public Sub FuncInitComp()

@@ -18,6 +18,10 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 9 ==
 
 -- == issue 10 ==
+-- Payout types (M_PAYOUT needs one approval): two deposit products and the business operations above.
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_PAYOUT', 'Payout types', 1, 'Y');
+INSERT INTO "DEP_tPrdMst" VALUES ('FD01', 'Fixed deposit'), ('SB01', 'Savings');
+INSERT INTO "DEP_tAcctMst" VALUES ('BR01', 'FD01', 'A1001', 'Asha Rao', 'A'), ('BR01', 'FD01', 'A1002', 'Ravi Iyer', 'A'), ('BR01', 'FD01', 'A1003', 'Closed one', 'C');
 
 -- == issue 11 ==
 

@@ -143,6 +143,48 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 9 ==
 
 -- == issue 10 ==
+-- Deposit products and accounts, which the payout type, marking and receipt-number screens check.
+CREATE TABLE "DEP_tPrdMst" (
+    "PrdID" varchar(40) PRIMARY KEY,
+    "PrdName" varchar(200)
+);
+
+CREATE TABLE "DEP_tAcctMst" (
+    "BrID" varchar(40) NOT NULL,
+    "PrdID" varchar(40) NOT NULL REFERENCES "DEP_tPrdMst",
+    "AcctID" varchar(40) NOT NULL,
+    "AcctName" varchar(200),
+    "Status" varchar(1) NOT NULL DEFAULT 'A',  -- A: active, C: closed
+    PRIMARY KEY ("BrID", "PrdID", "AcctID")
+);
+
+-- Payout types: the debit and credit product and business operation of each.
+CREATE TABLE "SAM_tAcctPayOutTypeEnt" (
+    "PayOutTypeID" varchar(40) PRIMARY KEY,
+    "PayOutTypeName" varchar(200),
+    "DrPrdID" varchar(40),
+    "DrBOId" varchar(40),
+    "CrPrdID" varchar(40),
+    "CrBOId" varchar(40),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tAcctPayOutTypeEnt_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tAcctPayOutTypeEnt"
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('PAYOUTPRD', 'SELECT "PrdID", "PrdName" FROM "DEP_tPrdMst" ORDER BY "PrdID"'),
+    ('PAYOUTBO', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"');
 
 -- == issue 11 ==
 
