@@ -2,38 +2,53 @@ Imports TTDataAccess.FRW.TTDataAccess
 ''' <summary>
 ''' Data access of the payout type screen: table SAM_tAcctPayOutTypeEnt, keyed by PayOutTypeID,
 ''' with its history SAM_tAcctPayOutTypeEnt_H. A new or changed payout type waits in the
-''' unauthorised store under its ID until a second user approves or rejects it.
+''' unauthorised store under its ID until a second user approves or rejects it. The automatic
+''' posting set-ups keep their records the same way and take these members with their own table.
 ''' </summary>
 Public Class clsDAL_PayoutTypeEnt
-    Private objtxn As New DAComCon
-    Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-    Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
-    Private objdraft As New WELNONOFRW.FRW.TTDraft.DAL_Draft
-    Private Const StrTbl As String = "SAM_tAcctPayOutTypeEnt"
-    Private Const StrKey As String = " WHERE ""PayOutTypeID"" = $1"
-    ''' <summary>The screen's columns, which the approved copy brings to the stored record.</summary>
-    Private Shared ReadOnly StrCols() As String = {"PayOutTypeID", "PayOutTypeName", "DrPrdID", "DrBOId", "CrPrdID", "CrBOId"}
+    Protected objtxn As New DAComCon
+    Protected objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Protected objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+    Protected objdraft As New WELNONOFRW.FRW.TTDraft.DAL_Draft
+
+    ''' <summary>The record's table; its history is the table of the same name ending in _H.</summary>
+    Protected Overridable ReadOnly Property StrTbl As String = "SAM_tAcctPayOutTypeEnt"
+    ''' <summary>The screen's columns, the key first, which the approved copy brings to the stored record.</summary>
+    Protected Overridable ReadOnly Property StrCols As String() = {"PayOutTypeID", "PayOutTypeName", "DrPrdID", "DrBOId", "CrPrdID", "CrBOId"}
+
+    Private ReadOnly Property StrKey As String
+        Get
+            Return " WHERE """ & StrCols(0) & """ = $1"
+        End Get
+    End Property
 
     ''' <summary>
-    ''' Stores a new payout type, unapproved and awaiting approval, and its screen XML in the
-    ''' unauthorised store: "-1", or "0" when the ID is taken.
+    ''' Stores a new record, unapproved and awaiting approval, and its screen XML in the
+    ''' unauthorised store: "-1", or "0" when the key is taken.
     ''' </summary>
     Public Function FnInserRec(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrMainVal As String, ByVal StrBrId As String, ByVal StrCrtdBy As String, ByVal StrCrtdDt As String, ByVal StrScreenXml As String, ByVal StrScrId As String) As String()
-        Dim dr As DataRow = objTDll.FnXMLToDS(StrScreenXml).Tables(StrTbl).Rows(0)
-        Dim ObjValues As New List(Of Object)(StrCols.Select(Function(StrCol) If(dr.Table.Columns.Contains(StrCol), dr(StrCol), Nothing)))
+        If FnInsertMain(StrUnqId, StrScreenXml, StrCrtdBy, StrCrtdDt)(0) <> "-1" Then Return {"0", ""}
+        Return objuna.FnInsertUnAuth(StrUnqId, StrMnuId, StrMainVal, StrBrId, "", StrCrtdBy, StrCrtdDt, StrScreenXml)
+    End Function
+
+    ''' <summary>Inserts the record of the screen XML, unapproved and awaiting approval: "-1", or "0" when the key is taken.</summary>
+    Protected Function FnInsertMain(ByVal StrUnqId As String, ByVal StrScreenXml As String, ByVal StrCrtdBy As String, ByVal StrCrtdDt As String) As String()
+        Dim ObjValues As New List(Of Object)(FnColValues(StrScreenXml))
         ObjValues.AddRange({StrCrtdBy, StrCrtdDt})
+        Dim StrBy As String = "$" & (StrCols.Length + 1)
+        Dim StrDt As String = "$" & (StrCols.Length + 2)
         Try
             objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & """ (""" & String.Join(""", """, StrCols) & """, ""Approve"", ""Reject"", ""SendtoEdit"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"") VALUES (" &
-                                   String.Join(", ", StrCols.Select(Function(StrCol, IntI) "$" & (IntI + 1))) & ", 'N', 'N', 'Y', $7, $8, $7, $8)", ObjValues.ToArray)
+                                   String.Join(", ", StrCols.Select(Function(StrCol, IntI) "$" & (IntI + 1))) & ", 'N', 'N', 'Y', " & StrBy & ", " & StrDt & ", " & StrBy & ", " & StrDt & ")", ObjValues.ToArray)
         Catch ex As Npgsql.PostgresException When ex.SqlState = Npgsql.PostgresErrorCodes.UniqueViolation
             Return {"0", ""}
         End Try
-        Return objuna.FnInsertUnAuth(StrUnqId, StrMnuId, StrMainVal, StrBrId, "", StrCrtdBy, StrCrtdDt, StrScreenXml)
+        Return {"-1", ""}
     End Function
 
     ''' <summary>
     ''' Puts the changed screen XML in the unauthorised store (replacing a change already pending)
-    ''' and marks the stored record as changed: "-1", or "0" when there is no such payout type.
+    ''' and marks the stored record as changed: "-1", or "0" when there is no such record.
     ''' </summary>
     Public Function FnUpdateRec(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrMainVal As String, ByVal StrBrId As String, ByVal StrCrtdBy As String, ByVal StrCrtdDt As String, ByVal StrScreenXml As String, ByVal StrOprBrId As String, ByVal StrMode As String, ByVal StrScrId As String) As String()
         Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, StrMainVal, StrCrtdBy, StrCrtdDt)
@@ -53,11 +68,11 @@ Public Class clsDAL_PayoutTypeEnt
         Dim StrRet() As String = objuna.FnApprove(StrUnqId, StrMnuId, StrMainVal, StrBrId, StrApprvBy, StrApprvDt)
         Select Case StrRet(0)
             Case "1"
-                Dim ds As DataSet = objTDll.FnXMLToDS(StrRet(1))
-                Dim dr As DataRow = objTDll.FnXMLToDS(ds.Tables(0).Rows(0)(0)).Tables(StrTbl).Rows(0)
+                Dim ObjValues As New List(Of Object)(FnColValues(objTDll.FnXMLToDS(StrRet(1)).Tables(0).Rows(0)(0)))
+                ObjValues.AddRange({StrApprvBy, StrApprvDt})
                 objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & "_H"" SELECT nextval(pg_get_serial_sequence('""" & StrTbl & "_H""', 'HistPKID')), * FROM """ & StrTbl & """" & StrKey, StrMainVal)
-                objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""PayOutTypeName"" = $2, ""DrPrdID"" = $3, ""DrBOId"" = $4, ""CrPrdID"" = $5, ""CrBOId"" = $6, ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', ""LstApprvdBy"" = $7, ""LstApprvdDt"" = $8" & StrKey,
-                                           StrMainVal, dr("PayOutTypeName"), dr("DrPrdID"), dr("DrBOId"), dr("CrPrdID"), dr("CrBOId"), StrApprvBy, StrApprvDt)
+                objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET " & String.Join(", ", StrCols.Select(Function(StrCol, IntI) """" & StrCol & """ = $" & (IntI + 1))) &
+                                           ", ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', ""LstApprvdBy"" = $" & (StrCols.Length + 1) & ", ""LstApprvdDt"" = $" & (StrCols.Length + 2) & StrKey, ObjValues.ToArray)
                 objuna.FnDeleteUnAuth(StrUnqId, StrMnuId, StrMainVal, StrBrId)
                 Return {"-1", "P003"}
             Case "2"
@@ -70,8 +85,8 @@ Public Class clsDAL_PayoutTypeEnt
     End Function
 
     ''' <summary>
-    ''' Drops the pending change; a payout type never approved is marked rejected. "-1" and P004,
-    ''' or "0" and P007 when nothing is pending.
+    ''' Drops the pending change; a record never approved is marked rejected. "-1" and P004, or "0"
+    ''' and P007 when nothing is pending.
     ''' </summary>
     Public Function FnReject(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrMainVal As String, ByVal StrBrId As String, ByVal StrMode As String, ByVal StrScreenXml As String, ByVal StrRejBy As String, ByVal StrRejDt As String) As String()
         If objuna.FnReject(StrUnqId, StrMnuId, StrMainVal, StrBrId)(0) <> "-1" Then Return {"0", "P007"}
@@ -92,23 +107,22 @@ Public Class clsDAL_PayoutTypeEnt
         Return {"1", objTDll.FnDSToXML(ds)}
     End Function
 
-    ''' <summary>Puts the stored record's values in the screen's row: "-1", or "0" when there is none.</summary>
+    ''' <summary>Puts the stored record's values in the screen's row: "-1", or "0" and V017 when there is none.</summary>
     Public Function FnSelect(ByVal StrUnqId As String, ByVal StrMainVal As String, ByVal ds As DataSet) As String()
         Return FnFillRow(objtxn.FuncExecuteDS(StrUnqId, "SELECT * FROM """ & StrTbl & """" & StrKey, StrMainVal), ds)
     End Function
 
     ''' <summary>
-    ''' As FnSelect with the approval columns, for an approved record only: "0" and P019 when the
-    ''' record is not approved, or V017 when there is none.
+    ''' As FnSelect, for an approved record only: "0" and P019 when the record is not approved, or
+    ''' V017 when there is none.
     ''' </summary>
     Public Function FnGetView(ByVal StrUnqId As String, ByVal StrMainVal As String, ByVal ds As DataSet) As String()
         Dim dsRec As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT * FROM """ & StrTbl & """" & StrKey, StrMainVal)
-        If dsRec.Tables(0).Rows.Count = 0 Then Return {"0", "V017"}
-        If dsRec.Tables(0).Rows(0)("Approve") & "" <> "Y" Then Return {"0", "P019"}
+        If dsRec.Tables(0).Rows.Count > 0 AndAlso dsRec.Tables(0).Rows(0)("Approve") & "" <> "Y" Then Return {"0", "P019"}
         Return FnFillRow(dsRec, ds)
     End Function
 
-    ''' <summary>The history entry of the PKID given, as table SAM_tAcctPayOutTypeEnt.</summary>
+    ''' <summary>The history entry of the PKID given, as the record's table.</summary>
     Public Function FnSelectHistory(ByVal StrUnqId As String, ByVal StrPKID As String) As DataSet
         Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT * FROM """ & StrTbl & "_H"" WHERE ""HistPKID""::text = $1", StrPKID)
         ds.Tables(0).TableName = StrTbl
@@ -120,8 +134,14 @@ Public Class clsDAL_PayoutTypeEnt
         Return {If(IntRows > 0, "-1", "0"), ""}
     End Function
 
-    ''' <summary>Copies every column of the record found into the screen's row, adding the columns it lacks.</summary>
-    Private Function FnFillRow(ByVal dsRec As DataSet, ByVal ds As DataSet) As String()
+    ''' <summary>The values of the screen's columns in the record's row of the screen XML; Nothing for a column it lacks.</summary>
+    Private Function FnColValues(ByVal StrScreenXml As String) As Object()
+        Dim dr As DataRow = objTDll.FnXMLToDS(StrScreenXml).Tables(StrTbl).Rows(0)
+        Return StrCols.Select(Function(StrCol) If(dr.Table.Columns.Contains(StrCol), dr(StrCol), Nothing)).ToArray
+    End Function
+
+    ''' <summary>Copies every column of the record found into the screen's row, adding the columns it lacks: "-1", or "0" and V017 when none was found.</summary>
+    Protected Function FnFillRow(ByVal dsRec As DataSet, ByVal ds As DataSet) As String()
         If dsRec.Tables(0).Rows.Count = 0 Then Return {"0", "V017"}
         Dim dt As DataTable = ds.Tables(StrTbl)
         For Each dc As DataColumn In dsRec.Tables(0).Columns

@@ -23,6 +23,11 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('
 INSERT INTO "DEP_tPrdMst" VALUES ('FD01', 'Fixed deposit'), ('SB01', 'Savings');
 INSERT INTO "DEP_tAcctMst" VALUES ('BR01', 'FD01', 'A1001', 'Asha Rao', 'A'), ('BR01', 'FD01', 'A1002', 'Ravi Iyer', 'A'), ('BR01', 'FD01', 'A1003', 'Closed one', 'C');
 
+-- Automatic posting set-ups (one approval each), the clearing grids and the GL posting rule.
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_AUTOPOST', 'Automatic posting purposes', 1, 'Y'), ('M_GLAUTOPOST', 'GL automatic posting', 1, 'Y');
+INSERT INTO "SAM_tGLAutoPostPrps" VALUES ('GeneralClearing', 'Outward', 1, 'Dr', 'OWCLG', 'GL2001', 'Outward clearing'), ('GeneralClearing', 'Outward', 2, 'Cr', 'OWRTN', 'GL2002', 'Outward return'),
+    ('GeneralClearing', 'Inward', 1, 'Cr', 'IWCLG', 'GL2101', 'Inward clearing');
+INSERT INTO "SAM_tBusnsRuleChk" VALUES ('M_GLAUTOPOST', 1, 'SAM_tGLAutoPostDetls', 'GLHeadId', '<>', '', 'V013', 'N');
 -- == issue 11 ==
 
 -- == issue 12 ==

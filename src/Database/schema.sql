@@ -186,6 +186,81 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('PAYOUTPRD', 'SELECT "PrdID", "PrdName" FROM "DEP_tPrdMst" ORDER BY "PrdID"'),
     ('PAYOUTBO', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"');
 
+-- Automatic posting purposes, and the GL automatic posting of each clearing option (Outward,
+-- Inward) with the default grid of its posting purposes by task.
+CREATE TABLE "SAM_tAutoPostDetls" (
+    "Purpose" varchar(40) PRIMARY KEY,
+    "PurposeDescr" varchar(200),
+    "GLHeadId" varchar(40),
+    "Narration" varchar(200),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tAutoPostDetls_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tAutoPostDetls"
+);
+
+CREATE TABLE "SAM_tGLAutoPostDetls" (
+    "Option" varchar(20) PRIMARY KEY,
+    "Task" varchar(40),
+    "GLHeadId" varchar(40),
+    "Details" varchar(200),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tGLAutoPostDetls_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tGLAutoPostDetls"
+);
+
+CREATE TABLE "SAM_tGLAutoPostPrps" (
+    "Task" varchar(40) NOT NULL,
+    "Option" varchar(20) NOT NULL,
+    "Rownum" integer NOT NULL,
+    "Type" varchar(10),                        -- Dr or Cr
+    "Purpose" varchar(40),
+    "GLHeadId" varchar(40),
+    "Details" varchar(200),
+    PRIMARY KEY ("Task", "Option", "Rownum")
+);
+
+-- Business rules that ClsBRValidation checks on a menu's screen XML: the value of TblName/ColName
+-- compared with RuleVal by Oprtr (=, <>, >, <, >=, <=); a failed rule gives its message.
+CREATE TABLE "SAM_tBusnsRuleChk" (
+    "MnuId" varchar(40) NOT NULL,
+    "RuleId" integer NOT NULL,
+    "TblName" varchar(100) NOT NULL,
+    "ColName" varchar(100) NOT NULL,
+    "Oprtr" varchar(2) NOT NULL,
+    "RuleVal" varchar(200) NOT NULL DEFAULT '',
+    "MsgCode" varchar(20) NOT NULL,
+    "Overridable" varchar(1) NOT NULL DEFAULT 'N', -- Y: the screen may override a failure
+    PRIMARY KEY ("MnuId", "RuleId")
+);
+
+-- The GL automatic posting screen's lists: business operations, and the clearing options by task.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
+    ('CY', 'SELECT DISTINCT "Option", "Task" FROM "SAM_tGLAutoPostPrps" ORDER BY "Option", "Task"')
+    ON CONFLICT ("Purpose") DO NOTHING;
+
 -- == issue 11 ==
 
 -- == issue 12 ==
