@@ -28,6 +28,12 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('
 INSERT INTO "SAM_tGLAutoPostPrps" VALUES ('GeneralClearing', 'Outward', 1, 'Dr', 'OWCLG', 'GL2001', 'Outward clearing'), ('GeneralClearing', 'Outward', 2, 'Cr', 'OWRTN', 'GL2002', 'Outward return'),
     ('GeneralClearing', 'Inward', 1, 'Cr', 'IWCLG', 'GL2101', 'Inward clearing');
 INSERT INTO "SAM_tBusnsRuleChk" VALUES ('M_GLAUTOPOST', 1, 'SAM_tGLAutoPostDetls', 'GLHeadId', '<>', '', 'V013', 'N');
+-- NACH reversal: a branch, claims on two accounts and the business rule on the claim criteria.
+INSERT INTO "SAM_tBrMst" ("BrId", "BrName") VALUES ('BR01', 'Main branch') ON CONFLICT DO NOTHING;
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_NACHREV', 'NACH reversal', 0, 'N');
+INSERT INTO "NACH_tClaim" ("BrID", "PrdID", "AcctID", "TxnType", "ClaimDt", "Amt") VALUES ('BR01', 'FD01', 'A1001', 'DR', '2026-12-01', 1500), ('BR01', 'FD01', 'A1001', 'DR', '2026-12-05', 1500),
+    ('BR01', 'FD01', 'A1002', 'DR', '2026-12-03', 800), ('BR01', 'FD01', 'A1002', 'CR', '2026-12-04', 250);
+INSERT INTO "SAM_tBusnsRuleChk" VALUES ('M_NACHREV', 1, 'SAM_tClaim', 'TotNoPrint', '>', '0', 'V082', 'N');
 -- == issue 11 ==
 
 -- == issue 12 ==

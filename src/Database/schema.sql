@@ -261,6 +261,24 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('CY', 'SELECT DISTINCT "Option", "Task" FROM "SAM_tGLAutoPostPrps" ORDER BY "Option", "Task"')
     ON CONFLICT ("Purpose") DO NOTHING;
 
+-- NACH claims presented on accounts and their reversal (Status P presented, R reversed).
+CREATE TABLE "NACH_tClaim" (
+    "ClaimID" serial PRIMARY KEY,
+    "BrID" varchar(40) NOT NULL,
+    "PrdID" varchar(40) NOT NULL,
+    "AcctID" varchar(40) NOT NULL,
+    "TxnType" varchar(10) NOT NULL,
+    "ClaimDt" date NOT NULL,
+    "Amt" numeric(18, 2) NOT NULL,
+    "Status" varchar(1) NOT NULL DEFAULT 'P',
+    "RevBy" varchar(40),
+    "RevDt" varchar(40),
+    "RevRsn" varchar(200)
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('NACHTXNTYPE', 'SELECT DISTINCT "TxnType" FROM "NACH_tClaim" ORDER BY "TxnType"');
+
 -- == issue 11 ==
 
 -- == issue 12 ==
