@@ -117,7 +117,7 @@ Partial Public Class OM_FMarking
 
             Select Case strOPRTN
                 Case "M"    'MODIFY 
-                    StrArrRetData = objDAL.FnGetARCAmt(strUnqID, P_BrID, P_PrdID, P_AcctID, P_CertType)
+                    StrArrRetData = objDAL.FnGetARCAmt(UniqueId, P_BrID, P_PrdID, P_AcctID, P_CertType)
                     If StrArrRetData(0) = "-1" Then
                         Dim DSARCTBL As DataSet = objthedll.FnXMLToDS(StrArrRetData(1))
                         ds.Tables("DEP_tDupCertDetl").Rows(0)("BrID") = DSARCTBL.Tables(0).Rows(0)("BrID")
@@ -339,7 +339,7 @@ Partial Public Class OM_FMarking
             End If
             strUnqFlg = P_BrID & "|" & P_PrdID & "|" & P_AcctID
 
-            objDbCon.FuncCreateConnection(UniqueId, ConStr)
+            objDbCon.FuncCreateConnection(UniqueId, objBConfg.GetCnStr)
             objDbCon.FuncBeginTransaction(UniqueId)
 
             objDAL.ScrXmlSchema = ScrXmlSchema
@@ -745,7 +745,7 @@ Partial Public Class OM_FMarking
             If StrArrEtry(0) = "0" Then
                 ErrorFlag = 1
             Else
-                objAuth.FnInsertUnAuth(UniqueId, StrScrId, StrUnqFlg, StrBrId, "", StrCtdBy, StrCtdDt, StrArrCtrlXml)
+                objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId, "", StrCtdBy, StrCtdDt, StrArrCtrlXml)
                 If Not _ParentMnuId = "" Then
                     StrArrAutUnAuth = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId)
                     If StrArrAutUnAuth(0) = "0" Then

@@ -485,9 +485,9 @@ Public Class OM_PayoutTypeEnt
 
             ObjWELNONO.FuncInitComp()
 
-            ' strUniqId is not assigned in this method; it holds whatever an earlier call on this
-            ' instance left in it.
-            objtxn.FuncCreateConnection(strUniqId, objBbkConfig.GetCnStr)
+            ' strUniqId and strconn are not assigned in this method; they hold whatever an earlier
+            ' call on this instance left in them.
+            objtxn.FuncCreateConnection(strUniqId, strconn)
             dsSearchData = ObjWELNONO.FnRtnListItem(strUniqId, strPurpose, Nothing, Nothing)
             Return objTDll.FnDSToXML(dsSearchData)
 

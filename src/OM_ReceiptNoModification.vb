@@ -159,7 +159,7 @@ Partial Public Class OM_ReceiptNoModification
             Select Case strOPRTN
                 Case "M"
                     'Added for Fetching ARC Amount 09-Jun-2011()
-                    RetStr3 = objDAL.FnGetARCAmt(strUnqID, BrdID, PrdID, AcctID)
+                    RetStr3 = objDAL.FnGetARCAmt(struniid2, BrdID, PrdID, AcctID)
 
                     ' If the lookup does not return "-1", control leaves the Select and the
                     ' request is echoed through StrRet. StrRet(0) is not set in this method, so it
@@ -398,7 +398,7 @@ Partial Public Class OM_ReceiptNoModification
             abrdprdacct(0) = BrdID : abrdprdacct(1) = "|" : abrdprdacct(2) = PrdID : abrdprdacct(3) = "|" : abrdprdacct(4) = AcctID
             strBrdPrdAcct = String.Concat(abrdprdacct)
 
-            objDATxn.FuncCreateConnection(strUniqueId, strConn)
+            objDATxn.FuncCreateConnection(strUniqueId, objBConfg.GetCnStr)
             objDATxn.FuncBeginTransaction(strUniqueId, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)
 
             objDAL.ScrXmlSchema = ScrXmlSchema
@@ -846,9 +846,7 @@ Partial Public Class OM_ReceiptNoModification
                 Exit Function
             End If
 
-            ' This unauthorized entry is filed under StrScrId. The lookups in FnFetchFrmDB,
-            ' FnUpdate, FnReject and FnApprove all pass StrMnuId.
-            objAuth.FnInsertUnAuth(UniqueId, StrScrId, strKey, StrBrId, "", StrCtdBy, StrCtdDt, StrXMl)
+            objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strKey, StrBrId, "", StrCtdBy, StrCtdDt, StrXMl)
 
             If _ParentMnuId <> "" Then
                 StrValRet1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, strKey, StrBrId)

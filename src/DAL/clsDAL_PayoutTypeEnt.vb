@@ -91,7 +91,6 @@ Public Class clsDAL_PayoutTypeEnt
     Public Function FnReject(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrMainVal As String, ByVal StrBrId As String, ByVal StrMode As String, ByVal StrScreenXml As String, ByVal StrRejBy As String, ByVal StrRejDt As String) As String()
         If objuna.FnReject(StrUnqId, StrMnuId, StrMainVal, StrBrId)(0) <> "-1" Then Return {"0", "P007"}
         objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, StrMainVal, StrRejBy, StrRejDt)
-        objuna.FnDeleteUnAuth(StrUnqId, StrMnuId, StrMainVal, StrBrId)
         Return {"-1", "P004"}
     End Function
 

@@ -34,6 +34,9 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('
 INSERT INTO "NACH_tClaim" ("BrID", "PrdID", "AcctID", "TxnType", "ClaimDt", "Amt") VALUES ('BR01', 'FD01', 'A1001', 'DR', '2026-12-01', 1500), ('BR01', 'FD01', 'A1001', 'DR', '2026-12-05', 1500),
     ('BR01', 'FD01', 'A1002', 'DR', '2026-12-03', 800), ('BR01', 'FD01', 'A1002', 'CR', '2026-12-04', 250);
 INSERT INTO "SAM_tBusnsRuleChk" VALUES ('M_NACHREV', 1, 'SAM_tClaim', 'TotNoPrint', '>', '0', 'V082', 'N');
+-- Marking and receipt numbers (one approval each, with history) and GL heads.
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_FMARK', 'Marking', 1, 'Y'), ('M_RCPTMOD', 'Receipt number modification', 1, 'Y');
+INSERT INTO "GL_tGLHeadMst" VALUES ('GL2001', 'Clearing adjustment'), ('GL3001', 'Interest payable');
 -- == issue 11 ==
 
 -- == issue 12 ==

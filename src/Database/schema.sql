@@ -279,6 +279,67 @@ CREATE TABLE "NACH_tClaim" (
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('NACHTXNTYPE', 'SELECT DISTINCT "TxnType" FROM "NACH_tClaim" ORDER BY "TxnType"');
 
+-- The certificate details of a deposit account: its marking (lien, auto-renewal, tax slabs, payee
+-- bank) from the marking screen, and its receipt number and old bank fields from the
+-- receipt-number screen; and the GL heads those screens look up.
+CREATE TABLE "DEP_tDupCertDetl" (
+    "CustID" varchar(200),
+    "BrID" varchar(40) NOT NULL,
+    "BrName" varchar(200),
+    "PrdID" varchar(40) NOT NULL,
+    "PrdName" varchar(200),
+    "AcctID" varchar(40) NOT NULL,
+    "CertType" varchar(200),
+    "SubmissionDate" varchar(200),
+    "EndDate" varchar(200),
+    "CBOAutoMaturity" varchar(200),
+    "Autoreneval" varchar(200),
+    "Renevaltype" varchar(200),
+    "leanmarking" varchar(200),
+    "leanmarktype" varchar(200),
+    "CBOCertType" varchar(200),
+    "CBOTaxReason" varchar(200),
+    "SLAB1AMTFRM" varchar(200),
+    "SLAB1AMTTO" varchar(200),
+    "SLAB2AMTFRM" varchar(200),
+    "SLAB2AMTTO" varchar(200),
+    "SLAB1PERCENT" varchar(200),
+    "SLAB2PERCENT" varchar(200),
+    "TXTPAYTO" varchar(200),
+    "TXTIFSC" varchar(200),
+    "RcptNo" varchar(200),
+    "CertIssDt" varchar(200),
+    "TXTold_micrno" varchar(200),
+    "TXTOLD_IFICCODE" varchar(200),
+    "TXTOLD_BANKNAME" varchar(200),
+    "TXTOLD_IFSCACCTID" varchar(200),
+    "TXTOLD_BRNAME" varchar(200),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(200),
+    "CrtdDt" varchar(200),
+    "LstModBy" varchar(200),
+    "LstModDt" varchar(200),
+    "LstApprvdBy" varchar(200),
+    "LstApprvdDt" varchar(200),
+    PRIMARY KEY ("BrID", "PrdID", "AcctID")
+);
+
+CREATE TABLE "DEP_tDupCertDetl_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "DEP_tDupCertDetl"
+);
+
+CREATE TABLE "GL_tGLHeadMst" (
+    "GLHeadId" varchar(40) PRIMARY KEY,
+    "GLHeadName" varchar(200)
+);
+
+-- The active accounts of the user's branch (@p_BrID), for the marking and receipt-number screens.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('MARKACCT', 'SELECT "PrdID", "AcctID", "AcctName" FROM "DEP_tAcctMst" WHERE "BrID" = @p_BrID AND "Status" = ''A'' ORDER BY "PrdID", "AcctID"');
+
 -- == issue 11 ==
 
 -- == issue 12 ==
