@@ -467,6 +467,202 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('TARGETPURPOSE', 'SELECT "ItemCode", "ItemDesc" FROM "SAM_tGeneralDet" WHERE "Code" = ''TARGETPURPOSE'' ORDER BY "ItemCode"');
 
 -- == issue 10 ==
+-- Deposit products and accounts, which the payout type, marking and receipt-number screens check.
+CREATE TABLE "DEP_tPrdMst" (
+    "PrdID" varchar(40) PRIMARY KEY,
+    "PrdName" varchar(200)
+);
+
+CREATE TABLE "DEP_tAcctMst" (
+    "BrID" varchar(40) NOT NULL,
+    "PrdID" varchar(40) NOT NULL REFERENCES "DEP_tPrdMst",
+    "AcctID" varchar(40) NOT NULL,
+    "AcctName" varchar(200),
+    "Status" varchar(1) NOT NULL DEFAULT 'A',  -- A: active, C: closed
+    PRIMARY KEY ("BrID", "PrdID", "AcctID")
+);
+
+-- Payout types: the debit and credit product and business operation of each.
+CREATE TABLE "SAM_tAcctPayOutTypeEnt" (
+    "PayOutTypeID" varchar(40) PRIMARY KEY,
+    "PayOutTypeName" varchar(200),
+    "DrPrdID" varchar(40),
+    "DrBOId" varchar(40),
+    "CrPrdID" varchar(40),
+    "CrBOId" varchar(40),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tAcctPayOutTypeEnt_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tAcctPayOutTypeEnt"
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('PAYOUTPRD', 'SELECT "PrdID", "PrdName" FROM "DEP_tPrdMst" ORDER BY "PrdID"'),
+    ('PAYOUTBO', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"');
+
+-- Automatic posting purposes, and the GL automatic posting of each clearing option (Outward,
+-- Inward) with the default grid of its posting purposes by task.
+CREATE TABLE "SAM_tAutoPostDetls" (
+    "Purpose" varchar(40) PRIMARY KEY,
+    "PurposeDescr" varchar(200),
+    "GLHeadId" varchar(40),
+    "Narration" varchar(200),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tAutoPostDetls_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tAutoPostDetls"
+);
+
+CREATE TABLE "SAM_tGLAutoPostDetls" (
+    "Option" varchar(20) PRIMARY KEY,
+    "Task" varchar(40),
+    "GLHeadId" varchar(40),
+    "Details" varchar(200),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tGLAutoPostDetls_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tGLAutoPostDetls"
+);
+
+CREATE TABLE "SAM_tGLAutoPostPrps" (
+    "Task" varchar(40) NOT NULL,
+    "Option" varchar(20) NOT NULL,
+    "Rownum" integer NOT NULL,
+    "Type" varchar(10),                        -- Dr or Cr
+    "Purpose" varchar(40),
+    "GLHeadId" varchar(40),
+    "Details" varchar(200),
+    PRIMARY KEY ("Task", "Option", "Rownum")
+);
+
+-- Business rules that ClsBRValidation checks on a menu's screen XML: the value of TblName/ColName
+-- compared with RuleVal by Oprtr (=, <>, >, <, >=, <=); a failed rule gives its message.
+CREATE TABLE "SAM_tBusnsRuleChk" (
+    "MnuId" varchar(40) NOT NULL,
+    "RuleId" integer NOT NULL,
+    "TblName" varchar(100) NOT NULL,
+    "ColName" varchar(100) NOT NULL,
+    "Oprtr" varchar(2) NOT NULL,
+    "RuleVal" varchar(200) NOT NULL DEFAULT '',
+    "MsgCode" varchar(20) NOT NULL,
+    "Overridable" varchar(1) NOT NULL DEFAULT 'N', -- Y: the screen may override a failure
+    PRIMARY KEY ("MnuId", "RuleId")
+);
+
+-- The GL automatic posting screen's lists: business operations, and the clearing options by task.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
+    ('CY', 'SELECT DISTINCT "Option", "Task" FROM "SAM_tGLAutoPostPrps" ORDER BY "Option", "Task"')
+    ON CONFLICT ("Purpose") DO NOTHING;
+
+-- NACH claims presented on accounts and their reversal (Status P presented, R reversed).
+CREATE TABLE "NACH_tClaim" (
+    "ClaimID" serial PRIMARY KEY,
+    "BrID" varchar(40) NOT NULL,
+    "PrdID" varchar(40) NOT NULL,
+    "AcctID" varchar(40) NOT NULL,
+    "TxnType" varchar(10) NOT NULL,
+    "ClaimDt" date NOT NULL,
+    "Amt" numeric(18, 2) NOT NULL,
+    "Status" varchar(1) NOT NULL DEFAULT 'P',
+    "RevBy" varchar(40),
+    "RevDt" varchar(40),
+    "RevRsn" varchar(200)
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('NACHTXNTYPE', 'SELECT DISTINCT "TxnType" FROM "NACH_tClaim" ORDER BY "TxnType"');
+
+-- The certificate details of a deposit account: its marking (lien, auto-renewal, tax slabs, payee
+-- bank) from the marking screen, and its receipt number and old bank fields from the
+-- receipt-number screen; and the GL heads those screens look up.
+CREATE TABLE "DEP_tDupCertDetl" (
+    "CustID" varchar(200),
+    "BrID" varchar(40) NOT NULL,
+    "BrName" varchar(200),
+    "PrdID" varchar(40) NOT NULL,
+    "PrdName" varchar(200),
+    "AcctID" varchar(40) NOT NULL,
+    "CertType" varchar(200),
+    "SubmissionDate" varchar(200),
+    "EndDate" varchar(200),
+    "CBOAutoMaturity" varchar(200),
+    "Autoreneval" varchar(200),
+    "Renevaltype" varchar(200),
+    "leanmarking" varchar(200),
+    "leanmarktype" varchar(200),
+    "CBOCertType" varchar(200),
+    "CBOTaxReason" varchar(200),
+    "SLAB1AMTFRM" varchar(200),
+    "SLAB1AMTTO" varchar(200),
+    "SLAB2AMTFRM" varchar(200),
+    "SLAB2AMTTO" varchar(200),
+    "SLAB1PERCENT" varchar(200),
+    "SLAB2PERCENT" varchar(200),
+    "TXTPAYTO" varchar(200),
+    "TXTIFSC" varchar(200),
+    "RcptNo" varchar(200),
+    "CertIssDt" varchar(200),
+    "TXTold_micrno" varchar(200),
+    "TXTOLD_IFICCODE" varchar(200),
+    "TXTOLD_BANKNAME" varchar(200),
+    "TXTOLD_IFSCACCTID" varchar(200),
+    "TXTOLD_BRNAME" varchar(200),
+    "Approve" varchar(1),
+    "Reject" varchar(1),
+    "SendtoEdit" varchar(1),
+    "CrtdBy" varchar(200),
+    "CrtdDt" varchar(200),
+    "LstModBy" varchar(200),
+    "LstModDt" varchar(200),
+    "LstApprvdBy" varchar(200),
+    "LstApprvdDt" varchar(200),
+    PRIMARY KEY ("BrID", "PrdID", "AcctID")
+);
+
+CREATE TABLE "DEP_tDupCertDetl_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "DEP_tDupCertDetl"
+);
+
+CREATE TABLE "GL_tGLHeadMst" (
+    "GLHeadId" varchar(40) PRIMARY KEY,
+    "GLHeadName" varchar(200)
+);
+
+-- The active accounts of the user's branch (@p_BrID), for the marking and receipt-number screens.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('MARKACCT', 'SELECT "PrdID", "AcctID", "AcctName" FROM "DEP_tAcctMst" WHERE "BrID" = @p_BrID AND "Status" = ''A'' ORDER BY "PrdID", "AcctID"');
 
 -- == issue 11 ==
 -- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
