@@ -24,3 +24,15 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 12 ==
 
 -- == issue 13 ==
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
+    ('M_ROIUPLD', 'Rates of interest upload', 1, 'N'), ('M_RECONUPLD', 'Reconciliation upload', 1, 'N'),
+    ('M_REFINUPLD', 'Refinance upload', 1, 'N'), ('M_STAXUPLD', 'Service tax upload', 1, 'N'),
+    ('M_SWEEPUPLD', 'Sweep in and out upload', 1, 'N'), ('M_TDSDEPUPLD', 'TDS on deposits upload', 1, 'N'),
+    ('M_TDSOTHUPLD', 'TDS others upload', 1, 'N'), ('M_TKOVRUPLD', 'Take-over bulk upload', 1, 'N'),
+    ('M_BULKUPLD', 'Bulk upload', 0, 'N'), ('M_DATAUPLD', 'Data upload', 0, 'N');
+INSERT INTO "SAM_tUpldPurpose" VALUES
+    ('ROI', 'ROIREV', 'Revised rates of interest'), ('RECON', 'BNKSTMT', 'Bank statement'),
+    ('REFIN', 'REFINCLM', 'Refinance claim'), ('STAX', 'STAXMON', 'Monthly service tax'),
+    ('SWEEP', 'SWEEPDAY', 'Daily sweep'), ('TDSDEP', 'TDSQTR', 'Quarterly TDS on deposits'),
+    ('TDSOTH', 'TDSCONTR', 'TDS on contractors'), ('TKOVR', 'TKOVRLOAN', 'Loans taken over'),
+    ('DATA', 'CUSTDATA', 'Customer data'), ('DATA', 'ACCTDATA', 'Account data');

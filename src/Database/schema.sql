@@ -149,3 +149,101 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 12 ==
 
 -- == issue 13 ==
+-- Uploads (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk
+-- and data uploads): the upload purposes each screen offers, the header of every approved batch,
+-- and one table a screen for the rows it posts. A batch waits in SAM_tUnAuth until approved.
+CREATE TABLE "SAM_tUpldPurpose" (
+    "UpldType" varchar(20) NOT NULL,            -- the screen: ROI, RECON, REFIN, STAX, SWEEP, TDSDEP, TDSOTH, TKOVR, DATA
+    "Purpose" varchar(40) NOT NULL,
+    "DPurpose" varchar(200),
+    PRIMARY KEY ("UpldType", "Purpose")
+);
+
+CREATE TABLE "SAM_tUpldBatch" (
+    "BatchId" serial PRIMARY KEY,
+    "UpldType" varchar(20) NOT NULL,
+    "Purpose" varchar(40),
+    "DPurpose" varchar(200),
+    "Valuedt" varchar(20),
+    "Totrows" varchar(20),
+    "Totamt" varchar(40),
+    "TotDrAmt" varchar(40),
+    "CrtdBy" varchar(40),
+    "ApprvdBy" varchar(40),
+    "ApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tROIUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "RowNumber" varchar(20),
+    "Consumercode" varchar(40),
+    "IntRate" numeric(9, 4)
+);
+
+CREATE TABLE "SAM_tReconUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "TransactionDt" date,
+    "BrID" varchar(40),
+    "RefNo" varchar(40),
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2)
+);
+
+CREATE TABLE "SAM_tRefinUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "Pk_Id" varchar(40),
+    "AcctId" varchar(40),
+    "Amount" numeric(18, 2)
+);
+
+CREATE TABLE "SAM_tSTaxUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "RowNumber" varchar(20),
+    "GLHeadId" varchar(40),
+    "DrCr" varchar(1),
+    "Amount" numeric(18, 2)
+);
+
+CREATE TABLE "SAM_tSweepUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "RowNumber" varchar(20),
+    "GLHeadId" varchar(40),
+    "AcctId" varchar(40),
+    "SweepType" varchar(1),                     -- I: sweep in, O: sweep out
+    "Amount" numeric(18, 2)
+);
+
+CREATE TABLE "SAM_tTDSDepUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "RowNumber" varchar(20),
+    "GLHeadId" varchar(40),
+    "AcctId" varchar(40),
+    "TDSAmt" numeric(18, 2)
+);
+
+CREATE TABLE "SAM_tTDSOthUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "RowNumber" varchar(20),
+    "GLHeadId" varchar(40),
+    "PartyName" varchar(200),
+    "TDSAmt" numeric(18, 2)
+);
+
+CREATE TABLE "SAM_tTakeOverUpldDtl" (
+    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "RowNumber" varchar(20),
+    "Acctid" varchar(40),
+    "FromBank" varchar(200),
+    "Amount" numeric(18, 2)
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('ROIUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''ROI'' ORDER BY "Purpose"'),
+    ('RECONUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''RECON'' ORDER BY "Purpose"'),
+    ('REFINUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''REFIN'' ORDER BY "Purpose"'),
+    ('STAXUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''STAX'' ORDER BY "Purpose"'),
+    ('SWEEPUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''SWEEP'' ORDER BY "Purpose"'),
+    ('TDSDEPUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TDSDEP'' ORDER BY "Purpose"'),
+    ('TDSOTHUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TDSOTH'' ORDER BY "Purpose"'),
+    ('TKOVRUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TKOVR'' ORDER BY "Purpose"'),
+    ('DATAUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''DATA'' ORDER BY "Purpose"');

@@ -15,7 +15,6 @@ Imports WELNONO.DAL_SysAdmin
 Imports WELNONOFRW.FRW.TTSeqCreator
 Imports WELNONOFRW.FRW.TTAuditTrail
 Imports WELNONOFRW.FRW.TTUnAuthorized
-Imports WELNONOFRW.FRW.CBS_Config
 Imports WELNONO.BL_SysAdmin
 
 
