@@ -13,8 +13,7 @@ Namespace DAL_SysAdmin
         Public Function FnBRS_schkValueDate(ByVal StrUnqId As String, ByVal StrValueDt As String) As String()
             Dim DtValue As Date
             If Not Date.TryParse(StrValueDt, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, DtValue) Then Return {"0", ""}
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""BussDt"" FROM ""SAM_tBanksysInit"" WHERE ""BussDt""::date <= $1::date", DtValue)
-            Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), ""}
+            Return {If(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""BussDt"" FROM ""SAM_tBanksysInit"" WHERE ""BussDt""::date <= $1::date", DtValue).Tables(0).Rows.Count > 0, "-1", "0"), ""}
         End Function
 
         ''' <summary>
@@ -28,17 +27,16 @@ Namespace DAL_SysAdmin
         End Function
 
         ''' <summary>
-        ''' "A": posts the pending batch of "Purpose|DPurpose" under a new header; "-1" and the number of
-        ''' rows posted, or "0" when a row's rate is not a number. "R": drops the pending batch; "-1"
-        ''' when there was one, else "0".
+        ''' "A": posts the pending batch of "Purpose|DPurpose" under a new header; "-1" and the number
+        ''' of rows posted, or "0" when it has no row or a rate is not a number. "R": "-1", nothing to post (the
+        ''' rejection has dropped the pending batch).
         ''' </summary>
         Public Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDtTime As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrDPurpose As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String) As String()
-            If StrMode = "R" Then Return {If(objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrPurpose & "|" & StrDPurpose) > 0, "-1", "0"), ""}
+            If StrMode = "R" Then Return {"-1", ""}
             Try
-                Return {"-1", CStr(objtxn.FuncExecuteNonQuery(StrUnqId, "WITH u AS (SELECT ""ScreenXml""::xml AS x, ""CrtdBy"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1 || '|' || $2 ORDER BY ""PKID"" LIMIT 1), " &
-                    "h AS (INSERT INTO ""SAM_tUpldBatch"" (""UpldType"", ""Purpose"", ""DPurpose"", ""Valuedt"", ""Totrows"", ""Totamt"", ""CrtdBy"", ""ApprvdBy"", ""ApprvdDt"") SELECT 'ROI', $1, $2, $3, $4, $5, ""CrtdBy"", $6, $7 FROM u RETURNING ""BatchId"") " &
-                    "INSERT INTO ""SAM_tROIUpldDtl"" SELECT h.""BatchId"", r.* FROM h, u, XMLTABLE('/*/SAM_tBrMst' PASSING u.x COLUMNS ""RowNumber"" text PATH 'RowNumber', ""Consumercode"" text PATH 'Consumercode', ""IntRate"" numeric PATH 'IntRate') r",
-                    StrPurpose, StrDPurpose, StrValueDt, StrTotRows, StrTotAmt, StrUsrId, StrDtTime))}
+                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tROIUpldDtl"" SELECT b.""BatchId"", r.* FROM ""SAM_fnUpldBatch""('ROI', $1 || '|' || $2, $1, $2, $3, $4, $5, NULL, $6, $7) b, " &
+                    "XMLTABLE('/*/SAM_tBrMst' PASSING b.""ScreenXml"" COLUMNS ""RowNumber"" text PATH 'RowNumber', ""Consumercode"" text PATH 'Consumercode', ""IntRate"" numeric PATH 'IntRate') r", StrPurpose, StrDPurpose, StrValueDt, StrTotRows, StrTotAmt, StrUsrId, StrDtTime)
+                Return {If(IntRows > 0, "-1", "0"), CStr(IntRows)}
             Catch ex As Npgsql.PostgresException When ex.SqlState.StartsWith("22")
                 Return {"0", ""}
             End Try
