@@ -1,5 +1,5 @@
 Namespace BL_SysAdmin
-    ''' <summary>Business checks of the ROIUpload screen. The screen calls none.</summary>
+    ''' <summary>Business checks of the rates of interest upload. The screen calls none.</summary>
     Public Class BL_ROIUpload
     End Class
 End Namespace

@@ -1,5 +1,5 @@
 Namespace BL_SysAdmin
-    ''' <summary>Business checks of the ReconUpload_Add screen. The screen calls none.</summary>
+    ''' <summary>Business checks of the reconciliation upload. The screen calls none.</summary>
     Public Class BL_ReconUpload_Add
     End Class
 End Namespace

@@ -1,5 +1,5 @@
 Namespace BL_SysAdmin
-    ''' <summary>Business checks of the RefinUpload screen. The screen calls none.</summary>
+    ''' <summary>Business checks of the refinance upload. The screen calls none.</summary>
     Public Class BL_RefinUpload
     End Class
 End Namespace

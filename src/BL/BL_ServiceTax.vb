@@ -1,5 +1,5 @@
 Namespace BL_SysAdmin
-    ''' <summary>Business checks of the ServiceTax screen. The screen calls none.</summary>
+    ''' <summary>Business checks of the service tax upload. The screen calls none.</summary>
     Public Class BL_ServiceTax
     End Class
 End Namespace

@@ -1,5 +1,5 @@
 Namespace BL_SysAdmin
-    ''' <summary>Business checks of the TDSDeposit screen. The screen calls none.</summary>
+    ''' <summary>Business checks of the upload of TDS on deposits. The screen calls none.</summary>
     Public Class BL_TDSDeposit
     End Class
 End Namespace

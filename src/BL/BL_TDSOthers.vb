@@ -1,5 +1,5 @@
 Namespace BL_SysAdmin
-    ''' <summary>Business checks of the TDSOthers screen. The screen calls none.</summary>
+    ''' <summary>Business checks of the upload of TDS on other payments. The screen calls none.</summary>
     Public Class BL_TDSOthers
     End Class
 End Namespace

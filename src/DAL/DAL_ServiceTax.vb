@@ -1,38 +1,24 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace DAL_SysAdmin
     ''' <summary>
-    ''' Data access of the service tax upload. The uploaded rows are table SAM_tBrMst of the screen XML
-    ''' (RowNumber, GLHeadId, DrCr, Amount); a batch waits in SAM_tUnAuth under its DPurpose and is
-    ''' posted on approval to SAM_tUpldBatch (type STAX) and SAM_tSTaxUpldDtl.
+    ''' Data access of the service tax upload: rows RowNumber (the key), GLHeadId, DrCr (D or C) and
+    ''' Amount, posted to SAM_tSTaxUpldDtl. The flow is DAL_ROIUpload's, with the batch kept under its
+    ''' DPurpose alone and its header dated the business date; the TDS and sweep uploads inherit it.
     ''' </summary>
     Public Class DAL_ServiceTax
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Inherits DAL_ROIUpload
 
-        ''' <summary>
-        ''' "-1" when every uploaded row is good, else "0" and the bad rows (GLHeadId, RowNumber): a row
-        ''' without a GL head, a side other than D or C, or an amount that is not above zero.
-        ''' </summary>
-        Public Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""GLHeadId"", ""RowNumber"" FROM XMLTABLE('/*/SAM_tBrMst' PASSING CAST($1 AS xml) COLUMNS ""RowNumber"" text PATH 'RowNumber' DEFAULT '', ""GLHeadId"" text PATH 'GLHeadId' DEFAULT '', ""DrCr"" text PATH 'DrCr' DEFAULT '', ""Amount"" text PATH 'Amount' DEFAULT '') r " &
-                                                     "WHERE ""GLHeadId"" = '' OR ""DrCr"" NOT IN ('D', 'C') OR CASE WHEN ""Amount"" ~ '^[0-9]{1,15}(\.[0-9]{1,2})?$' THEN ""Amount""::numeric = 0 ELSE true END", StrXml)
-            Return {If(ds.Tables(0).Rows.Count = 0, "-1", "0"), objTDll.FnDSToXML(ds)}
-        End Function
+        Public Sub New()
+            Me.New("STAX", "SAM_tSTaxUpldDtl", {"RowNumber text", "GLHeadId text", "DrCr text", "Amount numeric"}, "Amount", """DrCr"" NOT IN ('D', 'C')")
+        End Sub
 
-        ''' <summary>
-        ''' "A": posts the pending batch of the DPurpose given under a new header dated the business
-        ''' date; "-1" and the number of rows posted, or "0" when it has no row or an amount is not a number. "R": "-1",
-        ''' nothing to post (the rejection has dropped the pending batch).
-        ''' </summary>
-        Public Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDtTime As String, ByVal StrBusnsDt As String, ByVal StrDPurpose As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrTotDrAmt As String, ByVal StrMode As String) As String()
-            If StrMode = "R" Then Return {"-1", ""}
-            Try
-                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tSTaxUpldDtl"" SELECT b.""BatchId"", r.* FROM ""SAM_fnUpldBatch""('STAX', $1, NULL, $1, $2, $3, $4, $5, $6, $7) b, " &
-                    "XMLTABLE('/*/SAM_tBrMst' PASSING b.""ScreenXml"" COLUMNS ""RowNumber"" text PATH 'RowNumber', ""GLHeadId"" text PATH 'GLHeadId', ""DrCr"" text PATH 'DrCr', ""Amount"" numeric PATH 'Amount') r", StrDPurpose, StrBusnsDt, StrTotRows, StrTotAmt, StrTotDrAmt, StrUsrId, StrDtTime)
-                Return {If(IntRows > 0, "-1", "0"), CStr(IntRows)}
-            Catch ex As Npgsql.PostgresException When ex.SqlState.StartsWith("22")
-                Return {"0", ""}
-            End Try
+        ''' <summary>A screen of this kind: as DAL_ROIUpload's, with the key RowNumber, a GL head that a row needs, and no value date.</summary>
+        Protected Sub New(ByVal StrType As String, ByVal StrDtlTbl As String, ByVal StrCols() As String, ByVal StrAmtCol As String, ByVal StrBadSql As String)
+            MyBase.New(StrType, StrDtlTbl, StrCols, "RowNumber", StrAmtCol, "trim(""GLHeadId"") = '' OR " & StrBadSql, "")
+        End Sub
+
+        ''' <summary>"A" posts the pending batch of the DPurpose given with its header, "R" posts nothing; see DAL_ROIUpload.</summary>
+        Public Overrides Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDtTime As String, ByVal StrBusnsDt As String, ByVal StrDPurpose As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrTotDrAmt As String, ByVal StrMode As String) As String()
+            Return FnPostBatch(StrUnqId, StrDPurpose, Nothing, StrDPurpose, StrBusnsDt, StrTotRows, StrTotAmt, StrTotDrAmt, StrUsrId, StrDtTime, StrMode)
         End Function
     End Class
 End Namespace

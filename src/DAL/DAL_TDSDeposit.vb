@@ -1,38 +1,13 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace DAL_SysAdmin
     ''' <summary>
-    ''' Data access of the TDS on deposits upload. The uploaded rows are table SAM_tBrMst of the screen XML
-    ''' (RowNumber, GLHeadId, AcctId, TDSAmt); a batch waits in SAM_tUnAuth under its DPurpose and is
-    ''' posted on approval to SAM_tUpldBatch (type TDSDEP) and SAM_tTDSDepUpldDtl.
+    ''' Data access of the upload of TDS on deposits: rows RowNumber, GLHeadId, AcctId (which a row
+    ''' needs) and TDSAmt, posted to SAM_tTDSDepUpldDtl. The flow is DAL_ServiceTax's.
     ''' </summary>
     Public Class DAL_TDSDeposit
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Inherits DAL_ServiceTax
 
-        ''' <summary>
-        ''' "-1" when every uploaded row is good, else "0" and the bad rows (GLHeadId, RowNumber): a row
-        ''' without a GL head or deposit account, or a tax amount that is not above zero.
-        ''' </summary>
-        Public Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""GLHeadId"", ""RowNumber"" FROM XMLTABLE('/*/SAM_tBrMst' PASSING CAST($1 AS xml) COLUMNS ""RowNumber"" text PATH 'RowNumber' DEFAULT '', ""GLHeadId"" text PATH 'GLHeadId' DEFAULT '', ""AcctId"" text PATH 'AcctId' DEFAULT '', ""TDSAmt"" text PATH 'TDSAmt' DEFAULT '') r " &
-                                                     "WHERE ""GLHeadId"" = '' OR ""AcctId"" = '' OR CASE WHEN ""TDSAmt"" ~ '^[0-9]{1,15}(\.[0-9]{1,2})?$' THEN ""TDSAmt""::numeric = 0 ELSE true END", StrXml)
-            Return {If(ds.Tables(0).Rows.Count = 0, "-1", "0"), objTDll.FnDSToXML(ds)}
-        End Function
-
-        ''' <summary>
-        ''' "A": posts the pending batch of the DPurpose given under a new header dated the business
-        ''' date; "-1" and the number of rows posted, or "0" when it has no row or an amount is not a number. "R": "-1",
-        ''' nothing to post (the rejection has dropped the pending batch).
-        ''' </summary>
-        Public Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDtTime As String, ByVal StrBusnsDt As String, ByVal StrDPurpose As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrTotDrAmt As String, ByVal StrMode As String) As String()
-            If StrMode = "R" Then Return {"-1", ""}
-            Try
-                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tTDSDepUpldDtl"" SELECT b.""BatchId"", r.* FROM ""SAM_fnUpldBatch""('TDSDEP', $1, NULL, $1, $2, $3, $4, $5, $6, $7) b, " &
-                    "XMLTABLE('/*/SAM_tBrMst' PASSING b.""ScreenXml"" COLUMNS ""RowNumber"" text PATH 'RowNumber', ""GLHeadId"" text PATH 'GLHeadId', ""AcctId"" text PATH 'AcctId', ""TDSAmt"" numeric PATH 'TDSAmt') r", StrDPurpose, StrBusnsDt, StrTotRows, StrTotAmt, StrTotDrAmt, StrUsrId, StrDtTime)
-                Return {If(IntRows > 0, "-1", "0"), CStr(IntRows)}
-            Catch ex As Npgsql.PostgresException When ex.SqlState.StartsWith("22")
-                Return {"0", ""}
-            End Try
-        End Function
+        Public Sub New()
+            MyBase.New("TDSDEP", "SAM_tTDSDepUpldDtl", {"RowNumber text", "GLHeadId text", "AcctId text", "TDSAmt numeric"}, "TDSAmt", "trim(""AcctId"") = ''")
+        End Sub
     End Class
 End Namespace

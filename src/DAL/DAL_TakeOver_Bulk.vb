@@ -1,47 +1,15 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace DAL_SysAdmin
     ''' <summary>
-    ''' Data access of the bulk take-over of loans from other banks. The uploaded rows are table
-    ''' SAM_tBrMst of the screen XML (RowNumber, Acctid, FromBank, Amount); a batch waits in
-    ''' SAM_tUnAuth under "Purpose|DPurpose" and is posted on approval to SAM_tUpldBatch (type TKOVR)
-    ''' and SAM_tTakeOverUpldDtl.
+    ''' Data access of the bulk take-over of loans from other banks: rows RowNumber, Acctid (the key),
+    ''' FromBank and Amount, posted to SAM_tTakeOverUpldDtl; a row needs the bank it comes from, and
+    ''' the value date is not after the business date (a loan is taken over once paid out). The flow
+    ''' is DAL_ROIUpload's.
     ''' </summary>
     Public Class DAL_TakeOver_Bulk
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Inherits DAL_ROIUpload
 
-        ''' <summary>"-1" when the value date is a date not after the business date (a loan is taken over once it is paid out), else "0".</summary>
-        Public Function FnBRS_schkValueDate(ByVal StrUnqId As String, ByVal StrValueDt As String) As String()
-            Dim DtValue As Date
-            If Not Date.TryParse(StrValueDt, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, DtValue) Then Return {"0", ""}
-            Return {If(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""BussDt"" FROM ""SAM_tBanksysInit"" WHERE ""BussDt""::date >= $1::date", DtValue).Tables(0).Rows.Count > 0, "-1", "0"), ""}
-        End Function
-
-        ''' <summary>
-        ''' "-1" when every uploaded row is good, else "0" and the bad rows (Acctid, RowNumber): a row
-        ''' without an account or the bank it comes from, an account taken over twice in the upload,
-        ''' or an amount that is not above zero.
-        ''' </summary>
-        Public Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""Acctid"", ""RowNumber"" FROM (SELECT r.*, count(*) OVER (PARTITION BY ""Acctid"") AS ""AcctCnt"" FROM XMLTABLE('/*/SAM_tBrMst' PASSING CAST($1 AS xml) COLUMNS ""RowNumber"" text PATH 'RowNumber' DEFAULT '', ""Acctid"" text PATH 'Acctid' DEFAULT '', ""FromBank"" text PATH 'FromBank' DEFAULT '', ""Amount"" text PATH 'Amount' DEFAULT '') r) r " &
-                                                     "WHERE ""Acctid"" = '' OR ""FromBank"" = '' OR ""AcctCnt"" > 1 OR CASE WHEN ""Amount"" ~ '^[0-9]{1,15}(\.[0-9]{1,2})?$' THEN ""Amount""::numeric = 0 ELSE true END ORDER BY ""RowNumber""", StrXml)
-            Return {If(ds.Tables(0).Rows.Count = 0, "-1", "0"), objTDll.FnDSToXML(ds)}
-        End Function
-
-        ''' <summary>
-        ''' "A": posts the pending batch of "Purpose|DPurpose" under a new header; "-1" and the number
-        ''' of loans posted, or "0" when it has no row or an amount is not a number. "R": "-1", nothing to post (the
-        ''' rejection has dropped the pending batch).
-        ''' </summary>
-        Public Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDtTime As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrDPurpose As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String) As String()
-            If StrMode = "R" Then Return {"-1", ""}
-            Try
-                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tTakeOverUpldDtl"" SELECT b.""BatchId"", r.* FROM ""SAM_fnUpldBatch""('TKOVR', $1 || '|' || $2, $1, $2, $3, $4, $5, NULL, $6, $7) b, " &
-                    "XMLTABLE('/*/SAM_tBrMst' PASSING b.""ScreenXml"" COLUMNS ""RowNumber"" text PATH 'RowNumber', ""Acctid"" text PATH 'Acctid', ""FromBank"" text PATH 'FromBank', ""Amount"" numeric PATH 'Amount') r", StrPurpose, StrDPurpose, StrValueDt, StrTotRows, StrTotAmt, StrUsrId, StrDtTime)
-                Return {If(IntRows > 0, "-1", "0"), CStr(IntRows)}
-            Catch ex As Npgsql.PostgresException When ex.SqlState.StartsWith("22")
-                Return {"0", ""}
-            End Try
-        End Function
+        Public Sub New()
+            MyBase.New("TKOVR", "SAM_tTakeOverUpldDtl", {"RowNumber text", "Acctid text", "FromBank text", "Amount numeric"}, "Acctid", "Amount", "trim(""FromBank"") = ''", """BussDt""::date >= $1::date")
+        End Sub
     End Class
 End Namespace
