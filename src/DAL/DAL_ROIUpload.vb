@@ -14,7 +14,7 @@ Namespace DAL_SysAdmin
     ''' <item>Upload (BTNBtnUpload): the handler keeps the whole screen XML in SAM_tUnAuth under the
     ''' batch's key, "Purpose|DPurpose" here.</item>
     ''' <item>Approval (A): after FnApprove, FnInsertHdrDetl posts the pending copy found by that key in
-    ''' the same transaction: SAM_fnUpldBatch writes the header (SAM_tUpldBatch, the maker from the
+    ''' the same transaction: one statement writes the header (SAM_tUpldBatch, the maker from the
     ''' pending copy, the approver from the request) and the copy's rows go to the screen's detail
     ''' table. "-1" and the number of rows; "0" when there is no row or a value cannot be read as its
     ''' column's type (the handler rolls back). The handler then deletes the pending copy.</item>
@@ -79,7 +79,9 @@ Namespace DAL_SysAdmin
             If StrMode = "R" Then Return {"-1", ""}
             Dim StrColDefs As String = String.Join(", ", StrCols.Select(Function(StrCol) """" & StrCol.Replace(" ", """ ") & " PATH '" & StrCol.Split(" "c)(0) & "'"))
             Try
-                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrDtlTbl & """ SELECT b.""BatchId"", r.* FROM ""SAM_fnUpldBatch""($1, $2, $3, $4, $5, $6, $7, $8, $9, $10) b, XMLTABLE('/*/SAM_tBrMst' PASSING b.""ScreenXml"" COLUMNS " & StrColDefs & ") r",
+                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "WITH u AS (SELECT ""ScreenXml""::xml AS x, ""CrtdBy"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $2 ORDER BY ""PKID"" LIMIT 1), " &
+                    "h AS (INSERT INTO ""SAM_tUpldBatch"" (""UpldType"", ""Purpose"", ""DPurpose"", ""Valuedt"", ""Totrows"", ""Totamt"", ""TotDrAmt"", ""CrtdBy"", ""ApprvdBy"", ""ApprvdDt"") SELECT $1, $3, $4, $5, $6, $7, $8, ""CrtdBy"", $9, $10 FROM u RETURNING ""BatchId"") " &
+                    "INSERT INTO """ & StrDtlTbl & """ SELECT h.""BatchId"", r.* FROM h, u, XMLTABLE('/*/SAM_tBrMst' PASSING u.x COLUMNS " & StrColDefs & ") r",
                                                                    StrType, StrKey, StrPurpose, StrDPurpose, StrValueDt, StrTotRows, StrTotAmt, StrTotDrAmt, StrUsrId, StrDtTime)
                 Return {If(IntRows > 0, "-1", "0"), CStr(IntRows)}
             Catch ex As Npgsql.PostgresException When ex.SqlState.StartsWith("22")

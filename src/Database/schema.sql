@@ -173,18 +173,6 @@ CREATE TABLE "SAM_tUpldBatch" (
     "ApprvdDt" varchar(40)
 );
 
--- Posts the header of the pending batch kept in SAM_tUnAuth under the key given, and answers the
--- new batch's ID with the batch's screen XML, from which the screen posts its rows; no row when
--- nothing is pending.
-CREATE FUNCTION "SAM_fnUpldBatch"(p_type varchar, p_key varchar, p_purpose varchar, p_dpurpose varchar, p_valuedt varchar,
-    p_totrows varchar, p_totamt varchar, p_totdramt varchar, p_usr varchar, p_dt varchar)
-RETURNS TABLE ("BatchId" integer, "ScreenXml" xml) LANGUAGE sql AS $$
-    WITH u AS (SELECT "ScreenXml"::xml AS x, "CrtdBy" FROM "SAM_tUnAuth" WHERE "TblVal" = p_key ORDER BY "PKID" LIMIT 1),
-    h AS (INSERT INTO "SAM_tUpldBatch" ("UpldType", "Purpose", "DPurpose", "Valuedt", "Totrows", "Totamt", "TotDrAmt", "CrtdBy", "ApprvdBy", "ApprvdDt")
-          SELECT p_type, p_purpose, p_dpurpose, p_valuedt, p_totrows, p_totamt, p_totdramt, "CrtdBy", p_usr, p_dt FROM u RETURNING "BatchId")
-    SELECT h."BatchId", u.x FROM h, u
-$$;
-
 CREATE TABLE "SAM_tROIUpldDtl" (
     "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
     "RowNumber" varchar(20),
