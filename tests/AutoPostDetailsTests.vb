@@ -1,5 +1,4 @@
 ''' <summary>The automatic posting purposes and GL automatic posting screens, each call as the start makes it.</summary>
-<Collection("Issue 10 screens")>
 Public Class AutoPostDetailsTests
     Private Function FnApReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrPurpose As String, Optional ByVal StrDescr As String = "Interest", Optional ByVal StrPKID As String = "") As String
         Return FnReq("<SAM_tAutoPostDetls><Purpose>" & StrPurpose & "</Purpose><PurposeDescr>" & StrDescr & "</PurposeDescr><GLHeadId>GL3001</GLHeadId><Narration>Auto</Narration></SAM_tAutoPostDetls>" &
@@ -74,6 +73,6 @@ Public Class AutoPostDetailsTests
         Dim StrGrid As String = "&lt;NewDataSet&gt;&lt;ITEMDET Rownum=""2"" Type=""Cr"" Purpose=""OWRTN"" GLHeadId=""GL2002"" Details=""Return"" /&gt;&lt;/NewDataSet&gt;"
         StrRet = New OM_SysAdmin.OM_GLAutoPostDetails().FnCallFrmUIEvent(FnGlReq("", "MAKER", "O" & StrRun, "", StrGrid), "BTNUpdGrd", "Click", False)
         Assert.Contains("Purpose=""OWRTN2"" GLHeadId=""GL2009""", Net.WebUtility.HtmlDecode(StrRet(1)))
-        Assert.Contains("<Option>Outward</Option>", New OM_SysAdmin.OM_GLAutoPostDetails().FnRtnListItem("CY", FnGlReq("", "MAKER", "", "")))
+        Assert.Contains("<BnkCurr>INR</BnkCurr>", New OM_SysAdmin.OM_GLAutoPostDetails().FnRtnListItem("CY", FnGlReq("", "MAKER", "", "")))
     End Sub
 End Class

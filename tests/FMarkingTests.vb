@@ -1,5 +1,4 @@
 ''' <summary>The marking and receipt-number screens, each call as the start makes it, on accounts of this run.</summary>
-<Collection("Issue 10 screens")>
 Public Class FMarkingTests
     Private ReadOnly StrAcct As String = "M" & StrRun
 

@@ -1,5 +1,4 @@
 ''' <summary>The NACH reversal screen, each call as the start makes it, on claims of a branch of this run.</summary>
-<Collection("Issue 10 screens")>
 Public Class NACHReversalTests
     Private ReadOnly StrBr As String = "N" & StrRun
     Private ReadOnly StrClaim1, StrClaim2 As String

@@ -1,5 +1,4 @@
 ''' <summary>The payout type screen, each call as the start makes it.</summary>
-<Collection("Issue 10 screens")>
 Public Class PayoutTypeEntTests
     Private Function FnPayReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrId As String, Optional ByVal StrName As String = "Monthly", Optional ByVal StrPKID As String = "", Optional ByVal StrDrPrd As String = "FD01") As String
         Return FnReq("<SAM_tAcctPayOutTypeEnt><PayOutTypeID>" & StrId & "</PayOutTypeID><PayOutTypeName>" & StrName & "</PayOutTypeName><DrPrdID>" & StrDrPrd & "</DrPrdID><DrBOId>OP01</DrBOId><CrPrdID>SB01</CrPrdID><CrBOId>OP02</CrBOId></SAM_tAcctPayOutTypeEnt>" &

@@ -1,3 +1,6 @@
+' The screens share connections by key (user, menu, time), so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The tests' way to the database and to the screens' XML.</summary>
 Public Module TestDb
     ''' <summary>A suffix that keeps one run's keys apart from an earlier run's.</summary>

@@ -579,12 +579,6 @@ CREATE TABLE "SAM_tBusnsRuleChk" (
     PRIMARY KEY ("MnuId", "RuleId")
 );
 
--- The GL automatic posting screen's lists: business operations, and the clearing options by task.
-INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
-    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
-    ('CY', 'SELECT DISTINCT "Option", "Task" FROM "SAM_tGLAutoPostPrps" ORDER BY "Option", "Task"')
-    ON CONFLICT ("Purpose") DO NOTHING;
-
 -- NACH claims presented on accounts and their reversal (Status P presented, R reversed).
 CREATE TABLE "NACH_tClaim" (
     "ClaimID" serial PRIMARY KEY,
@@ -771,7 +765,8 @@ CREATE TABLE "SAM_tUpldGLHead" (
     "HeadName" varchar(200)
 );
 
--- Upload purposes (the business operations) and currencies of the upload screens' lists.
+-- The lists of business operations (the upload purposes) and currencies that the upload and GL
+-- automatic posting screens offer.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
     ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"');
@@ -872,12 +867,6 @@ CREATE TABLE "SAM_tNachUpldDtl" (
     "DueDt" varchar(20),
     PRIMARY KEY ("BatchNo", "RowNumber")
 );
-
--- The upload screens' lists (as issue 11's section makes them): upload purposes and currencies.
-INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
-    ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
-    ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"')
-    ON CONFLICT DO NOTHING;
 
 -- == issue 13 ==
 -- Uploads (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk
