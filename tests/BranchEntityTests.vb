@@ -18,6 +18,13 @@ Public Class BranchEntityTests
     End Function
 
     <Fact>
+    Public Sub ASecondUserApprovesANewBranch()
+        FnSet("NC", "MAKER", StrBr & "e")
+        Assert.Equal("P003", FnMsgCodes(FnSet("A", "CHECKER", StrBr & "e")(1)))
+        Assert.Equal("Y", FnBr("Approve", StrBr & "e"))
+    End Sub
+
+    <Fact>
     Public Sub ANewBranchAwaitsApprovalWithItsAddressesAndARejectMarksIt()
         Assert.Equal("P006", FnMsgCodes(FnSet("NC", "MAKER", StrBr & "a")(1)))
         Assert.Equal("N", FnBr("Approve", StrBr & "a"))

@@ -61,7 +61,8 @@ Namespace FRW.TTUnAuthorized
 
         ''' <summary>
         ''' One user's approval of the pending record. "1": the last approval, element 1 holds the
-        ''' pending record (first cell the screen XML), which the caller applies and deletes; "2":
+        ''' pending record (the screen XML, then its maker CrtdBy and CrtdDt, the columns that screens
+        ''' copy onto the record), which the caller applies and deletes; "2":
         ''' recorded, more approvals are needed; "3": no pending record; "4": the approver made the
         ''' record; "5": the approver has already approved it.
         ''' </summary>
@@ -76,7 +77,7 @@ Namespace FRW.TTUnAuthorized
                 objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUnAuth"" SET ""ApprvCnt"" = ""ApprvCnt"" + 1, ""ApprvdBy"" = ""ApprvdBy"" || $2 || '|' WHERE ""PKID"" = $1", dr("PKID"), StrApprvBy)
                 Return {"2", ""}
             End If
-            Return {"1", objTDll.FnDSToXML(ds)}
+            Return {"1", objTDll.FnDSToXML(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""ScreenXml"", ""CrtdBy"", ""CrtdDt"" FROM ""SAM_tUnAuth"" WHERE ""PKID"" = $1", dr("PKID")))}
         End Function
 
         ''' <summary>Drops the record's pending entry: "-1" when it had one, else "0".</summary>
