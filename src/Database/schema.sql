@@ -119,7 +119,25 @@ CREATE TABLE "SAM_tBOGrdDetls_H" (
 -- Users (owner: issue 5, user administration); every screen's evUsrId names one of them.
 CREATE TABLE "SAM_tUsr" (
     "UsrId" varchar(40) PRIMARY KEY,
-    "UsrName" varchar(200)
+    "UsrName" varchar(200),
+    "BrId" varchar(40),                         -- the user's branch
+    "DefaultRoleId" varchar(40),                -- the user's role (a plain column until the roles table)
+    "UsrGroups" varchar(1000),                  -- the user's groups (roles), each ID followed by |
+    "Lang" varchar(20),
+    "Blocked" varchar(1) NOT NULL DEFAULT 'N',  -- Y: blocked, e.g. while on leave
+    "EmpId" varchar(40),
+    "DEmpId" varchar(200),
+    "LogInStatus" varchar(1) NOT NULL DEFAULT 'N', -- Y: the user has a session open
+    "LogInTime" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 -- Branches (owner: issue 9, branch entity); evBrId and the branch list items name them.
@@ -133,6 +151,30 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BANKNAME', 'SELECT "BnkName", "CmpName" FROM "SAM_tBanksysInit" ORDER BY "BnkName"');
 
 -- == issue 5 ==
+-- Users: the earlier versions of a user, kept on each approved change when the menu keeps history.
+CREATE TABLE "SAM_tUsr_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tUsr"
+);
+
+-- Users' leave blocks: B while the user is blocked for the leave, U once the block is lifted.
+CREATE TABLE "SAM_tUsrLeaveBlock" (
+    "LeaveId" serial PRIMARY KEY,
+    "UsrId" varchar(40) NOT NULL REFERENCES "SAM_tUsr" ON DELETE CASCADE,
+    "FromDate" varchar(20) NOT NULL,
+    "ToDate" varchar(20) NOT NULL,
+    "BlockStatus" varchar(1) NOT NULL DEFAULT 'B',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "UnBlkBy" varchar(40),
+    "UnBlkDt" varchar(40)
+);
+CREATE UNIQUE INDEX "SAM_tUsrLeaveBlock_Open" ON "SAM_tUsrLeaveBlock" ("UsrId") WHERE "BlockStatus" = 'B';
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('USRLIST', 'SELECT "UsrId", "UsrName" FROM "SAM_tUsr" ORDER BY "UsrId"'),
+    ('USRLOGGEDIN', 'SELECT "UsrId", "UsrName", "LogInTime" FROM "SAM_tUsr" WHERE "LogInStatus" = ''Y'' ORDER BY "UsrId"'),
+    ('USRLEAVEBLK', 'SELECT b."UsrId", u."UsrName", b."FromDate", b."ToDate" FROM "SAM_tUsrLeaveBlock" b JOIN "SAM_tUsr" u USING ("UsrId") WHERE b."BlockStatus" = ''B'' ORDER BY b."UsrId"');
 
 -- == issue 6 ==
 
