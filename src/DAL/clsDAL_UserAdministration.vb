@@ -14,8 +14,14 @@ Namespace SAM.DAL
         Protected objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
         Private ObjComm As New ClsCommon
         Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
-        Private Const StrCols As String = """UsrId"" AS ""UsrID"", ""UsrName"", '' AS ""UsrRoleId_AssignValueApplicable"", '' AS ""UsrRoleId_AssignValueAvailable"", ""DefaultRoleId"", ""Lang"", ""Blocked"", ""EmpId"", ""DEmpId"""
         Public Property ScrXmlSchema As String
+
+        ''' <summary>The columns of the screen's user row, as the user fetches select them.</summary>
+        Protected Overridable ReadOnly Property StrSelCols As String
+            Get
+                Return """UsrId"" AS ""UsrID"", ""UsrName"", '' AS ""UsrRoleId_AssignValueApplicable"", '' AS ""UsrRoleId_AssignValueAvailable"", ""DefaultRoleId"", ""Lang"", ""Blocked"", ""EmpId"", ""DEmpId"""
+            End Get
+        End Property
 
         ''' <summary>
         ''' Inserts the user of the screen XML given, made by its evUsrId. A user stamped with
@@ -76,12 +82,12 @@ Namespace SAM.DAL
 
         ''' <summary>The user as the screen's SAM_tUsr table (the group lists left empty), or "" when there is none.</summary>
         Public Function FuncUserSelect(ByVal StrUnqId As String, ByVal strUsrId As String) As String
-            Return FnRtnUser(objtxn.FuncExecuteDS(StrUnqId, "SELECT " & StrCols & " FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId))
+            Return FnRtnUser(objtxn.FuncExecuteDS(StrUnqId, "SELECT " & StrSelCols & " FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId))
         End Function
 
         ''' <summary>As FuncUserSelect, the earlier version of a user by its HistPKID.</summary>
         Public Function FuncUserSelectFrmHistory(ByVal StrUnqId As String, ByVal strHistPKID As String) As String
-            Return FnRtnUser(objtxn.FuncExecuteDS(StrUnqId, "SELECT " & StrCols & " FROM ""SAM_tUsr_H"" WHERE ""HistPKID""::text = $1", strHistPKID))
+            Return FnRtnUser(objtxn.FuncExecuteDS(StrUnqId, "SELECT " & StrSelCols & " FROM ""SAM_tUsr_H"" WHERE ""HistPKID""::text = $1", strHistPKID))
         End Function
 
         ''' <summary>The groups of the earlier version of a user (by its HistPKID), each followed by |.</summary>
@@ -96,9 +102,9 @@ Namespace SAM.DAL
             Return String.Concat(ObjComm.FuncUserGroups(StrUnqId).Split("|"c).Except(FuncUserGroups(StrUnqId, strHistPKID).Split("|"c)).Select(Function(strG) strG & "|"))
         End Function
 
-        ''' <summary>"-1" and the user's SendToEdit, LstModBy, LstModDt and Approve when the user exists, else "0".</summary>
+        ''' <summary>"-1" and the user's SendToEdit, LstModBy, LstModDt, Approve and LogInStatus when the user exists, else "0".</summary>
         Public Function FuncGetUserStatus(ByVal StrUnqId As String, ByVal strUsrId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""SendtoEdit"" AS ""SendToEdit"", ""LstModBy"", ""LstModDt"", ""Approve"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId)
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""SendtoEdit"" AS ""SendToEdit"", ""LstModBy"", ""LstModDt"", ""Approve"", ""LogInStatus"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId)
             If ds.Tables(0).Rows.Count = 0 Then Return {"0", ""}
             Return {"-1", objTDll.FnDSToXML(ds)}
         End Function
