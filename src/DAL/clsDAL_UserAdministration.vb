@@ -13,7 +13,6 @@ Namespace SAM.DAL
         Protected objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
         Protected objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
         Private ObjComm As New ClsCommon
-        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
         Public Property ScrXmlSchema As String
 
         ''' <summary>The columns of the screen's user row, as the user fetches select them.</summary>
@@ -51,8 +50,8 @@ Namespace SAM.DAL
         ''' The stored user's side of a save, by the flags the screens pass (strApprove, strReject):
         ''' "N","N" applies the change at once (a menu without approval); "Y","Y" marks the user as
         ''' changed and awaiting approval; "N","Y" applies the approved change (its maker in CrtdBy,
-        ''' the approver in evUsrId); "R","N" drops the pending change with its entry in the
-        ''' unauthorised store, and a user never approved is marked rejected. A change applied keeps the earlier version when the menu keeps history.
+        ''' the approver in evUsrId); "R","N" drops the pending change, and a user never approved
+        ''' is marked rejected. A change applied keeps the earlier version when the menu keeps history.
         ''' "-1" when the user was there, else "0".
         ''' </summary>
         Public Function FuncUserUpdate(ByVal StrUnqId As String, ByVal strXml As String, ByVal allowoverride As String, ByVal strApprove As String, ByVal strReject As String) As String()
@@ -66,7 +65,6 @@ Namespace SAM.DAL
                 IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsr"" SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3 WHERE ""UsrId"" = $1", dr("UsrID"), strUsrId, strLogDt)
             ElseIf strApprove = "R" Then
                 IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsr"" SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N' WHERE ""UsrId"" = $1", dr("UsrID"))
-                objuna.FnDeleteUnAuth(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"), dr("UsrID"), "")
             Else
                 If FnIsHistory(StrUnqId, "", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")) = "Y" Then
                     objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tUsr_H"" SELECT nextval(pg_get_serial_sequence('""SAM_tUsr_H""', 'HistPKID')), * FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", dr("UsrID"))

@@ -1,0 +1,36 @@
+Imports TTDataAccess.FRW.TTDataAccess
+Namespace DAL_SysAdmin
+    ''' <summary>
+    ''' Data access of the user leave block screen: a user's leave (SAM_tUsrLeaveBlock, BlockStatus
+    ''' "B" while the block holds, one open block a user), during which the user is blocked
+    ''' (SAM_tUsr.Blocked "Y"). The screen's row: UsrID, UsrName, EmpId, BrId, DefaultRoleId,
+    ''' FromDate and ToDate.
+    ''' </summary>
+    Public Class clsDAL_UserLeaveBlock
+        Private objtxn As New DAComCon
+        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+
+        ''' <summary>"-1" and the user's UsrName, EmpId, BrId and DefaultRoleId, or "0" and an empty table.</summary>
+        Public Function FnUsergetdata(ByVal StrUnqId As String, ByVal strUsrId As String) As String()
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""UsrName"", ""EmpId"", ""BrId"", ""DefaultRoleId"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId)
+            Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
+        End Function
+
+        ''' <summary>
+        ''' Blocks the user of the screen's row for the leave from FromDate to ToDate, made by the
+        ''' user and time given. "-1", or "0" when the user is unknown, a date is missing or the user
+        ''' is already blocked for a leave.
+        ''' </summary>
+        Public Function FuncInsertLeaveBlock(ByVal strLeaveXml As String, ByVal StrUnqId As String, ByVal ds As DataSet, ByVal strCrtdBy As String, ByVal strCrtdDtTime As String) As String()
+            Dim dr As DataRow = ds.Tables(0).Rows(0)
+            Try
+                objtxn.FuncExecuteNonQuery(StrUnqId, "WITH b AS (INSERT INTO ""SAM_tUsrLeaveBlock"" (""UsrId"", ""FromDate"", ""ToDate"", ""BlockStatus"", ""CrtdBy"", ""CrtdDt"") VALUES ($1, $2, $3, 'B', $4, $5) RETURNING ""UsrId"") " &
+                                           "UPDATE ""SAM_tUsr"" u SET ""Blocked"" = 'Y' FROM b WHERE u.""UsrId"" = b.""UsrId""",
+                                           dr("UsrID"), If(dr("FromDate") & "" = "", Nothing, dr("FromDate")), If(dr("ToDate") & "" = "", Nothing, dr("ToDate")), strCrtdBy, strCrtdDtTime)
+            Catch ex As Npgsql.PostgresException When {Npgsql.PostgresErrorCodes.UniqueViolation, Npgsql.PostgresErrorCodes.ForeignKeyViolation, Npgsql.PostgresErrorCodes.NotNullViolation}.Contains(ex.SqlState)
+                Return {"0", ""}
+            End Try
+            Return {"-1", ""}
+        End Function
+    End Class
+End Namespace
