@@ -36,9 +36,14 @@ Namespace SAM.BL
 
         ''' <summary>The fields of a new or changed user: the user name is given (V013).</summary>
         Public Overridable Function VerifyFields(ByVal strXml As String, ByVal StrUnqId As String) As String()
+            Return FnVerifyGiven(strXml, "UsrName", "User name")
+        End Function
+
+        ''' <summary>"-1" when the column of the request's row is given, else "0" and V013 for the caption.</summary>
+        Protected Function FnVerifyGiven(ByVal strXml As String, ByVal StrCol As String, ByVal StrCaption As String) As String()
             Dim ColnEntVar() As Collection = Nothing, ds As DataSet = Nothing
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, "", ScrXmlSchema)
-            If ds.Tables(0).Rows(0)("UsrName") & "" = "" Then Return FnFail("V013", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "User name")
+            If ds.Tables(0).Rows(0)(StrCol) & "" = "" Then Return FnFail("V013", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), StrCaption)
             Return {"-1", ""}
         End Function
 

@@ -8,13 +8,12 @@ Namespace SAM.BL
 
         ''' <summary>Both dates are given (V013) and the leave does not end before it starts (V002).</summary>
         Public Overrides Function VerifyFields(ByVal strXml As String, ByVal StrUnqId As String) As String()
+            Dim strRet() As String = FnVerifyGiven(strXml, "FromDate", "From date")
+            If strRet(0) = "-1" Then strRet = FnVerifyGiven(strXml, "ToDate", "To date")
+            If strRet(0) = "0" Then Return strRet
             Dim ColnEntVar() As Collection = Nothing, ds As DataSet = Nothing
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, "", ScrXmlSchema)
-            Dim strLang As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            Dim strFrom As String = ds.Tables(0).Rows(0)("FromDate") & "", strTo As String = ds.Tables(0).Rows(0)("ToDate") & ""
-            If strFrom = "" Then Return FnFail("V013", strLang, "From date")
-            If strTo = "" Then Return FnFail("V013", strLang, "To date")
-            If String.CompareOrdinal(strTo, strFrom) < 0 Then Return FnFail("V002", strLang, "To date")
+            If String.CompareOrdinal(ds.Tables(0).Rows(0)("ToDate") & "", ds.Tables(0).Rows(0)("FromDate") & "") < 0 Then Return FnFail("V002", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "To date")
             Return {"-1", ""}
         End Function
     End Class

@@ -7,13 +7,12 @@ Namespace DAL_SysAdmin
     ''' FromDate and ToDate.
     ''' </summary>
     Public Class clsDAL_UserLeaveBlock
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Protected objtxn As New DAComCon
+        Protected objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
 
         ''' <summary>"-1" and the user's UsrName, EmpId, BrId and DefaultRoleId, or "0" and an empty table.</summary>
         Public Function FnUsergetdata(ByVal StrUnqId As String, ByVal strUsrId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""UsrName"", ""EmpId"", ""BrId"", ""DefaultRoleId"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId)
-            Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
+            Return FnRtnRow(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""UsrName"", ""EmpId"", ""BrId"", ""DefaultRoleId"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId))
         End Function
 
         ''' <summary>
@@ -31,6 +30,11 @@ Namespace DAL_SysAdmin
                 Return {"0", ""}
             End Try
             Return {"-1", ""}
+        End Function
+
+        ''' <summary>"-1" and the rows when there are any, else "0" and the empty table.</summary>
+        Protected Function FnRtnRow(ByVal ds As DataSet) As String()
+            Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
         End Function
     End Class
 End Namespace

@@ -1,20 +1,17 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the user leave unblock screen: lifts a user's open leave block
     ''' (SAM_tUsrLeaveBlock, BlockStatus "B" becomes "U") and unblocks the user (SAM_tUsr.Blocked "N").
     ''' </summary>
     Public Class clsDAL_UserLeaveUnBlock
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Inherits clsDAL_UserLeaveBlock
 
         ''' <summary>
         ''' "-1" and the user (UsrName, EmpId, BrId, DefaultRoleId, Blocked) with the open leave block
         ''' (FromDate, ToDate, BlockStatus), or "0" and an empty table when the user has none.
         ''' </summary>
         Public Function FnUsergetdataLeaveUser(ByVal StrUnqId As String, ByVal strUsrId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT u.""UsrName"", u.""EmpId"", u.""BrId"", u.""DefaultRoleId"", b.""FromDate"", b.""ToDate"", b.""BlockStatus"", u.""Blocked"" FROM ""SAM_tUsr"" u JOIN ""SAM_tUsrLeaveBlock"" b ON b.""UsrId"" = u.""UsrId"" AND b.""BlockStatus"" = 'B' WHERE u.""UsrId"" = $1", strUsrId)
-            Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
+            Return FnRtnRow(objtxn.FuncExecuteDS(StrUnqId, "SELECT u.""UsrName"", u.""EmpId"", u.""BrId"", u.""DefaultRoleId"", b.""FromDate"", b.""ToDate"", b.""BlockStatus"", u.""Blocked"" FROM ""SAM_tUsr"" u JOIN ""SAM_tUsrLeaveBlock"" b ON b.""UsrId"" = u.""UsrId"" AND b.""BlockStatus"" = 'B' WHERE u.""UsrId"" = $1", strUsrId))
         End Function
 
         ''' <summary>
