@@ -3,7 +3,7 @@ Imports WELNONO.SAM.OM
 ''' <summary>The screens' requests on one user row (table SAM_tUsr, or SAM_tUsrLeaveBlock for the leave screens).</summary>
 Friend Module UserReq
     Friend Function FnUsrReq(ByVal StrMnu As String, ByVal StrTag As String, ByVal StrBy As String, ByVal StrUsr As String, Optional ByVal StrName As String = "Test user", Optional ByVal StrRole As String = "CLERK", Optional ByVal StrPKID As String = "") As String
-        Return FnReq("<SAM_tUsr><UsrID>" & StrUsr & "</UsrID><UsrName>" & StrName & "</UsrName><UsrRoleId_AssignValueApplicable/><UsrRoleId_AssignValueAvailable>" & StrRole & "|</UsrRoleId_AssignValueAvailable><DefaultRoleId>" & StrRole & "</DefaultRoleId><Lang>en-US</Lang><Blocked>N</Blocked><EmpId>E1</EmpId><DEmpId>Employee</DEmpId><KeyFields>BR01</KeyFields><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID><IsParent>false</IsParent></SAM_tUsr>" &
+        Return FnReq("<SAM_tUsr><UsrID>" & StrUsr & "</UsrID><UsrName>" & StrName & "</UsrName><BrId>BR01</BrId><UsrRoleId_AssignValueApplicable/><UsrRoleId_AssignValueAvailable>" & StrRole & "|</UsrRoleId_AssignValueAvailable><DefaultRoleId>" & StrRole & "</DefaultRoleId><Lang>en-US</Lang><Blocked>N</Blocked><EmpId>E1</EmpId><DEmpId>Employee</DEmpId><KeyFields>BR01</KeyFields><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID><IsParent>false</IsParent></SAM_tUsr>" &
                      "<SAM_tUsrSession><UsrId>" & StrUsr & "</UsrId><DUsrId>" & StrName & "</DUsrId></SAM_tUsrSession><TBLCONTROL><OprBrID/></TBLCONTROL>", FnEnt(StrMnu, StrTag, StrBy))
     End Function
 
@@ -57,6 +57,7 @@ Public Class UserAdminTests
         Assert.Equal("Y", FnUsr("SendtoEdit", StrUsr & "c"))
         Dim StrRet() As String = New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "U", "CHECKER", StrUsr & "c", "", "CLERK", FnPendingPKID("M_USRADM", StrUsr & "c")))
         Assert.Contains("<UsrName>After</UsrName>", StrRet(1))
+        Assert.Contains("<UsrName>After</UsrName>", New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "M", "MAKER", StrUsr & "c", ""))(1))
         Assert.Equal("P004", FnMsgCodes(FnSet("R", "CHECKER", StrUsr & "c")(1)))
         Assert.Equal("Before", FnUsr("UsrName", StrUsr & "c"))
         Assert.Null(FnPendingPKID("M_USRADM", StrUsr & "c"))

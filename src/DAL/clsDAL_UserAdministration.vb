@@ -3,9 +3,9 @@ Namespace SAM.DAL
     ''' <summary>
     ''' Data access of the user administration screen: the users (SAM_tUsr, keyed UsrId, with their
     ''' earlier versions in SAM_tUsr_H). The screen's user row is table SAM_tUsr with the columns
-    ''' UsrID, UsrName, UsrRoleId_AssignValueApplicable, UsrRoleId_AssignValueAvailable (the user's
-    ''' groups, each ID followed by |), DefaultRoleId, Lang, Blocked, EmpId, DEmpId and KeyFields
-    ''' (the branch a new user belongs to).
+    ''' UsrID, UsrName, BrId (the user's branch; KeyFields, the maker's, where it is empty),
+    ''' UsrRoleId_AssignValueApplicable, UsrRoleId_AssignValueAvailable (the user's groups, each ID
+    ''' followed by |), DefaultRoleId, Lang, Blocked, EmpId and DEmpId.
     ''' </summary>
     Public Class clsDAL_UserAdministration
         Protected objtxn As New DAComCon
@@ -18,7 +18,7 @@ Namespace SAM.DAL
         ''' <summary>The columns of the screen's user row, as the user fetches select them.</summary>
         Protected Overridable ReadOnly Property StrSelCols As String
             Get
-                Return """UsrId"" AS ""UsrID"", ""UsrName"", '' AS ""UsrRoleId_AssignValueApplicable"", '' AS ""UsrRoleId_AssignValueAvailable"", ""DefaultRoleId"", ""Lang"", ""Blocked"", ""EmpId"", ""DEmpId"""
+                Return """UsrId"" AS ""UsrID"", ""UsrName"", ""BrId"", '' AS ""UsrRoleId_AssignValueApplicable"", '' AS ""UsrRoleId_AssignValueAvailable"", ""DefaultRoleId"", ""Lang"", ""Blocked"", ""EmpId"", ""DEmpId"""
             End Get
         End Property
 
@@ -36,7 +36,7 @@ Namespace SAM.DAL
             Try
                 objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""BrId"", ""DefaultRoleId"", ""UsrGroups"", ""Lang"", ""Blocked"", ""EmpId"", ""DEmpId"", ""Approve"", ""Reject"", ""SendtoEdit"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") " &
                                            "VALUES ($1, $2, $3, $4, $5, $6, COALESCE($7, 'N'), $8, $9, $10, 'N', CASE WHEN $10 = 'Y' THEN 'N' ELSE 'Y' END, $11, $12, $11, $12, $13, $14)",
-                                           dr("UsrID"), FnVal(dr, "UsrName"), FnVal(dr, "KeyFields"), FnVal(dr, "DefaultRoleId"), FnVal(dr, "UsrRoleId_AssignValueAvailable"), FnVal(dr, "Lang"), FnVal(dr, "Blocked"), FnVal(dr, "EmpId"), FnVal(dr, "DEmpId"), strApprove,
+                                           dr("UsrID"), FnVal(dr, "UsrName"), If(FnVal(dr, "BrId"), FnVal(dr, "KeyFields")), FnVal(dr, "DefaultRoleId"), FnVal(dr, "UsrRoleId_AssignValueAvailable"), FnVal(dr, "Lang"), FnVal(dr, "Blocked"), FnVal(dr, "EmpId"), FnVal(dr, "DEmpId"), strApprove,
                                            objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId"), objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt"), FnVal(dr, "LstApprvdBy"), FnVal(dr, "LstApprvdDt"))
             Catch ex As Npgsql.PostgresException When ex.SqlState = Npgsql.PostgresErrorCodes.UniqueViolation
                 strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "V023", "Validation", objXMLMsg.FnGetMsg("V023", strLang, "User " & dr("UsrID"), "", ""), "")
@@ -71,9 +71,9 @@ Namespace SAM.DAL
                 End If
                 Dim ObjModBy As Object = If(strReject = "Y", FnVal(dr, "CrtdBy"), FnVal(dr, "LSTMODBY"))
                 Dim ObjModDt As Object = If(strReject = "Y", FnVal(dr, "CrtdDt"), FnVal(dr, "LSTMODDT"))
-                IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsr"" SET ""UsrName"" = $2, ""DefaultRoleId"" = $3, ""UsrGroups"" = $4, ""Lang"" = $5, ""Blocked"" = COALESCE($6, ""Blocked""), ""EmpId"" = $7, ""DEmpId"" = $8, ""LstModBy"" = $9, ""LstModDt"" = $10, ""SendtoEdit"" = 'N', " &
+                IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tUsr"" SET ""UsrName"" = $2, ""DefaultRoleId"" = $3, ""UsrGroups"" = $4, ""Lang"" = $5, ""Blocked"" = COALESCE($6, ""Blocked""), ""EmpId"" = $7, ""DEmpId"" = $8, ""LstModBy"" = $9, ""LstModDt"" = $10, ""BrId"" = COALESCE($14, ""BrId""), ""SendtoEdit"" = 'N', " &
                                                      """Approve"" = CASE WHEN $11 = 'Y' THEN 'Y' ELSE ""Approve"" END, ""Reject"" = CASE WHEN $11 = 'Y' THEN 'N' ELSE ""Reject"" END, ""LstApprvdBy"" = CASE WHEN $11 = 'Y' THEN $12 ELSE ""LstApprvdBy"" END, ""LstApprvdDt"" = CASE WHEN $11 = 'Y' THEN $13 ELSE ""LstApprvdDt"" END WHERE ""UsrId"" = $1",
-                                                     dr("UsrID"), FnVal(dr, "UsrName"), FnVal(dr, "DefaultRoleId"), FnVal(dr, "UsrRoleId_AssignValueAvailable"), FnVal(dr, "Lang"), FnVal(dr, "Blocked"), FnVal(dr, "EmpId"), FnVal(dr, "DEmpId"), ObjModBy, ObjModDt, strReject, strUsrId, strLogDt)
+                                                     dr("UsrID"), FnVal(dr, "UsrName"), FnVal(dr, "DefaultRoleId"), FnVal(dr, "UsrRoleId_AssignValueAvailable"), FnVal(dr, "Lang"), FnVal(dr, "Blocked"), FnVal(dr, "EmpId"), FnVal(dr, "DEmpId"), ObjModBy, ObjModDt, strReject, strUsrId, strLogDt, FnVal(dr, "BrId"))
             End If
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
