@@ -6,6 +6,24 @@ Namespace SAM.DAL
         Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
 
         ' Menus, menu trees and role rights.
+        ''' <summary>
+        ''' The approved menus as the screens' tree: &lt;TREE&gt;&lt;NODE id parent text value/&gt;...&lt;/TREE&gt;,
+        ''' one NODE a menu in tree order, parent "" at the top. A node's value is
+        ''' "MnuId#HLevel#MnuType", so the node the user picks names the parent of a new menu first.
+        ''' </summary>
+        Public Function FnGetXMlTreeData(ByVal StrUnqId As String) As String
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""MnuId"" AS ""id"", ""HLevel"" AS ""parent"", ""MnuName"" AS ""text"", ""MnuId"" || '#' || ""HLevel"" || '#' || ""MnuType"" AS ""value"" FROM ""SAM_tMenu"" WHERE ""Approve"" = 'Y' ORDER BY ""HLevel"", ""MenuSlNo"", ""MnuId""")
+            ds.DataSetName = "TREE"
+            ds.Tables(0).TableName = "NODE"
+            Return objTDll.FnXMLInAttrFrmt(ds)
+        End Function
+
+        ''' <summary>The name of the menu, or "" when there is no such menu.</summary>
+        Public Function GetMnuName(ByVal StrUnqId As String, ByVal StrMnuId As String) As String
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""MnuName"" FROM ""SAM_tMenu"" WHERE ""MnuId"" = $1", StrMnuId)
+            If ds.Tables(0).Rows.Count = 0 Then Return ""
+            Return ds.Tables(0).Rows(0)(0) & ""
+        End Function
 
         ' Users, their groups and user rights.
 

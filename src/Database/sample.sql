@@ -10,6 +10,19 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- == issue 5 ==
 
 -- == issue 6 ==
+-- The menu tree: M_SAM holds the bank, data source and the six screens of roles, rights, menus,
+-- screens, UI mapping and business operations (each needs one approval and keeps history).
+UPDATE "SAM_tMenu" SET "HLevel" = 'M_SAM', "MenuSlNo" = '1' WHERE "MnuId" IN ('M_BANK', 'M_DATASRC');
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory", "HLevel", "MnuType", "MenuSlNo") VALUES
+    ('M_SAM', 'System administration', 0, 'N', '', 'M', '1'),
+    ('M_ROLE', 'Roles', 1, 'Y', 'M_SAM', 'S', '2'),
+    ('M_ROLEPRV', 'Role rights', 1, 'Y', 'M_SAM', 'S', '3'),
+    ('M_MENU', 'Menus', 1, 'Y', 'M_SAM', 'S', '4'),
+    ('M_SCREEN', 'Screens', 1, 'Y', 'M_SAM', 'S', '5'),
+    ('M_UIMAP', 'UI mapping', 1, 'Y', 'M_SAM', 'S', '6'),
+    ('M_BUSOPR', 'Business operations', 1, 'Y', 'M_SAM', 'S', '7');
+INSERT INTO "SAM_tOprtnMst" VALUES ('N', 'New'), ('M', 'Modify'), ('D', 'Delete'), ('V', 'View'), ('A', 'Approve'), ('R', 'Reject');
+INSERT INTO "SAM_tMnuOprtn" SELECT "MnuId", "OprtnId" FROM "SAM_tMenu", "SAM_tOprtnMst" WHERE "MnuType" = 'S';
 
 -- == issue 7 ==
 

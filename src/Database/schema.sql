@@ -6,7 +6,27 @@ CREATE TABLE "SAM_tMenu" (
     "MnuId" varchar(40) PRIMARY KEY,
     "MnuName" varchar(200),
     "ApprvLvls" integer NOT NULL DEFAULT 0,     -- approvals a change needs; 0: none
-    "IsHistory" varchar(1) NOT NULL DEFAULT 'N' -- Y: the menu keeps its records' history
+    "IsHistory" varchar(1) NOT NULL DEFAULT 'N', -- Y: the menu keeps its records' history
+    -- The menu tree (owner: issue 6, menu master): the parent menu, "M" for a menu that holds
+    -- others or "S" for one that opens a screen, the order under the parent; a row inserted with
+    -- only the columns above stands approved at the top of the tree.
+    "HLevel" varchar(40) NOT NULL DEFAULT '',
+    "MnuType" varchar(1) NOT NULL DEFAULT 'S',
+    "ScrId" varchar(40),
+    "ProgramName" varchar(200),
+    "HelpPath" varchar(200),
+    "MenuSlNo" varchar(20),
+    "Acronym" varchar(40),
+    "BrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 CREATE TABLE "SAM_tUnAuth" (
@@ -135,6 +155,24 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 5 ==
 
 -- == issue 6 ==
+-- Menu history (SAM_tMenu before each approved change, with its operations), the operations a
+-- menu can offer (N new, M modify, A approve ...) and the ones each menu offers.
+CREATE TABLE "SAM_tMenu_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tMenu",
+    "Oprtns" text
+);
+
+CREATE TABLE "SAM_tOprtnMst" (
+    "OprtnId" varchar(10) PRIMARY KEY,
+    "OprtnName" varchar(100)
+);
+
+CREATE TABLE "SAM_tMnuOprtn" (
+    "MnuId" varchar(40) NOT NULL,
+    "OprtnId" varchar(10) NOT NULL REFERENCES "SAM_tOprtnMst",
+    PRIMARY KEY ("MnuId", "OprtnId")
+);
 
 -- == issue 7 ==
 
