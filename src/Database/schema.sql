@@ -174,6 +174,27 @@ CREATE TABLE "SAM_tMnuOprtn" (
     PRIMARY KEY ("MnuId", "OprtnId")
 );
 
+-- Roles (UsrRoleID; KeyFields the maker's branch) with their history.
+CREATE TABLE "SAM_tRole" (
+    "UsrRoleID" varchar(40) PRIMARY KEY,
+    "Description" varchar(200),
+    "KeyFields" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tRole_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tRole"
+);
+
 -- == issue 7 ==
 
 -- == issue 8 ==
