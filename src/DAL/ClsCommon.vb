@@ -25,6 +25,22 @@ Namespace SAM.DAL
             Return ds.Tables(0).Rows(0)(0) & ""
         End Function
 
+        ''' <summary>The operations the role holds on the menu, as a list "M~Modify|N~New" ("" for none).</summary>
+        Public Function FuncRoleMenuOperations(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrRoleId As String) As String
+            Return FnRoleOprtns(StrUnqId, StrMnuId, StrRoleId, "")
+        End Function
+
+        ''' <summary>The operations the menu offers that the role does not hold, as a list "A~Approve|V~View".</summary>
+        Public Function FuncOtherRoleMenuOperations(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrRoleId As String) As String
+            Return FnRoleOprtns(StrUnqId, StrMnuId, StrRoleId, "NOT")
+        End Function
+
+        Private Function FnRoleOprtns(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrRoleId As String, ByVal StrNot As String) As String
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT string_agg(o.""OprtnId"" || '~' || o.""OprtnName"", '|' ORDER BY o.""OprtnId"") FROM ""SAM_tMnuOprtn"" mo JOIN ""SAM_tOprtnMst"" o ON o.""OprtnId"" = mo.""OprtnId"" " &
+                                                     "WHERE mo.""MnuId"" = $1 AND " & StrNot & " EXISTS (SELECT 1 FROM ""SAM_tRoleMnuOprtn"" r WHERE r.""UserRoleId"" = $2 AND r.""MnuId"" = mo.""MnuId"" AND r.""OprtnId"" = mo.""OprtnId"")", StrMnuId, StrRoleId)
+            Return ds.Tables(0).Rows(0)(0) & ""
+        End Function
+
         ' Users, their groups and user rights.
 
     End Class

@@ -23,6 +23,15 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory", "HLevel",
     ('M_BUSOPR', 'Business operations', 1, 'Y', 'M_SAM', 'S', '7');
 INSERT INTO "SAM_tOprtnMst" VALUES ('N', 'New'), ('M', 'Modify'), ('D', 'Delete'), ('V', 'View'), ('A', 'Approve'), ('R', 'Reject');
 INSERT INTO "SAM_tMnuOprtn" SELECT "MnuId", "OprtnId" FROM "SAM_tMenu", "SAM_tOprtnMst" WHERE "MnuType" = 'S';
+INSERT INTO "SAM_tRole" ("UsrRoleID", "Description", "KeyFields", "CrtdBy", "CrtdDt") VALUES
+    ('ADMIN', 'System administrators', 'BR01', 'SYSTEM', '2026-12-14'), ('TELLER', 'Tellers', 'BR01', 'SYSTEM', '2026-12-14');
+-- ADMIN may do everything on the six screens of roles, rights, menus, screens, UI mapping and
+-- business operations; TELLER may open the data source screen.
+INSERT INTO "SAM_tRolePrvlg" ("UserRoleId", "MnuId", "BrId", "CrtdBy", "CrtdDt")
+    SELECT 'ADMIN', "MnuId", 'BR01', 'SYSTEM', '2026-12-14' FROM "SAM_tMenu" WHERE "MnuId" IN ('M_ROLE', 'M_ROLEPRV', 'M_MENU', 'M_SCREEN', 'M_UIMAP', 'M_BUSOPR')
+    UNION ALL SELECT 'TELLER', 'M_DATASRC', 'BR01', 'SYSTEM', '2026-12-14';
+INSERT INTO "SAM_tRoleMnuOprtn" SELECT p."UserRoleId", p."MnuId", mo."OprtnId" FROM "SAM_tRolePrvlg" p JOIN "SAM_tMnuOprtn" mo ON mo."MnuId" = p."MnuId"
+    WHERE p."UserRoleId" = 'ADMIN' OR mo."OprtnId" IN ('N', 'V');
 
 -- == issue 7 ==
 

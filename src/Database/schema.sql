@@ -195,6 +195,44 @@ CREATE TABLE "SAM_tRole_H" (
     LIKE "SAM_tRole"
 );
 
+-- A role's rights on a menu: the record (its approval state, keyed UserRoleId|MnuId) and the
+-- operations it grants. Rights count once the record is approved ("Approve" = 'Y'); the history
+-- keeps each approved record before a change, its operations as a list "N|M".
+CREATE TABLE "SAM_tRolePrvlg" (
+    "UserRoleId" varchar(40) NOT NULL,
+    "MnuId" varchar(40) NOT NULL,
+    "BrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("UserRoleId", "MnuId")
+);
+
+CREATE TABLE "SAM_tRoleMnuOprtn" (
+    "UserRoleId" varchar(40) NOT NULL,
+    "MnuId" varchar(40) NOT NULL,
+    "OprtnId" varchar(10) NOT NULL,
+    PRIMARY KEY ("UserRoleId", "MnuId", "OprtnId"),
+    FOREIGN KEY ("UserRoleId", "MnuId") REFERENCES "SAM_tRolePrvlg" ON DELETE CASCADE
+);
+
+CREATE TABLE "SAM_tRolePrvlg_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tRolePrvlg",
+    "Oprtns" text
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('SAMROLE', 'SELECT "UsrRoleID", "Description" FROM "SAM_tRole" WHERE "Approve" = ''Y'' ORDER BY "UsrRoleID"'),
+    ('SAMMENU', 'SELECT "MnuId", "MnuName" FROM "SAM_tMenu" WHERE "Approve" = ''Y'' AND "MnuType" = ''S'' ORDER BY "MnuId"'),
+    ('SAMOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tOprtnMst" ORDER BY "OprtnId"');
+
 -- == issue 7 ==
 
 -- == issue 8 ==
