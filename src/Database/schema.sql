@@ -85,7 +85,24 @@ CREATE TABLE "SAM_tBanksysInit" (
 -- Screen data source: screens, their fields, business operations and their heads.
 CREATE TABLE "SAM_tScrMst" (
     "ScrID" varchar(40) PRIMARY KEY,
-    "ScrName" varchar(200)
+    "ScrName" varchar(200),
+    -- The screen master (owner: issue 6): its table, schema text, key fields, approval levels,
+    -- base table and product; a row inserted with only the columns above stands approved.
+    "TblName" varchar(100),
+    "SchTxt" text,
+    "KeyFlds" varchar(400),
+    "ApprvLvl" varchar(10),
+    "BaseTbl" varchar(100),
+    "PrdID" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 CREATE TABLE "SAM_tScrFldMst" (
@@ -226,6 +243,12 @@ CREATE TABLE "SAM_tRolePrvlg_H" (
     "HistPKID" serial PRIMARY KEY,
     LIKE "SAM_tRolePrvlg",
     "Oprtns" text
+);
+
+-- Screen master history.
+CREATE TABLE "SAM_tScrMst_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tScrMst"
 );
 
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
