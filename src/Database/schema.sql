@@ -6,7 +6,27 @@ CREATE TABLE "SAM_tMenu" (
     "MnuId" varchar(40) PRIMARY KEY,
     "MnuName" varchar(200),
     "ApprvLvls" integer NOT NULL DEFAULT 0,     -- approvals a change needs; 0: none
-    "IsHistory" varchar(1) NOT NULL DEFAULT 'N' -- Y: the menu keeps its records' history
+    "IsHistory" varchar(1) NOT NULL DEFAULT 'N', -- Y: the menu keeps its records' history
+    -- The menu tree (owner: issue 6, menu master): the parent menu, "M" for a menu that holds
+    -- others or "S" for one that opens a screen, the order under the parent; a row inserted with
+    -- only the columns above stands approved at the top of the tree.
+    "HLevel" varchar(40) NOT NULL DEFAULT '',
+    "MnuType" varchar(1) NOT NULL DEFAULT 'S',
+    "ScrId" varchar(40),
+    "ProgramName" varchar(200),
+    "HelpPath" varchar(200),
+    "MenuSlNo" varchar(20),
+    "Acronym" varchar(40),
+    "BrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 CREATE TABLE "SAM_tUnAuth" (
@@ -65,7 +85,24 @@ CREATE TABLE "SAM_tBanksysInit" (
 -- Screen data source: screens, their fields, business operations and their heads.
 CREATE TABLE "SAM_tScrMst" (
     "ScrID" varchar(40) PRIMARY KEY,
-    "ScrName" varchar(200)
+    "ScrName" varchar(200),
+    -- The screen master (owner: issue 6): its table, schema text, key fields, approval levels,
+    -- base table and product; a row inserted with only the columns above stands approved.
+    "TblName" varchar(100),
+    "SchTxt" text,
+    "KeyFlds" varchar(400),
+    "ApprvLvl" varchar(10),
+    "BaseTbl" varchar(100),
+    "PrdID" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 CREATE TABLE "SAM_tScrFldMst" (
@@ -177,6 +214,89 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('USRLEAVEBLK', 'SELECT b."UsrId", u."UsrName", b."FromDate", b."ToDate" FROM "SAM_tUsrLeaveBlock" b JOIN "SAM_tUsr" u USING ("UsrId") WHERE b."BlockStatus" = ''B'' ORDER BY b."UsrId"');
 
 -- == issue 6 ==
+-- Menu history (SAM_tMenu before each approved change, with its operations), the operations a
+-- menu can offer (N new, M modify, A approve ...) and the ones each menu offers.
+CREATE TABLE "SAM_tMenu_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tMenu",
+    "Oprtns" text
+);
+
+CREATE TABLE "SAM_tOprtnMst" (
+    "OprtnId" varchar(10) PRIMARY KEY,
+    "OprtnName" varchar(100)
+);
+
+CREATE TABLE "SAM_tMnuOprtn" (
+    "MnuId" varchar(40) NOT NULL,
+    "OprtnId" varchar(10) NOT NULL REFERENCES "SAM_tOprtnMst",
+    PRIMARY KEY ("MnuId", "OprtnId")
+);
+
+-- Roles (UsrRoleID; KeyFields the maker's branch) with their history.
+CREATE TABLE "SAM_tRole" (
+    "UsrRoleID" varchar(40) PRIMARY KEY,
+    "Description" varchar(200),
+    "KeyFields" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tRole_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tRole"
+);
+
+-- A role's rights on a menu: the record (its approval state, keyed UserRoleId|MnuId) and the
+-- operations it grants. Rights count once the record is approved ("Approve" = 'Y'); the history
+-- keeps each approved record before a change, its operations as a list "N|M".
+CREATE TABLE "SAM_tRolePrvlg" (
+    "UserRoleId" varchar(40) NOT NULL,
+    "MnuId" varchar(40) NOT NULL,
+    "BrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("UserRoleId", "MnuId")
+);
+
+CREATE TABLE "SAM_tRoleMnuOprtn" (
+    "UserRoleId" varchar(40) NOT NULL,
+    "MnuId" varchar(40) NOT NULL,
+    "OprtnId" varchar(10) NOT NULL,
+    PRIMARY KEY ("UserRoleId", "MnuId", "OprtnId"),
+    FOREIGN KEY ("UserRoleId", "MnuId") REFERENCES "SAM_tRolePrvlg" ON DELETE CASCADE
+);
+
+CREATE TABLE "SAM_tRolePrvlg_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tRolePrvlg",
+    "Oprtns" text
+);
+
+-- Screen master history.
+CREATE TABLE "SAM_tScrMst_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tScrMst"
+);
+
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('SAMROLE', 'SELECT "UsrRoleID", "Description" FROM "SAM_tRole" WHERE "Approve" = ''Y'' ORDER BY "UsrRoleID"'),
+    ('SAMMENU', 'SELECT "MnuId", "MnuName" FROM "SAM_tMenu" WHERE "Approve" = ''Y'' AND "MnuType" = ''S'' ORDER BY "MnuId"'),
+    ('SAMOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tOprtnMst" ORDER BY "OprtnId"');
 
 -- == issue 7 ==
 
