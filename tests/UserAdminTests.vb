@@ -2,7 +2,7 @@ Imports WELNONO.SAM.OM
 
 ''' <summary>The screens' requests on one user row (table SAM_tUsr, or SAM_tUsrLeaveBlock for the leave screens).</summary>
 Friend Module UserReq
-    Friend Function FnUsrReq(ByVal StrMnu As String, ByVal StrTag As String, ByVal StrBy As String, ByVal StrUsr As String, Optional ByVal StrName As String = "Test user", Optional ByVal StrRole As String = "CLERK", Optional ByVal StrPKID As String = "") As String
+    Friend Function FnUsrReq(ByVal StrMnu As String, ByVal StrTag As String, ByVal StrBy As String, ByVal StrUsr As String, Optional ByVal StrName As String = "Test user", Optional ByVal StrRole As String = "TELLER", Optional ByVal StrPKID As String = "") As String
         Return FnReq("<SAM_tUsr><UsrID>" & StrUsr & "</UsrID><UsrName>" & StrName & "</UsrName><BrId>BR01</BrId><UsrRoleId_AssignValueApplicable/><UsrRoleId_AssignValueAvailable>" & StrRole & "|</UsrRoleId_AssignValueAvailable><DefaultRoleId>" & StrRole & "</DefaultRoleId><Lang>en-US</Lang><Blocked>N</Blocked><EmpId>E1</EmpId><DEmpId>Employee</DEmpId><KeyFields>BR01</KeyFields><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID><IsParent>false</IsParent></SAM_tUsr>" &
                      "<SAM_tUsrSession><UsrId>" & StrUsr & "</UsrId><DUsrId>" & StrName & "</DUsrId></SAM_tUsrSession><TBLCONTROL><OprBrID/></TBLCONTROL>", FnEnt(StrMnu, StrTag, StrBy))
     End Function
@@ -29,7 +29,7 @@ Public Class UserAdminTests
     Private ReadOnly StrUsr As String = "UA" & StrRun
 
     Private Function FnSet(ByVal StrTag As String, ByVal StrBy As String, ByVal StrId As String, Optional ByVal StrName As String = "Test user", Optional ByVal StrPKID As String = "") As String()
-        Return New OM_UserAdmin().FnSetToDB(FnUsrReq("M_USRADM", StrTag, StrBy, StrId, StrName, "CLERK", StrPKID), "false")
+        Return New OM_UserAdmin().FnSetToDB(FnUsrReq("M_USRADM", StrTag, StrBy, StrId, StrName, "TELLER", StrPKID), "false")
     End Function
 
     <Fact>
@@ -40,7 +40,7 @@ Public Class UserAdminTests
         Assert.Equal("P003", FnMsgCodes(FnSet("A", "CHECKER", StrUsr & "a")(1)))
         Assert.Equal("Y", FnUsr("Approve", StrUsr & "a"))
         Assert.Equal("CHECKER", FnUsr("LstApprvdBy", StrUsr & "a"))
-        Assert.Equal("CLERK|", FnUsr("UsrGroups", StrUsr & "a"))
+        Assert.Equal("TELLER|", FnUsr("UsrGroups", StrUsr & "a"))
     End Sub
 
     <Fact>
@@ -55,7 +55,7 @@ Public Class UserAdminTests
         FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Before')", StrUsr & "c")
         Assert.Equal("P001", FnMsgCodes(FnSet("MC", "MAKER", StrUsr & "c", "After")(1)))
         Assert.Equal("Y", FnUsr("SendtoEdit", StrUsr & "c"))
-        Dim StrRet() As String = New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "U", "CHECKER", StrUsr & "c", "", "CLERK", FnPendingPKID("M_USRADM", StrUsr & "c")))
+        Dim StrRet() As String = New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "U", "CHECKER", StrUsr & "c", "", "TELLER", FnPendingPKID("M_USRADM", StrUsr & "c")))
         Assert.Contains("<UsrName>After</UsrName>", StrRet(1))
         Assert.Contains("<UsrName>After</UsrName>", New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "M", "MAKER", StrUsr & "c", ""))(1))
         Assert.Equal("P004", FnMsgCodes(FnSet("R", "CHECKER", StrUsr & "c")(1)))
@@ -65,23 +65,23 @@ Public Class UserAdminTests
 
     <Fact>
     Public Sub AnApprovedChangeKeepsTheEarlierVersionAndIsViewed()
-        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""UsrGroups"") VALUES ($1, 'Before', 'OFFICER|')", StrUsr & "d")
+        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""UsrGroups"") VALUES ($1, 'Before', 'ADMIN|')", StrUsr & "d")
         FnSet("MC", "MAKER", StrUsr & "d", "After")
         FnSet("A", "CHECKER", StrUsr & "d")
         Dim StrRet() As String = New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "V", "CHECKER", StrUsr & "d"))
         Assert.Contains("<UsrName>After</UsrName>", StrRet(1))
-        Assert.Contains("<UsrRoleId_AssignValueAvailable>CLERK|</UsrRoleId_AssignValueAvailable>", StrRet(1))
+        Assert.Contains("<UsrRoleId_AssignValueAvailable>TELLER|</UsrRoleId_AssignValueAvailable>", StrRet(1))
         Dim StrHist As String = CStr(FnSql("SELECT ""HistPKID""::text FROM ""SAM_tUsr_H"" WHERE ""UsrId"" = $1", StrUsr & "d"))
-        StrRet = New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "H", "CHECKER", StrUsr & "d", "", "CLERK", StrHist))
+        StrRet = New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "H", "CHECKER", StrUsr & "d", "", "TELLER", StrHist))
         Assert.Contains("<UsrName>Before</UsrName>", StrRet(1))
-        Assert.Contains("<UsrRoleId_AssignValueAvailable>OFFICER|</UsrRoleId_AssignValueAvailable>", StrRet(1))
+        Assert.Contains("<UsrRoleId_AssignValueAvailable>ADMIN|</UsrRoleId_AssignValueAvailable>", StrRet(1))
     End Sub
 
     <Fact>
     Public Sub ADraftIsFetchedAndConfirmed()
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", StrUsr & "e", "Drafted")(1)))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"")::text FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrUsr & "e"))
-        Assert.Contains("<UsrName>Drafted</UsrName>", New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "G", "MAKER", "", "", "CLERK", StrPKID))(1))
+        Assert.Contains("<UsrName>Drafted</UsrName>", New OM_UserAdmin().FnFetchFrmDB(FnUsrReq("M_USRADM", "G", "MAKER", "", "", "TELLER", StrPKID))(1))
         Assert.Equal("P006", FnMsgCodes(FnSet("GC", "MAKER", StrUsr & "e", "Drafted", StrPKID)(1)))
         Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tDraft"" WHERE ""PKID""::text = $1", StrPKID))
         Assert.Equal("Drafted", FnUsr("UsrName", StrUsr & "e"))
@@ -103,13 +103,13 @@ Public Class UserRoleChngTests
 
     <Fact>
     Public Sub ARoleChangeNeedsARoleAndASecondUsersApproval()
-        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""DefaultRoleId"") VALUES ($1, 'Role user', 'CLERK')", StrUsr)
+        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""DefaultRoleId"") VALUES ($1, 'Role user', 'TELLER')", StrUsr)
         Assert.Equal("V013", FnMsgCodes(New OM_UserRoleChng().FnSetToDB(FnUsrReq("M_USRROLE", "MC", "MAKER", StrUsr, "Role user", ""), "false")(1)))
-        Assert.Equal("P001", FnMsgCodes(New OM_UserRoleChng().FnSetToDB(FnUsrReq("M_USRROLE", "MC", "MAKER", StrUsr, "Role user", "OFFICER"), "false")(1)))
-        Assert.Equal("CLERK", FnUsr("DefaultRoleId", StrUsr))
+        Assert.Equal("P001", FnMsgCodes(New OM_UserRoleChng().FnSetToDB(FnUsrReq("M_USRROLE", "MC", "MAKER", StrUsr, "Role user", "ADMIN"), "false")(1)))
+        Assert.Equal("TELLER", FnUsr("DefaultRoleId", StrUsr))
         Assert.Equal("P003", FnMsgCodes(New OM_UserRoleChng().FnSetToDB(FnUsrReq("M_USRROLE", "A", "CHECKER", StrUsr), "false")(1)))
-        Assert.Equal("OFFICER", FnUsr("DefaultRoleId", StrUsr))
-        Assert.Equal("OFFICER|", FnUsr("UsrGroups", StrUsr))
+        Assert.Equal("ADMIN", FnUsr("DefaultRoleId", StrUsr))
+        Assert.Equal("ADMIN|", FnUsr("UsrGroups", StrUsr))
     End Sub
 End Class
 

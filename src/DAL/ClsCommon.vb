@@ -43,13 +43,13 @@ Namespace SAM.DAL
 
         ' Users, their groups and user rights.
         ''' <summary>
-        ''' The groups (roles) of the user given, each followed by |; with no user, every group that
-        ''' a user has or takes as default role.
+        ''' The groups (roles) of the user given, each followed by |; with no user, every approved
+        ''' role (SAM_tRole).
         ''' </summary>
         Public Function FuncUserGroups(ByVal StrUnqId As String, Optional ByVal strUsrId As String = Nothing) As String
             Dim ds As DataSet
             If strUsrId Is Nothing Then
-                ds = objtxn.FuncExecuteDS(StrUnqId, "SELECT string_agg(g, '|' ORDER BY g) || '|' FROM (SELECT DISTINCT g FROM ""SAM_tUsr"", unnest(string_to_array(""UsrGroups"", '|') || ""DefaultRoleId"") g WHERE g <> '') x")
+                ds = objtxn.FuncExecuteDS(StrUnqId, "SELECT string_agg(""UsrRoleID"", '|' ORDER BY ""UsrRoleID"") || '|' FROM ""SAM_tRole"" WHERE ""Approve"" = 'Y'")
             Else
                 ds = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""UsrGroups"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", strUsrId)
             End If

@@ -11,9 +11,9 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 -- Users (U1 has a session open), and the menus of the user screens; changes to users, roles,
 -- leave blocks and user rights need one approval.
 INSERT INTO "SAM_tUsr" ("UsrId", "UsrName", "BrId", "DefaultRoleId", "UsrGroups", "Lang", "EmpId", "DEmpId", "LogInStatus", "LogInTime", "CrtdBy", "CrtdDt")
-VALUES ('U1', 'First user', 'BR01', 'CLERK', 'CLERK|', 'en-US', 'E001', 'First employee', 'Y', '2026-12-14 09:30', 'AUTO', '2026-12-14'),
-       ('CHECKER', 'Checker', 'BR01', 'OFFICER', 'OFFICER|CLERK|', 'en-US', 'E002', 'Second employee', 'N', NULL, 'AUTO', '2026-12-14'),
-       ('MAKER', 'Maker', 'BR01', 'CLERK', 'CLERK|', 'en-US', 'E003', 'Third employee', 'N', NULL, 'AUTO', '2026-12-14');
+VALUES ('U1', 'First user', 'BR01', 'TELLER', 'TELLER|', 'en-US', 'E001', 'First employee', 'Y', '2026-12-14 09:30', 'AUTO', '2026-12-14'),
+       ('CHECKER', 'Checker', 'BR01', 'ADMIN', 'ADMIN|TELLER|', 'en-US', 'E002', 'Second employee', 'N', NULL, 'AUTO', '2026-12-14'),
+       ('MAKER', 'Maker', 'BR01', 'TELLER', 'TELLER|', 'en-US', 'E003', 'Third employee', 'N', NULL, 'AUTO', '2026-12-14');
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
     ('M_USRADM', 'User administration', 1, 'Y'), ('M_FLOGOUT', 'Force logout', 0, 'N'),
     ('M_LVBLK', 'User leave block', 1, 'N'), ('M_LVUNBLK', 'User leave unblock', 1, 'N'),

@@ -158,8 +158,8 @@ CREATE TABLE "SAM_tUsr" (
     "UsrId" varchar(40) PRIMARY KEY,
     "UsrName" varchar(200),
     "BrId" varchar(40),                         -- the user's branch
-    "DefaultRoleId" varchar(40),                -- the user's role (a plain column until the roles table)
-    "UsrGroups" varchar(1000),                  -- the user's groups (roles), each ID followed by |
+    "DefaultRoleId" varchar(40),                -- the user's role (a role of SAM_tRole)
+    "UsrGroups" varchar(1000),                  -- the user's groups (roles of SAM_tRole), each ID followed by |
     "Lang" varchar(20),
     "Blocked" varchar(1) NOT NULL DEFAULT 'N',  -- Y: blocked, e.g. while on leave
     "EmpId" varchar(40),
