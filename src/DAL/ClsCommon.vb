@@ -57,6 +57,21 @@ Namespace SAM.DAL
             Return ds.Tables(0).Rows(0)(0) & ""
         End Function
 
+        ''' <summary>
+        ''' The operations the user's own rights grant on the menu, as a list "M~Modify|N~New" ("" for
+        ''' none); with StrNot "NOT", the operations the menu offers that they do not grant.
+        ''' </summary>
+        Public Function FuncUserMenuOperations(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrUserId As String, Optional ByVal StrNot As String = "") As String
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT string_agg(o.""OprtnId"" || '~' || o.""OprtnName"", '|' ORDER BY o.""OprtnId"") FROM ""SAM_tMnuOprtn"" mo JOIN ""SAM_tOprtnMst"" o ON o.""OprtnId"" = mo.""OprtnId"" " &
+                                                     "WHERE mo.""MnuId"" = $1 AND " & StrNot & " EXISTS (SELECT 1 FROM ""SAM_tUsrMnuOprtn"" u WHERE u.""UserId"" = $2 AND u.""MnuId"" = mo.""MnuId"" AND u.""OprtnId"" = mo.""OprtnId"")", StrMnuId, StrUserId)
+            Return ds.Tables(0).Rows(0)(0) & ""
+        End Function
+
+        ''' <summary>The operations the menu offers that the user's own rights do not grant, as a list "A~Approve|V~View".</summary>
+        Public Function FuncOtherUserMenuOperations(ByVal StrUnqId As String, ByVal StrMnuId As String, ByVal StrUserId As String) As String
+            Return FuncUserMenuOperations(StrUnqId, StrMnuId, StrUserId, "NOT")
+        End Function
+
         ''' <summary>The groups the user given does not have, each followed by |.</summary>
         Public Function FuncUserOthersGroups(ByVal StrUnqId As String, ByVal strUsrId As String) As String
             Return String.Concat(FuncUserGroups(StrUnqId).Split("|"c).Except(FuncUserGroups(StrUnqId, strUsrId).Split("|"c)).Select(Function(strG) strG & "|"))

@@ -208,8 +208,42 @@ CREATE TABLE "SAM_tUsrLeaveBlock" (
 );
 CREATE UNIQUE INDEX "SAM_tUsrLeaveBlock_Open" ON "SAM_tUsrLeaveBlock" ("UsrId") WHERE "BlockStatus" = 'B';
 
+-- A user's own rights on a menu: the record (its approval state, keyed UserId|MnuId) and the
+-- operations it grants (of those the menu offers, SAM_tMnuOprtn). Rights count once the record
+-- is approved; the history keeps each approved record before a change, its operations as "N|M".
+CREATE TABLE "SAM_tUsrPrvlg" (
+    "UserId" varchar(40) NOT NULL REFERENCES "SAM_tUsr" ON DELETE CASCADE,
+    "MnuId" varchar(40) NOT NULL,
+    "BrId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("UserId", "MnuId")
+);
+
+CREATE TABLE "SAM_tUsrMnuOprtn" (
+    "UserId" varchar(40) NOT NULL,
+    "MnuId" varchar(40) NOT NULL,
+    "OprtnId" varchar(10) NOT NULL,
+    PRIMARY KEY ("UserId", "MnuId", "OprtnId"),
+    FOREIGN KEY ("UserId", "MnuId") REFERENCES "SAM_tUsrPrvlg" ON DELETE CASCADE
+);
+
+CREATE TABLE "SAM_tUsrPrvlg_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tUsrPrvlg",
+    "Oprtns" text
+);
+
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('USRLIST', 'SELECT "UsrId", "UsrName" FROM "SAM_tUsr" ORDER BY "UsrId"'),
+    ('USRRIGHTS', 'SELECT "UserId", "MnuId", "Approve" FROM "SAM_tUsrPrvlg" ORDER BY "UserId", "MnuId"'),
     ('USRLOGGEDIN', 'SELECT "UsrId", "UsrName", "LogInTime" FROM "SAM_tUsr" WHERE "LogInStatus" = ''Y'' ORDER BY "UsrId"'),
     ('USRLEAVEBLK', 'SELECT b."UsrId", u."UsrName", b."FromDate", b."ToDate" FROM "SAM_tUsrLeaveBlock" b JOIN "SAM_tUsr" u USING ("UsrId") WHERE b."BlockStatus" = ''B'' ORDER BY b."UsrId"');
 
