@@ -305,7 +305,7 @@ Partial Public Class OM_MenuMaster
                         dssupd = objTDll.FnXMLToDS(StrLclRet(1), "")
                         ds1 = objTDll.FnXMLToDS(dssupd.Tables(0).Rows(0).Item(0), "")
                         ds = ds1.Copy
-                        For tempval = 5 To dssupd.Tables(0).Columns.Count - 1
+                        For tempval = 1 To dssupd.Tables(0).Columns.Count - 1
                             FnAssignToDS(ds, dssupd.Tables(0).Columns(tempval).ToString, _
                             dssupd.Tables(0).Rows(0).Item(tempval))
                         Next

@@ -174,11 +174,11 @@ Partial Public Class OM_RolePrivilages
                             DetailDs.Tables(0).Rows(0).Item(KeyField2) = MnuId
                             DetailDs.Tables(0).Rows(0).Item("BrId") = StrBrId
                         Else
-                            ' The queued record is wrapped twice. The outer dataset has a first
+                            ' The queued record is wrapped twice. The outer dataset has an XmlStr
                             ' column whose text is itself the saved detail dataset, so it is
                             ' decoded a second time and replaces DetailDs.
                             ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                            ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item(0), "")
+                            ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
                             DetailDs = ds
                             DetailDs.Tables(0).Rows(0).Item("BrId") = StrBrId
                         End If
@@ -206,7 +206,7 @@ Partial Public Class OM_RolePrivilages
                 ohistory = DetailDs.Tables(0).Rows(0).Item("HDU_PK_ID")
                 ReturnString = objAuth.FnGETUnAuth(UniqueId, ohistory)
                 ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                DetailDs = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item(0), "")
+                DetailDs = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
                 ObjWELNONO.FnReturnRecStatusEnt(UniqueId, StrLang, StrMnuId, ohistory, HeaderCol, Operation, StrBrId, "N", "N") 'to return record status
 
                 StatusStr = ObjDAL.FuncGetRoleStatus(UniqueId, DetailDs.Tables(0).Rows(0)(KeyField1), DetailDs.Tables(0).Rows(0)(KeyField2))
@@ -226,7 +226,7 @@ Partial Public Class OM_RolePrivilages
                 rs = DetailDs.Tables(0).Rows(0).Item("HDU_PK_ID")
                 ReturnString = CType(objDrft.FnGetDraft(UniqueId, rs), String())
                 ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                ds = objTDll.FnXMLToDS(CType(ds.Tables(0).Rows(0)(0), String), "")
+                ds = objTDll.FnXMLToDS(CType(ds.Tables(0).Rows(0)("XmlStr"), String), "")
                 ' The draft id is written into the returned row so that a later GC or GF request
                 ' carries it back for FnDraftConfirm and FnInsertDraft to read.
                 ds.Tables(0).Rows(0)("HDU_PK_ID") = rs

@@ -426,11 +426,10 @@ Namespace SAM.OM
 
                         Dim m As Integer
 
-                        ' Starts at 5 because column 0 is the nested screen XML parsed above and
-                        ' columns 1 to 4 are the pending entry's own key (PKID, MnuId, TblVal,
-                        ' BrId); only its audit columns are added. FnAssignToDS throws if the
-                        ' pending record already has a column with the same name.
-                        For m = 5 To dssupd.Tables(0).Columns.Count - 1
+                        ' Starts at 1 because column 0 is the nested screen XML parsed above.
+                        ' FnAssignToDS throws if the pending record already has a column with the
+                        ' same name.
+                        For m = 1 To dssupd.Tables(0).Columns.Count - 1
                             Me.FnAssignToDS(ds, dssupd.Tables(0).Columns(m).ToString(), dssupd.Tables(0).Rows(0).Item(m))
                         Next
 

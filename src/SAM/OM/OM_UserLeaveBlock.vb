@@ -342,11 +342,10 @@ Public Class OM_UserLeaveBlock
                     ' ds is replaced by the stored record, so the screen XML returned below shows
                     ' the approved data rather than the request.
                     ds = ds1.Copy()
-                    ' Start at 5 so neither the nested XML in column 0 nor the pending entry's key
-                    ' (PKID, MnuId, TblVal, BrId) is copied as a field. Each later column is added
-                    ' to ds through FnAssignToDS, which throws if ds already has a column of that
-                    ' name.
-                    For i = 5 To dssupd.Tables(0).Columns.Count - 1
+                    ' Start at 1 so the nested XML in column 0 is not copied as a field. Each
+                    ' later column is added to ds through FnAssignToDS, which throws if ds already
+                    ' has a column of that name.
+                    For i = 1 To dssupd.Tables(0).Columns.Count - 1
                         FnAssignToDS(ds, dssupd.Tables(0).Columns(i).ToString, dssupd.Tables(0).Rows(0)(i))
                     Next
                     Dim AprRej As String, AprOrNot As String

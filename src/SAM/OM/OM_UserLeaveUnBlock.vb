@@ -324,11 +324,10 @@ Public Class OM_UserLeaveUnBlock
                     ds = ds1.Copy
                     Dim i As Integer
                     Dim strApprv, strReject As String
-                    ' The loop starts at 5 because column 0 holds the nested screen XML already
-                    ' loaded into ds1 and columns 1 to 4 the pending entry's key. Columns 5 onward
-                    ' are added to ds as new string columns, so none of them may share a name with
-                    ' a column ds1 already has.
-                    For i = 5 To dssupd.Tables(0).Columns.Count - 1
+                    ' The loop starts at 1 because column 0 holds the nested screen XML already
+                    ' loaded into ds1. Columns 1 onward are added to ds as new string columns, so
+                    ' none of them may share a name with a column ds1 already has.
+                    For i = 1 To dssupd.Tables(0).Columns.Count - 1
                         FnAssignToDS(ds, dssupd.Tables(0).Columns(i).ToString, dssupd.Tables(0).Rows(0)(i).ToString)
                     Next
                     strApprv = "N"

@@ -229,7 +229,7 @@ Partial Public Class OM_UserPrivilages
                         Else
 
                             ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                            ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item(0), "")
+                            ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
                             DetailDs = ds
                             DetailDs.Tables(0).Rows(0).Item("BrId") = StrBrId
                         End If
@@ -259,7 +259,7 @@ Partial Public Class OM_UserPrivilages
                 DetailXML = DetailDs.Tables(0).Rows(0).Item("HDU_PK_ID")
                 ReturnString = objAuth.FnGETUnAuth(UniqueId, DetailXML)
                 ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                DetailDs = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item(0), "")
+                DetailDs = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
                 objWELNONO.FnReturnRecStatusEnt(UniqueId, StrLang, StrMnuId, DetailXML, HeaderCol, Operation, StrBrId, "N", "N")
                 Dim ReturnStringUserStatus() As String
                 Dim DsUserData As DataSet
@@ -279,7 +279,7 @@ Partial Public Class OM_UserPrivilages
                 DetailXML = DetailDs.Tables(0).Rows(0).Item("HDU_PK_ID")
                 ReturnString = objDrft.FnGetDraft(UniqueId, DetailXML)
                 ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item(0), "")
+                ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
 
                 ds.Tables(0).Rows(0)("HDU_PK_ID") = DetailXML
 

@@ -318,7 +318,7 @@ Public Property ScrXmlSchema As String
                     dssupd = objTDll.FnXMLToDS(StrLclRet(1))
                     ds1 = objTDll.FnXMLToDS(dssupd.Tables(0).Rows(0).Item(0))
                     ds = ds1.Copy
-                    For introw As Integer = 5 To dssupd.Tables(0).Columns.Count - 1
+                    For introw As Integer = 1 To dssupd.Tables(0).Columns.Count - 1
                         FnAssignToDS(ds, dssupd.Tables(0).Columns(introw).ToString, dssupd.Tables(0).Rows(0).Item(introw))
                     Next
                     Dim history As String = "N"
