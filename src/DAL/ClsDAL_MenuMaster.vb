@@ -69,11 +69,10 @@ Namespace SAM.DAL
         End Function
 
         ''' <summary>
-        ''' Drops the pending change of the menu (the pending menu records of the unauthorised
-        ''' store under its MnuId); a menu never approved is marked rejected.
+        ''' The menu's side of a rejection (the framework drops the pending change): a menu never
+        ''' approved is marked rejected, and none is left marked as changed.
         ''' </summary>
         Public Function FuncRejectMenu(ByVal StrUnqId As String, ByVal StrMnuId As String) As String()
-            objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1 AND ""ScreenXml"" LIKE '%<SAM_tMenu>%'", StrMnuId)
             Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tMenu"" SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, StrMnuId)
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function

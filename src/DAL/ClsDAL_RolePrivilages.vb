@@ -36,7 +36,7 @@ Namespace SAM.DAL
 
         ''' <summary>
         ''' The rights' side of a save, by StrOperation: "M" marks them as changed and awaiting
-        ''' approval, "R" drops the pending change (rights never approved are marked rejected), any
+        ''' approval, "R" follows a rejection (rights never approved are marked rejected), any
         ''' other ("MC" with no approval needed, "A") applies the screen XML's operations and
         ''' approves them, keeping the old ones in the history when StrHist is "Y". StrMnuId is not
         ''' read. "-1" when the rights were there, else "0".

@@ -38,8 +38,8 @@ Namespace SAM.DAL
         ''' <summary>
         ''' The role's side of a save, by StrRecStatus: "N" applies the screen XML and approves it
         ''' (the old row goes to the history first when StrModHist is "Y"), "M" marks the role as
-        ''' changed and awaiting approval, "R" drops the pending change from the unauthorised store
-        ''' (a role never approved is marked rejected). "-1" when the role was there, else "0".
+        ''' changed and awaiting approval, "R" follows a rejection (a role never approved is marked
+        ''' rejected). "-1" when the role was there, else "0".
         ''' </summary>
         Public Function FuncRoleUpdate(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrRecStatus As String, ByVal StrModHist As String) As String()
             Dim ColnEntVar() As Collection = Nothing
@@ -60,7 +60,6 @@ Namespace SAM.DAL
                 Case "M"
                     IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr("UsrRoleID"), StrUsr, StrDt)
                 Case "R"
-                    objuna.FnDeleteUnAuth(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"), dr("UsrRoleID"), "")
                     IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr("UsrRoleID"))
             End Select
             Return {If(IntRows > 0, "-1", "0"), ""}

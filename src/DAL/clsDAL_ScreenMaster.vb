@@ -37,8 +37,8 @@ Namespace SAM.DAL
         End Function
 
         ''' <summary>
-        ''' The screen's side of a save, by StrAppNdRej: "R" drops the pending change from the
-        ''' unauthorised store (a screen never approved is marked rejected); "N" (approval) applies
+        ''' The screen's side of a save, by StrAppNdRej: "R" follows a rejection (a screen never
+        ''' approved is marked rejected); "N" (approval) applies
         ''' the screen XML and approves it, keeping the old screen in the history when the menu keeps
         ''' history; "Y" (modify) applies it the same way when the menu needs no approval, else only
         ''' marks the screen as changed. StrHist is not read. "-1" when the screen was there, else "0".
@@ -54,7 +54,6 @@ Namespace SAM.DAL
             Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             Dim IntRows As Integer
             If StrAppNdRej = "R" Then
-                objuna.FnDeleteUnAuth(StrUnqId, StrScrMnu, dr("ScrId"), "")
                 IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tScrMst"" SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr("ScrId"))
             ElseIf StrAppNdRej = "Y" AndAlso objuna.FnChkApprv(StrUnqId, StrScrMnu)(0) <> "0" Then
                 IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tScrMst"" SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr("ScrId"), StrUsr, StrDt)

@@ -115,12 +115,29 @@ CREATE TABLE "SAM_tScrFldMst" (
 CREATE TABLE "SAM_tBusnsOprtnMst" (
     "OprtnId" varchar(40) PRIMARY KEY,
     "OprtnName" varchar(200),
-    "MnuId" varchar(40)
+    "MnuId" varchar(40),
+    -- The business operations master (owner: issue 6): product, operation type, approval state;
+    -- a row inserted with only the columns above stands approved.
+    "PrdId" varchar(40),
+    "OprtnTypeID" varchar(40),
+    "OprtnType" varchar(100),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
 );
 
 CREATE TABLE "SAM_tBusnsOprtnDetls" (
     "OprtnId" varchar(40) NOT NULL REFERENCES "SAM_tBusnsOprtnMst",
     "HeadName" varchar(100) NOT NULL,
+    -- The head's option number and order on the business operations screen (owner: issue 6).
+    "OptnID" varchar(10),
+    "SeqNo" varchar(10),
     PRIMARY KEY ("OprtnId", "HeadName")
 );
 
@@ -249,6 +266,35 @@ CREATE TABLE "SAM_tRolePrvlg_H" (
 CREATE TABLE "SAM_tScrMst_H" (
     "HistPKID" serial PRIMARY KEY,
     LIKE "SAM_tScrMst"
+);
+
+-- Which business operations (and so which menu operations) a screen serves, by screen; the
+-- history keeps the header before each approved change with its operations as a list "OP01|OP02".
+CREATE TABLE "SAM_tBusnsOprtnUIMapng" (
+    "ScrID" varchar(40) PRIMARY KEY,
+    "ShowApprop" varchar(1),
+    "WOAcct" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+
+CREATE TABLE "SAM_tBusnsOprtnUIMapngDtl" (
+    "ScrID" varchar(40) NOT NULL REFERENCES "SAM_tBusnsOprtnUIMapng" ON DELETE CASCADE,
+    "OprtnId" varchar(40) NOT NULL,
+    PRIMARY KEY ("ScrID", "OprtnId")
+);
+
+CREATE TABLE "SAM_tBusnsOprtnUIMapng_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBusnsOprtnUIMapng",
+    "Oprtns" text
 );
 
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES

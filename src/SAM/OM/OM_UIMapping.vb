@@ -169,9 +169,9 @@ Public Class OM_UIMapping
                     dsReturn1 = New DataSet
                     Dim StrRetVal() As String
                     StrRetVal = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
-                    ' StrRetVal(1) is empty when no pending record exists. An empty string or an
-                    ' XML with no tables both lead to an insert; an existing entry is overwritten.
-                    If StrRetVal(1) <> "" Then
+                    ' StrRetVal(0) is "0" when no pending record exists, which leads to an insert;
+                    ' an existing entry is overwritten.
+                    If StrRetVal(0) <> "0" Then
                         dsReturn1 = objTDll.FnXMLToDS(StrRetVal(1))
 
                         If dsReturn1.Tables.Count > 0 Then
@@ -265,7 +265,7 @@ Public Class OM_UIMapping
                     ' queue entry is written.
                     StrLclRet = objDAL.FuncSAM_sUPDUIMapping(objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, strAuth, strurec)
                     StrRetVal = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
-                    If StrRetVal(1) <> "" Then
+                    If StrRetVal(0) <> "0" Then
                         dsReturn1 = objTDll.FnXMLToDS(StrRetVal(1))
 
                         If dsReturn1.Tables.Count > 0 Then

@@ -1,0 +1,153 @@
+Imports TTDataAccess.FRW.TTDataAccess
+Namespace SAM.DAL
+    ''' <summary>
+    ''' Data access of the UI mapping screen: which business operations (and so which menu
+    ''' operations) a screen serves. The header SAM_tBusnsOprtnUIMapng (keyed ScrID) holds its
+    ''' approval state, SAM_tBusnsOprtnUIMapngDtl the operations, SAM_tBusnsOprtnUIMapng_H the
+    ''' history. The screen sends the operations as rows with an OprtnId in TBLCONTROL's
+    ''' Details_GrdXml. The saves take the screen XML with its entity variables (the menu of the
+    ''' screen is its evMnuId) and, having no key, run in a transaction of their own.
+    ''' </summary>
+    Public Class clsDAL_UIMapping
+        Private objtxn As New DAComCon
+        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+        Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
+        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+        Private Const StrKey As String = " WHERE ""ScrID"" = $1"
+
+        Public Property ScrXmlSchema As String
+
+        ''' <summary>
+        ''' The mapping of the screen in the DataSet XML given (its SAM_tBusnsOprtnUIMapng ScrID):
+        ''' one row an operation (ScrID, OprtnId, OprtnName, MnuId, ShowApprop, WOAcct) as table
+        ''' SAM_tBusnsOprtnUIMapng, or "" when the screen has no mapping.
+        ''' </summary>
+        Public Function FuncSAM_sSelUIMapping(ByVal StrUnqId As String, ByVal StrXml As String) As String
+            Dim StrScrId As String = objTDll.FnXMLToDS(StrXml).Tables("SAM_tBusnsOprtnUIMapng").Rows(0)("ScrID") & ""
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT m.""ScrID"", d.""OprtnId"", o.""OprtnName"", o.""MnuId"", m.""ShowApprop"", m.""WOAcct"" FROM ""SAM_tBusnsOprtnUIMapng"" m " &
+                                                     "LEFT JOIN ""SAM_tBusnsOprtnUIMapngDtl"" d ON d.""ScrID"" = m.""ScrID"" LEFT JOIN ""SAM_tBusnsOprtnMst"" o ON o.""OprtnId"" = d.""OprtnId"" WHERE m.""ScrID"" = $1 ORDER BY d.""OprtnId""", StrScrId)
+            If ds.Tables(0).Rows.Count = 0 Then Return ""
+            ds.Tables(0).TableName = "SAM_tBusnsOprtnUIMapng"
+            Return objTDll.FnDSToXML(ds)
+        End Function
+
+        ''' <summary>
+        ''' Inserts the mapping of the screen XML with its operations, approved at once when the
+        ''' screen's menu needs no approval. StrURec is not read. "-1", or "0" when the screen has one.
+        ''' </summary>
+        Public Function FuncSAM_sINSUIMapping(ByVal StrXml As String, ByVal StrURec As String, ByVal StrAllowOverride As String) As String()
+            Dim ColnEntVar() As Collection = Nothing
+            Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
+            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)
+            Dim StrUnqId As String = FnOwnTxn()
+            Try
+                Dim StrApprv As String = If(objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) = "0", "Y", "N")
+                Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+                Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnUIMapng"" (""ScrID"", ""ShowApprop"", ""WOAcct"", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") " &
+                                                                   "VALUES ($1, $2, $3, $4, $5, $6, $5, $6, CASE WHEN $4 = 'Y' THEN 'AUTO' END, CASE WHEN $4 = 'Y' THEN $6 END) ON CONFLICT DO NOTHING", dr("ScrID"), dr("ShowApprop"), dr("WOAcct"), StrApprv, StrUsr, StrDt)
+                If IntRows > 0 Then FnSetOprtns(StrUnqId, ds)
+                objtxn.FuncCommitTransaction(StrUnqId)
+                Return {If(IntRows > 0, "-1", "0"), ""}
+            Finally
+                objtxn.FuncCloseConnection(StrUnqId)
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The mapping's side of a save, by StrAction: "R" follows a rejection (a mapping never
+        ''' approved is marked rejected); "A" applies the screen
+        ''' XML's operations and approves them, keeping the old ones in the history when the menu
+        ''' keeps history; "M" does the same when the menu needs no approval, else only marks the
+        ''' mapping as changed. StrURec is not read. "-1" when the mapping was there, else "0".
+        ''' </summary>
+        Public Function FuncSAM_sUPDUIMapping(ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrAction As String, ByVal StrURec As String) As String()
+            Dim ColnEntVar() As Collection = Nothing
+            Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
+            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)
+            Dim StrScrMnu As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            Dim StrUnqId As String = FnOwnTxn()
+            Try
+                Dim IntRows As Integer
+                If StrAction = "R" Then
+                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnUIMapng"" SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr("ScrID"))
+                ElseIf StrAction <> "A" AndAlso objuna.FnChkApprv(StrUnqId, StrScrMnu)(0) <> "0" Then
+                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnUIMapng"" SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr("ScrID"), StrUsr, StrDt)
+                Else
+                    If FnIsHistory(StrUnqId, "", StrScrMnu) = "Y" Then
+                        objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnUIMapng_H"" SELECT nextval('""SAM_tBusnsOprtnUIMapng_H_HistPKID_seq""'), m.*, (SELECT string_agg(d.""OprtnId"", '|' ORDER BY d.""OprtnId"") " &
+                                                   "FROM ""SAM_tBusnsOprtnUIMapngDtl"" d WHERE d.""ScrID"" = m.""ScrID"") FROM ""SAM_tBusnsOprtnUIMapng"" m" & StrKey, dr("ScrID"))
+                    End If
+                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnUIMapng"" SET ""ShowApprop"" = $2, ""WOAcct"" = $3, ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', ""LstModBy"" = CASE WHEN $4 = 'A' THEN ""LstModBy"" ELSE $5 END, " &
+                                                         """LstModDt"" = CASE WHEN $4 = 'A' THEN ""LstModDt"" ELSE $6 END, ""LstApprvdBy"" = CASE WHEN $4 = 'A' THEN $5 ELSE 'AUTO' END, ""LstApprvdDt"" = $6" & StrKey,
+                                                         dr("ScrID"), dr("ShowApprop"), dr("WOAcct"), StrAction, StrUsr, StrDt)
+                    If IntRows > 0 Then FnSetOprtns(StrUnqId, ds)
+                End If
+                objtxn.FuncCommitTransaction(StrUnqId)
+                Return {If(IntRows > 0, "-1", "0"), ""}
+            Finally
+                objtxn.FuncCloseConnection(StrUnqId)
+            End Try
+        End Function
+
+        ''' <summary>"1" and the mapping's SendToEdit, LstModBy and LstModDt when it exists, else "0".</summary>
+        Public Function FnFetchRecStatus(ByVal StrUnqId As String, ByVal StrScrId As String) As String()
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""SendtoEdit"" AS ""SendToEdit"", ""LstModBy"", ""LstModDt"" FROM ""SAM_tBusnsOprtnUIMapng""" & StrKey, StrScrId)
+            If ds.Tables(0).Rows.Count = 0 Then Return {"0", ""}
+            Return {"1", objTDll.FnDSToXML(ds)}
+        End Function
+
+        ''' <summary>The history entry of the HistPKID given, one row an operation, or a DataSet without tables when there is none.</summary>
+        Public Function FuncSAM_sSelUIMapping_H(ByVal StrUnqId As String, ByVal StrHistPKID As String) As DataSet
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""HistPKID"", ""ScrID"", unnest(string_to_array(coalesce(""Oprtns"", ''), '|')) AS ""OprtnId"", ""ShowApprop"", ""WOAcct"" FROM ""SAM_tBusnsOprtnUIMapng_H"" WHERE ""HistPKID""::text = $1", StrHistPKID)
+            If ds.Tables(0).Rows.Count = 0 Then Return New DataSet
+            ds.Tables(0).TableName = "SAM_tBusnsOprtnUIMapng"
+            Return ds
+        End Function
+
+        ''' <summary>"-1" when the mapping may be deleted (it has never been approved), else "0".</summary>
+        Public Function FnUIMappingSEChk(ByVal StrUnqId As String, ByVal StrScrId As String) As String
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT 1 FROM ""SAM_tBusnsOprtnUIMapng""" & StrKey & " AND ""Approve"" = 'N'", StrScrId)
+            Return If(ds.Tables(0).Rows.Count > 0, "-1", "0")
+        End Function
+
+        ''' <summary>
+        ''' Deletes the mapping with its operations and its pending changes (under the menu of the
+        ''' screen XML). StrMnuScrId and StrMode are not read. "-1", or "0" and E001 when there was no mapping.
+        ''' </summary>
+        Public Function FnDelUIMapping(ByVal StrUnqId As String, ByVal StrMnuScrId As String, ByVal StrXml As String, ByVal StrMode As String, ByVal StrScrId As String, ByVal StrLang As String) As String()
+            Dim ColnEntVar() As Collection = Nothing
+            FnScrDS(StrXml, ColnEntVar)
+            objuna.FnDeleteUnAuth(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"), StrScrId, "")
+            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tBusnsOprtnUIMapng""" & StrKey, StrScrId)
+            If IntRows > 0 Then Return {"-1", ""}
+            Return {"0", objXMLMsg.FuncAppendMessage("", "E001", "ERROR", objTDll.FNReadResource("E001", StrLang, "MSG"), "")}
+        End Function
+
+        Private Function FnScrDS(ByVal StrXml As String, ByRef ColnEntVar() As Collection) As DataSet
+            Dim ds As DataSet = Nothing
+            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, "")
+            Return ds
+        End Function
+
+        ''' <summary>A connection and transaction of this call's own, by a new key.</summary>
+        Private Function FnOwnTxn() As String
+            Dim StrUnqId As String = Guid.NewGuid.ToString
+            objtxn.FuncCreateConnection(StrUnqId, New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr)
+            objtxn.FuncBeginTransaction(StrUnqId)
+            Return StrUnqId
+        End Function
+
+        ''' <summary>The operations of the Details_GrdXml rows (their OprtnId) replace the mapping's.</summary>
+        Private Sub FnSetOprtns(ByVal StrUnqId As String, ByVal ds As DataSet)
+            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)
+            Dim dsGrd As DataSet = objTDll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("Details_GrdXml") & "")
+            Dim StrIds() As String = If(dsGrd.Tables.Count = 0, {}, dsGrd.Tables(0).Rows.Cast(Of DataRow).Select(Function(drGrd) CStr(drGrd("OprtnId") & "")).Where(Function(StrId) StrId <> "").Distinct.ToArray)
+            objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tBusnsOprtnUIMapngDtl""" & StrKey, dr("ScrID"))
+            objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnUIMapngDtl"" SELECT $1, unnest($2::varchar[])", dr("ScrID"), StrIds)
+        End Sub
+    End Class
+End Namespace
