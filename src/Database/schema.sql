@@ -297,6 +297,21 @@ CREATE TABLE "SAM_tBusnsOprtnUIMapng_H" (
     "Oprtns" text
 );
 
+-- The settlement options of a business operation, and the operations' history (the master row
+-- before each approved change).
+CREATE TABLE "SAM_tBusnsSetlmntOptns" (
+    "OprtnId" varchar(40) NOT NULL REFERENCES "SAM_tBusnsOprtnMst" ON DELETE CASCADE,
+    "SNo" varchar(10) NOT NULL,
+    "SetlmntType" varchar(40),
+    "SetlmntDesc" varchar(200),
+    PRIMARY KEY ("OprtnId", "SNo")
+);
+
+CREATE TABLE "SAM_tBusnsOprtnMst_H" (
+    "HistPKID" serial PRIMARY KEY,
+    LIKE "SAM_tBusnsOprtnMst"
+);
+
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('SAMROLE', 'SELECT "UsrRoleID", "Description" FROM "SAM_tRole" WHERE "Approve" = ''Y'' ORDER BY "UsrRoleID"'),
     ('SAMMENU', 'SELECT "MnuId", "MnuName" FROM "SAM_tMenu" WHERE "Approve" = ''Y'' AND "MnuType" = ''S'' ORDER BY "MnuId"'),

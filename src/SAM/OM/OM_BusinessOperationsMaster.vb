@@ -122,7 +122,7 @@ Namespace SAM.OM
                 If mode = "NC" Or mode = "GC" Then
                     ''New Creation
                     ''Create connection
-                    tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
+                    tranmode1 = objtxn.FuncCreateConnection(struniqueid, objBbkConfig.GetCnStr)
                     tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadUncomitted)
 
                     ''Perform validations
@@ -758,7 +758,7 @@ Namespace SAM.OM
 
         Public Function FnDeleteFrmDB(ByVal strXml As String) As String()
             'Delete Command 
-            System.Diagnostics.EventLog.WriteEntry("a", "a")
+            'System.Diagnostics.EventLog.WriteEntry("a", "a")
             Dim strStatus As String
             Dim dsReturn As New DataSet
             Dim xmlvalues() As Collection
