@@ -758,7 +758,7 @@ Namespace SAM.OM
 
         Public Function FnDeleteFrmDB(ByVal strXml As String) As String()
             'Delete Command 
-            'System.Diagnostics.EventLog.WriteEntry("a", "a")
+            System.Diagnostics.EventLog.WriteEntry("a", "a")
             Dim strStatus As String
             Dim dsReturn As New DataSet
             Dim xmlvalues() As Collection
