@@ -64,7 +64,7 @@ Public Class UploadTests
     ''' <summary>Two accounts of branch BR01 for this run, which the account screens' rows name.</summary>
     Public Sub New()
         For Each StrAcct As String In {"A1" & StrRun, "A2" & StrRun}
-            FnSql("INSERT INTO ""SAM_tUpldAcct"" VALUES ($1, 'BR01', 'Test account', 'A') ON CONFLICT DO NOTHING", StrAcct)
+            FnSql("INSERT INTO ""DEP_tAcctMst"" VALUES ('BR01', 'SB01', $1, 'Test account', 'A') ON CONFLICT DO NOTHING", StrAcct)
         Next
     End Sub
 

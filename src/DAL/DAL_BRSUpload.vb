@@ -2,22 +2,23 @@ Imports TTDataAccess.FRW.TTDataAccess
 Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the bank statement upload screen (rows: REF_CHQ_NO, TxnDt, Narration, DrCr,
-    ''' Amount), and the flow of the upload screens that inherit it (OM_BranchPosting, OM_CloseacctUp,
-    ''' OM_CoroacctUp, OM_DiffintereUp, OM_EduCess, OM_ECSUpload). How the rows travel:
+    ''' Amount), and the flow of every upload screen, which inherits it (issue 11's directly, issue
+    ''' 12's through DAL_NachUpload, issue 13's through DAL_ROIUpload). How the rows travel:
     ''' <list type="number">
     ''' <item>The request holds one SAM_tPurpose row (Purpose, Valuedt, Totrows, Totamt, DPurpose: the
     ''' file name) and the uploaded rows as rows of the table StrRowTbl of the screen XML (here
     ''' SAM_tBrMst, a name of the screen XML only: the branch table of that name is not touched).</item>
     ''' <item>View (BTNBtnView): FnBRS_schkValueDate checks the value date against the bank's business
-    ''' date; FnValidationchk answers "-1", or "0" and the bad rows (the screen's key column and
-    ''' RowNumber, both text) that the handler writes to the file it is given.</item>
+    ''' date by the screen's rule; FnValidationchk answers "-1", or "0" and the bad rows (the screen's
+    ''' key column and RowNumber, both text) that the handler writes to the file it is given.</item>
     ''' <item>Upload (BTNBtnUpload): the handler stores the whole screen XML, rows and all, in SAM_tUnAuth
     ''' under TblVal "Purpose|DPurpose" (no SQL here).</item>
     ''' <item>Approval (A): after FnApprove, FnInsertHdrDetl reads that pending copy again by TblVal in
     ''' the same transaction, writes one header (SAM_tUpldHdr, the maker from the pending copy, the
     ''' approver from the request) and the copy's rows to StrDtlTbl (BatchNo, RowNumber and the
     ''' screen's columns), and answers "-1" with the number of rows (message P023); "0" when no
-    ''' pending copy or no rows (the handler rolls back). The handler then deletes the pending copy.</item>
+    ''' pending copy, no rows, or a value that cannot be read as its column's type (the handler
+    ''' rolls back). The handler then deletes the pending copy.</item>
     ''' <item>Rejection (R): FnReject has dropped the pending copy; FnInsertHdrDetl answers "-1" so that
     ''' the handler commits.</item>
     ''' <item>Fetch U: the handler reads the pending copy by its PKID (no SQL here).</item>
@@ -30,35 +31,42 @@ Namespace DAL_SysAdmin
     Public Class DAL_BRSUpload
         Protected objtxn As New DAComCon
         Protected objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private ReadOnly StrRowTbl, StrDtlTbl, StrKeyCol, StrAmtCol, StrKnownSql As String
-        Private ReadOnly StrCols() As String
-        Private ReadOnly BlnOnce As Boolean
+        Protected Const StrRowTbl As String = "SAM_tBrMst"
+        Protected ReadOnly StrDtlTbl As String
+        Private ReadOnly StrKeyCol, StrAmtCol, StrKnownSql, StrValueDtSql As String
+        Private ReadOnly StrCols(), StrCasts() As String
+        Private ReadOnly BlnUnqKey, BlnOnce As Boolean
 
         Public Sub New()
-            Me.New("SAM_tBrMst", "SAM_tBRSUpldDtl", "REF_CHQ_NO", "Amount", {"REF_CHQ_NO", "TxnDt", "Narration", "DrCr", "Amount"}, True, "")
+            Me.New("SAM_tBRSUpldDtl", "REF_CHQ_NO", "Amount", {"REF_CHQ_NO", "TxnDt", "Narration", "DrCr", "Amount numeric"}, True, True)
         End Sub
 
         ''' <summary>
-        ''' An upload screen's tables: the rows' table in the screen XML, the table approval posts
-        ''' them to, the key column its View reports (not empty and once in a batch; with BlnOnce, not
-        ''' yet posted either; with StrKnownSql, one of the values that query answers), the amount
-        ''' column ("" for none; a number above zero) and the columns posted.
+        ''' An upload screen's tables: the table approval posts the rows to; the key column its View
+        ''' reports (never empty; with BlnUnqKey once in a batch; with BlnOnce not yet posted either;
+        ''' with StrKnownSql one of the values that query answers); the amount column ("" for none; a
+        ''' number above zero); the columns posted, each with the type it is posted as where that is
+        ''' not text ("Amount numeric"); and the rule of the value date (SQL on $1, the date, and
+        ''' "BussDt"; by default not after the business date).
         ''' </summary>
-        Protected Sub New(ByVal StrRowTbl As String, ByVal StrDtlTbl As String, ByVal StrKeyCol As String, ByVal StrAmtCol As String, ByVal StrCols() As String, ByVal BlnOnce As Boolean, ByVal StrKnownSql As String)
-            Me.StrRowTbl = StrRowTbl
+        Protected Sub New(ByVal StrDtlTbl As String, ByVal StrKeyCol As String, ByVal StrAmtCol As String, ByVal StrCols() As String, ByVal BlnUnqKey As Boolean, ByVal BlnOnce As Boolean,
+                          Optional ByVal StrKnownSql As String = "", Optional ByVal StrValueDtSql As String = """BussDt""::date >= $1::date")
             Me.StrDtlTbl = StrDtlTbl
             Me.StrKeyCol = StrKeyCol
             Me.StrAmtCol = StrAmtCol
-            Me.StrCols = StrCols
+            Me.StrCols = StrCols.Select(Function(StrCol) StrCol.Split(" "c)(0)).ToArray
+            Me.StrCasts = StrCols.Select(Function(StrCol) If(StrCol.Contains(" "), "::" & StrCol.Split(" "c)(1), "")).ToArray
+            Me.BlnUnqKey = BlnUnqKey
             Me.BlnOnce = BlnOnce
             Me.StrKnownSql = StrKnownSql
+            Me.StrValueDtSql = StrValueDtSql
         End Sub
 
-        ''' <summary>The uploaded rows of a screen XML, with every posted column (an empty table when it has none).</summary>
+        ''' <summary>The uploaded rows of a screen XML, with the key and every posted column (an empty table when it has none).</summary>
         Protected Function FnRows(ByVal StrXml As String) As DataTable
             Dim ds As DataSet = objTDll.FnXMLToDS(StrXml)
             Dim dt As DataTable = If(ds.Tables.Contains(StrRowTbl), ds.Tables(StrRowTbl), New DataTable(StrRowTbl))
-            For Each StrCol As String In StrCols.Where(Function(StrC) Not dt.Columns.Contains(StrC))
+            For Each StrCol As String In StrCols.Append(StrKeyCol).Distinct.Where(Function(StrC) Not dt.Columns.Contains(StrC))
                 dt.Columns.Add(StrCol)
             Next
             Return dt
@@ -69,12 +77,11 @@ Namespace DAL_SysAdmin
             Return New HashSet(Of String)(objtxn.FuncExecuteDS(StrUnqId, StrSql, ObjValues).Tables(0).Rows.Cast(Of DataRow).Select(Function(dr) Convert.ToString(dr(0))))
         End Function
 
-        ''' <summary>"-1" when the value date is a date not after the bank's business date, else "0".</summary>
+        ''' <summary>"-1" when the value date is a date that the screen's rule takes, else "0".</summary>
         Public Function FnBRS_schkValueDate(ByVal StrUnqId As String, ByVal StrValueDt As String) As String()
             Dim DtValue As Date
-            If Not Date.TryParse(StrValueDt & "", DtValue) Then Return {"0", ""}
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""BnkName"" FROM ""SAM_tBanksysInit"" WHERE ""BussDt""::date >= $1::date", DtValue)
-            Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), ""}
+            If Not Date.TryParse(StrValueDt & "", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, DtValue) Then Return {"0", ""}
+            Return {If(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""BussDt"" FROM ""SAM_tBanksysInit"" WHERE " & StrValueDtSql, DtValue).Tables(0).Rows.Count > 0, "-1", "0"), ""}
         End Function
 
         ''' <summary>
@@ -82,7 +89,12 @@ Namespace DAL_SysAdmin
         ''' RowNumber, counted from 1): the key's checks of the constructor, an amount that is not a
         ''' number above zero, and the screen's own (FnMoreBadRows).
         ''' </summary>
-        Public Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
+        Public Overridable Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
+            Return FnRtnBadRows(FnBadRows(StrXml, StrUnqId))
+        End Function
+
+        ''' <summary>The bad rows of FnValidationchk, as a table.</summary>
+        Protected Function FnBadRows(ByVal StrXml As String, ByVal StrUnqId As String) As DataTable
             Dim dtBad As New DataTable("Table")
             dtBad.Columns.Add(StrKeyCol)
             dtBad.Columns.Add("RowNumber")
@@ -94,9 +106,14 @@ Namespace DAL_SysAdmin
                 Dim StrKey As String = Trim(dr(StrKeyCol) & "")
                 Dim DecAmt As Decimal = 1
                 If StrAmtCol <> "" AndAlso Not Decimal.TryParse(dr(StrAmtCol) & "", DecAmt) Then DecAmt = 0
-                If Not LstSeen.Add(StrKey) Or StrKey = "" Or DecAmt <= 0 OrElse (LstKnown IsNot Nothing AndAlso Not LstKnown.Contains(StrKey)) Then dtBad.Rows.Add(StrKey, CStr(IntRow))
+                If (BlnUnqKey AndAlso Not LstSeen.Add(StrKey)) Or StrKey = "" Or DecAmt <= 0 OrElse (LstKnown IsNot Nothing AndAlso Not LstKnown.Contains(StrKey)) Then dtBad.Rows.Add(StrKey, CStr(IntRow))
             Next
             FnMoreBadRows(StrXml, StrUnqId, dtBad)
+            Return dtBad
+        End Function
+
+        ''' <summary>"-1" when the table has no rows, else "0" and the table as XML.</summary>
+        Protected Function FnRtnBadRows(ByVal dtBad As DataTable) As String()
             If dtBad.Rows.Count = 0 Then Return {"-1", ""}
             Dim dsBad As New DataSet
             dsBad.Tables.Add(dtBad)
@@ -123,17 +140,21 @@ Namespace DAL_SysAdmin
             Dim drUna As DataRow = dsUna.Tables(0).Rows(0)
             Dim dtRows As DataTable = FnRows(drUna("ScreenXml"))
             If dtRows.Rows.Count = 0 Then Return {"0", ""}
-            Dim ObjBatch As Object = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tUpldHdr"" (""MnuId"", ""Purpose"", ""ValueDt"", ""FileName"", ""TotRows"", ""TotAmt"", ""TotDrAmt"", ""CrtdBy"", ""CrtdDt"", ""ApprvdBy"", ""ApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10, $11) RETURNING ""BatchNo""",
-                                                     drUna("MnuId"), StrPurpose, StrValueDt, StrFileName, StrTotRows, StrTotAmt, StrTotDrAmt, drUna("CrtdBy"), drUna("CrtdDt"), StrUsrId, StrDt).Tables(0).Rows(0)(0)
-            Dim StrSql As String = "INSERT INTO """ & StrDtlTbl & """ (""BatchNo"", ""RowNumber"", """ & String.Join(""", """, StrCols) & """) VALUES ($1, $2, " & String.Join(", ", StrCols.Select(Function(StrCol, IntI) "$" & (IntI + 3))) & ")"
-            Dim IntRow As Integer = 0
-            For Each dr As DataRow In dtRows.Rows
-                IntRow += 1
-                Dim LstValues As New List(Of Object) From {ObjBatch, IntRow}
-                LstValues.AddRange(StrCols.Select(Function(StrCol) If(Not dr.Table.Columns.Contains(StrCol), Nothing, If(StrCol = StrAmtCol, CObj(CDec(dr(StrCol))), dr(StrCol)))))
-                objtxn.FuncExecuteNonQuery(StrUnqId, StrSql, LstValues.ToArray)
-            Next
-            Return {"-1", CStr(IntRow)}
+            Try
+                Dim ObjBatch As Object = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tUpldHdr"" (""MnuId"", ""Purpose"", ""ValueDt"", ""FileName"", ""TotRows"", ""TotAmt"", ""TotDrAmt"", ""CrtdBy"", ""CrtdDt"", ""ApprvdBy"", ""ApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10, $11) RETURNING ""BatchNo""",
+                                                         drUna("MnuId"), StrPurpose, StrValueDt, StrFileName, StrTotRows, StrTotAmt, StrTotDrAmt, drUna("CrtdBy"), drUna("CrtdDt"), StrUsrId, StrDt).Tables(0).Rows(0)(0)
+                Dim StrSql As String = "INSERT INTO """ & StrDtlTbl & """ (""BatchNo"", ""RowNumber"", """ & String.Join(""", """, StrCols) & """) VALUES ($1, $2, " & String.Join(", ", StrCols.Select(Function(StrCol, IntI) "$" & (IntI + 3) & StrCasts(IntI))) & ")"
+                Dim IntRow As Integer = 0
+                For Each dr As DataRow In dtRows.Rows
+                    IntRow += 1
+                    Dim LstValues As New List(Of Object) From {ObjBatch, IntRow}
+                    LstValues.AddRange(StrCols.Select(Function(StrCol) dr(StrCol)))
+                    objtxn.FuncExecuteNonQuery(StrUnqId, StrSql, LstValues.ToArray)
+                Next
+                Return {"-1", CStr(IntRow)}
+            Catch ex As Npgsql.PostgresException When ex.SqlState.StartsWith("22")
+                Return {"0", ""}
+            End Try
         End Function
     End Class
 End Namespace

@@ -2,7 +2,7 @@ Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the branch posting upload screen: rows BrId, AcctId, GLHeadId, Consumercode,
     ''' DrCr, Amount, Narration, posted to SAM_tBrPostUpldDtl. View checks, in the handler's order:
-    ''' the accounts (SAM_tUpldAcct) and their branches, the GL heads (SAM_tUpldGLHead), the amounts,
+    ''' the accounts (DEP_tAcctMst) and their branches, the GL heads (GL_tGLHeadMst), the amounts,
     ''' the file name, then FnValidationchk: a consumer code empty, repeated or already posted. The
     ''' flow is DAL_BRSUpload's.
     ''' </summary>
@@ -10,12 +10,12 @@ Namespace DAL_SysAdmin
         Inherits DAL_BRSUpload
 
         Public Sub New()
-            MyBase.New("SAM_tBrMst", "SAM_tBrPostUpldDtl", "Consumercode", "Amount", {"BrId", "AcctId", "GLHeadId", "Consumercode", "DrCr", "Amount", "Narration"}, True, "")
+            MyBase.New("SAM_tBrPostUpldDtl", "Consumercode", "Amount", {"BrId", "AcctId", "GLHeadId", "Consumercode", "DrCr", "Amount numeric", "Narration"}, True, True)
         End Sub
 
-        ''' <summary>The rows whose account is not one of SAM_tUpldAcct: Remarks (the account) and ROwNo (from 1).</summary>
+        ''' <summary>The rows whose account is not one of DEP_tAcctMst: Remarks (the account) and ROwNo (from 1).</summary>
         Public Function FnValidateAcctID_Verify(ByVal StrXml As String, ByVal StrUnqId As String) As DataTable
-            Dim LstAcct As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""AcctId"" FROM ""SAM_tUpldAcct""")
+            Dim LstAcct As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""AcctID"" FROM ""DEP_tAcctMst""")
             Dim dtBad As New DataTable("Table")
             dtBad.Columns.Add("Remarks")
             dtBad.Columns.Add("ROwNo")
@@ -29,13 +29,13 @@ Namespace DAL_SysAdmin
 
         ''' <summary>"-1" when every row's account belongs to the row's branch, else "0".</summary>
         Public Function FnValidateAcctID(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim LstAcct As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""AcctId"" || '|' || ""BrId"" FROM ""SAM_tUpldAcct""")
+            Dim LstAcct As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""AcctID"" || '|' || ""BrID"" FROM ""DEP_tAcctMst""")
             Return {If(FnRows(StrXml).Rows.Cast(Of DataRow).All(Function(dr) LstAcct.Contains(dr("AcctId") & "|" & dr("BrId"))), "-1", "0"), ""}
         End Function
 
-        ''' <summary>"-1" when every row's GL head is one of SAM_tUpldGLHead, else "0".</summary>
+        ''' <summary>"-1" when every row's GL head is one of GL_tGLHeadMst, else "0".</summary>
         Public Function FnValidateGlheadid(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim LstGL As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""GLHeadId"" FROM ""SAM_tUpldGLHead""")
+            Dim LstGL As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""GLHeadId"" FROM ""GL_tGLHeadMst""")
             Return {If(FnRows(StrXml).Rows.Cast(Of DataRow).All(Function(dr) LstGL.Contains(dr("GLHeadId") & "")), "-1", "0"), ""}
         End Function
 

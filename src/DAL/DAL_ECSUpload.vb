@@ -10,7 +10,7 @@ Namespace DAL_SysAdmin
         Inherits DAL_BRSUpload
 
         Public Sub New()
-            MyBase.New("SAM_tBrMst", "SAM_tECSUpldDtl", "Consumercode", "Amount", {"Consumercode", "AcctId", "DueDt", "Amount"}, False, "")
+            MyBase.New("SAM_tECSUpldDtl", "Consumercode", "Amount", {"Consumercode", "AcctId", "DueDt", "Amount numeric"}, True, False)
         End Sub
 
         Protected Overrides Sub FnMoreBadRows(ByVal StrXml As String, ByVal StrUnqId As String, ByVal dtBad As DataTable)

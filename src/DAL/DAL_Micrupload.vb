@@ -11,18 +11,16 @@ Namespace DAL_SysAdmin
         End Sub
 
         ''' <summary>
-        ''' As DAL_NachUpload's, and a first bad row with GLHeadId "0" (RowNumber "0") while an earlier
+        ''' The View check's first bad row is one with GLHeadId "0" (RowNumber "0") while an earlier
         ''' upload of the same file still waits for approval.
         ''' </summary>
-        Public Overrides Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim dtBad As DataTable = FnBadRows(StrXml, StrUnqId)
+        Protected Overrides Sub FnMoreBadRows(ByVal StrXml As String, ByVal StrUnqId As String, ByVal dtBad As DataTable)
             Dim StrFile As String = objTDll.FnXMLToDS(StrXml).Tables("SAM_tPurpose").Rows(0)("DPurpose") & ""
             If objtxn.FuncExecuteDS(StrUnqId, "SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrFile).Tables(0).Rows.Count > 0 Then
                 Dim drPending As DataRow = dtBad.NewRow
                 drPending.ItemArray = {"0", "0"}
                 dtBad.Rows.InsertAt(drPending, 0)
             End If
-            Return FnRtnBadRows(dtBad)
-        End Function
+        End Sub
     End Class
 End Namespace

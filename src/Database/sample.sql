@@ -69,9 +69,10 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('
 INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('BRS', 'Bank statement upload', 'M_BRSUPLD'), ('BRPOST', 'Branch posting', 'M_BRPOST'),
     ('CLOSE', 'Account closure', 'M_CLOSEUP'), ('CORP', 'Corporate account', 'M_COROUP'), ('DIFFINT', 'Interest difference', 'M_DIFFINT'),
     ('ECS', 'ECS debit', 'M_ECSUPLD');
-INSERT INTO "SAM_tUpldAcct" VALUES ('SB1001', 'BR01', 'Anil Rao', 'A'), ('SB1002', 'BR01', 'Meena Iyer', 'A'), ('SB2001', 'BR02', 'Ravi Das', 'A'),
-    ('SB1003', 'BR01', 'Old account', 'C');
-INSERT INTO "SAM_tUpldGLHead" VALUES ('GL100', 'Education cess payable'), ('GL200', 'Branch adjustments'), ('GL300', 'Interest paid');
+-- Savings accounts (A: open, C: closed) and GL heads that the upload rows name.
+INSERT INTO "DEP_tAcctMst" VALUES ('BR01', 'SB01', 'SB1001', 'Anil Rao', 'A'), ('BR01', 'SB01', 'SB1002', 'Meena Iyer', 'A'), ('BR02', 'SB01', 'SB2001', 'Ravi Das', 'A'),
+    ('BR01', 'SB01', 'SB1003', 'Old account', 'C');
+INSERT INTO "GL_tGLHeadMst" VALUES ('GL100', 'Education cess payable'), ('GL200', 'Branch adjustments'), ('GL300', 'Interest paid');
 
 -- == issue 12 ==
 -- Upload menus, each needing one approval (FUTMRK: future marking posted by its maker at once);

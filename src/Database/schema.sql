@@ -660,7 +660,8 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 
 -- == issue 11 ==
 -- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
--- go to a table of its own, keyed by the batch and the row's place in it.
+-- go to a table of its own, keyed by the batch and the row's place in it. The accounts and GL heads
+-- that the rows name are issue 10's DEP_tAcctMst and GL_tGLHeadMst.
 CREATE TABLE "SAM_tUpldHdr" (
     "BatchNo" serial PRIMARY KEY,
     "MnuId" varchar(40) NOT NULL,
@@ -752,19 +753,6 @@ CREATE TABLE "SAM_tBrPostUpldDtl" (
     PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
--- The accounts (A: open, C: closed) and GL heads that the upload screens' rows name.
-CREATE TABLE "SAM_tUpldAcct" (
-    "AcctId" varchar(40) PRIMARY KEY,
-    "BrId" varchar(40) NOT NULL,
-    "AcctName" varchar(200),
-    "Status" varchar(1) NOT NULL DEFAULT 'A'
-);
-
-CREATE TABLE "SAM_tUpldGLHead" (
-    "GLHeadId" varchar(40) PRIMARY KEY,
-    "HeadName" varchar(200)
-);
-
 -- The lists of business operations (the upload purposes) and currencies that the upload and GL
 -- automatic posting screens offer.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
@@ -772,22 +760,8 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"');
 
 -- == issue 12 ==
--- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr, made here as there
--- where issue 11's section has not made it; each screen's rows go to a table of its own, keyed by
--- the batch and the row's place in it.
-CREATE TABLE IF NOT EXISTS "SAM_tUpldHdr" (
-    "BatchNo" serial PRIMARY KEY,
-    "MnuId" varchar(40) NOT NULL,
-    "Purpose" varchar(40),
-    "ValueDt" varchar(20),
-    "FileName" varchar(400),
-    "TotRows" varchar(20),
-    "TotAmt" varchar(40),
-    "CrtdBy" varchar(40),
-    "CrtdDt" varchar(40),
-    "ApprvdBy" varchar(40),
-    "ApprvdDt" varchar(40)
-);
+-- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr; each screen's rows go
+-- to a table of its own, keyed by the batch and the row's place in it.
 
 -- Fixed assets.
 CREATE TABLE "SAM_tFAUpldDtl" (
