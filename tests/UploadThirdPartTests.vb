@@ -81,7 +81,7 @@ Public Class UploadThirdPartTests
         FnEndKey("MAKER")
         Dim StrRet() As String = objScr(0).FnSetToDB(FnUpReq(objScr, "a", "", "A", "CHECKER"), False)
         Assert.Equal("-1", StrRet(0))
-        Assert.Equal(2L, CLng(FnSql("SELECT count(*) FROM """ & objScr(7) & """ JOIN ""SAM_tUpldBatch"" USING (""BatchId"") WHERE ""DPurpose"" = $1 AND ""CrtdBy"" = 'MAKER' AND ""ApprvdBy"" = 'CHECKER'", FnDPurpose(objScr, "a"))))
+        Assert.Equal(2L, CLng(FnSql("SELECT count(*) FROM """ & objScr(7) & """ JOIN ""SAM_tUpldHdr"" USING (""BatchNo"") WHERE ""FileName"" = $1 AND ""CrtdBy"" = 'MAKER' AND ""ApprvdBy"" = 'CHECKER'", FnDPurpose(objScr, "a"))))
         Assert.Equal(0L, FnPending(FnKey(objScr, "a")))
     End Sub
 
@@ -113,7 +113,7 @@ Public Class UploadThirdPartTests
         Dim StrRet() As String = objScr(0).FnSetToDB(FnUpReq(objScr, "r", "", "R", "CHECKER"), False)
         Assert.Equal({"-1", "P004"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal(0L, FnPending(FnKey(objScr, "r")))
-        Assert.Equal(0L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUpldBatch"" WHERE ""DPurpose"" = $1", FnDPurpose(objScr, "r"))))
+        Assert.Equal(0L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUpldHdr"" WHERE ""FileName"" = $1", FnDPurpose(objScr, "r"))))
     End Sub
 
     <Fact>

@@ -47,10 +47,10 @@ Namespace DAL_SysAdmin
         ''' with StrKnownSql one of the values that query answers); the amount column ("" for none; a
         ''' number above zero); the columns posted, each with the type it is posted as where that is
         ''' not text ("Amount numeric"); and the rule of the value date (SQL on $1, the date, and
-        ''' "BussDt"; by default not after the business date).
+        ''' "BussDt"; "" for not after the business date).
         ''' </summary>
         Protected Sub New(ByVal StrDtlTbl As String, ByVal StrKeyCol As String, ByVal StrAmtCol As String, ByVal StrCols() As String, ByVal BlnUnqKey As Boolean, ByVal BlnOnce As Boolean,
-                          Optional ByVal StrKnownSql As String = "", Optional ByVal StrValueDtSql As String = """BussDt""::date >= $1::date")
+                          Optional ByVal StrKnownSql As String = "", Optional ByVal StrValueDtSql As String = "")
             Me.StrDtlTbl = StrDtlTbl
             Me.StrKeyCol = StrKeyCol
             Me.StrAmtCol = StrAmtCol
@@ -59,7 +59,7 @@ Namespace DAL_SysAdmin
             Me.BlnUnqKey = BlnUnqKey
             Me.BlnOnce = BlnOnce
             Me.StrKnownSql = StrKnownSql
-            Me.StrValueDtSql = StrValueDtSql
+            Me.StrValueDtSql = If(StrValueDtSql = "", """BussDt""::date >= $1::date", StrValueDtSql)
         End Sub
 
         ''' <summary>The uploaded rows of a screen XML, with the key and every posted column (an empty table when it has none).</summary>

@@ -11,7 +11,7 @@ Namespace DAL_SysAdmin
         Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
 
         Public Sub New()
-            MyBase.New("RECON", "SAM_tReconUpldDtl", {"TransactionDt date", "BrID text", "RefNo text", "DrCr text", "Amount numeric"}, "RefNo", "Amount",
+            MyBase.New("SAM_tReconUpldDtl", {"TransactionDt date", "BrID text", "RefNo text", "DrCr text", "Amount numeric"}, "RefNo", "Amount",
                        """TransactionDt"" !~ '^[0-9]{4}-[0-9]{2}-[0-9]{2}$' OR ""DrCr"" NOT IN ('D', 'C') OR NOT EXISTS (SELECT 1 FROM ""SAM_tBrMst"" b WHERE b.""BrId"" = r.""BrID"")",
                        "$1::date BETWEEN ""BussDt""::date - 90 AND ""BussDt""::date")
         End Sub

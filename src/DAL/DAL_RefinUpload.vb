@@ -8,7 +8,7 @@ Namespace DAL_SysAdmin
         Inherits DAL_ROIUpload
 
         Public Sub New()
-            MyBase.New("REFIN", "SAM_tRefinUpldDtl", {"Pk_Id text", "AcctId text", "Amount numeric"}, "Pk_Id", "Amount", "trim(""AcctId"") = ''",
+            MyBase.New("SAM_tRefinUpldDtl", {"Pk_Id text", "AcctId text", "Amount numeric"}, "Pk_Id", "Amount", "trim(""AcctId"") = ''",
                        "$1::date BETWEEN date_trunc('month', ""BussDt""::date) AND ""BussDt""::date")
         End Sub
     End Class

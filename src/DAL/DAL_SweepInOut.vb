@@ -9,7 +9,7 @@ Namespace DAL_SysAdmin
         Inherits DAL_ServiceTax
 
         Public Sub New()
-            MyBase.New("SWEEP", "SAM_tSweepUpldDtl", {"RowNumber text", "GLHeadId text", "AcctId text", "SweepType text", "Amount numeric"}, "Amount", "trim(""AcctId"") = '' OR ""SweepType"" NOT IN ('I', 'O')")
+            MyBase.New("SAM_tSweepUpldDtl", {"RowNumber text", "GLHeadId text", "AcctId text", "SweepType text", "Amount numeric"}, "Amount", "trim(""AcctId"") = '' OR ""SweepType"" NOT IN ('I', 'O')")
         End Sub
 
         ''' <summary>"0" when the upload holds no row to sweep; else "-1" and the bad rows of DAL_ROIUpload's check, none when all pass.</summary>

@@ -7,7 +7,7 @@ Namespace DAL_SysAdmin
         Inherits DAL_ServiceTax
 
         Public Sub New()
-            MyBase.New("TDSDEP", "SAM_tTDSDepUpldDtl", {"RowNumber text", "GLHeadId text", "AcctId text", "TDSAmt numeric"}, "TDSAmt", "trim(""AcctId"") = ''")
+            MyBase.New("SAM_tTDSDepUpldDtl", {"RowNumber text", "GLHeadId text", "AcctId text", "TDSAmt numeric"}, "TDSAmt", "trim(""AcctId"") = ''")
         End Sub
     End Class
 End Namespace

@@ -7,7 +7,7 @@ Namespace DAL_SysAdmin
         Inherits DAL_ServiceTax
 
         Public Sub New()
-            MyBase.New("TDSOTH", "SAM_tTDSOthUpldDtl", {"RowNumber text", "GLHeadId text", "PartyName text", "TDSAmt numeric"}, "TDSAmt", "trim(""PartyName"") = ''")
+            MyBase.New("SAM_tTDSOthUpldDtl", {"RowNumber text", "GLHeadId text", "PartyName text", "TDSAmt numeric"}, "TDSAmt", "trim(""PartyName"") = ''")
         End Sub
     End Class
 End Namespace

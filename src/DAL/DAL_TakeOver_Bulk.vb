@@ -9,7 +9,7 @@ Namespace DAL_SysAdmin
         Inherits DAL_ROIUpload
 
         Public Sub New()
-            MyBase.New("TKOVR", "SAM_tTakeOverUpldDtl", {"RowNumber text", "Acctid text", "FromBank text", "Amount numeric"}, "Acctid", "Amount", "trim(""FromBank"") = ''", """BussDt""::date >= $1::date")
+            MyBase.New("SAM_tTakeOverUpldDtl", {"RowNumber text", "Acctid text", "FromBank text", "Amount numeric"}, "Acctid", "Amount", "trim(""FromBank"") = ''", """BussDt""::date >= $1::date")
         End Sub
     End Class
 End Namespace

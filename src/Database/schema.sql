@@ -844,8 +844,8 @@ CREATE TABLE "SAM_tNachUpldDtl" (
 
 -- == issue 13 ==
 -- Uploads (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk
--- and data uploads): the upload purposes each screen offers, the header of every approved batch,
--- and one table a screen for the rows it posts. A batch waits in SAM_tUnAuth until approved.
+-- and data uploads): the upload purposes each screen offers and one table a screen for the rows it
+-- posts. A batch waits in SAM_tUnAuth until approved.
 CREATE TABLE "SAM_tUpldPurpose" (
     "UpldType" varchar(20) NOT NULL,            -- the screen: ROI, RECON, REFIN, STAX, SWEEP, TDSDEP, TDSOTH, TKOVR, DATA
     "Purpose" varchar(40) NOT NULL,
@@ -853,82 +853,79 @@ CREATE TABLE "SAM_tUpldPurpose" (
     PRIMARY KEY ("UpldType", "Purpose")
 );
 
-CREATE TABLE "SAM_tUpldBatch" (
-    "BatchId" serial PRIMARY KEY,
-    "UpldType" varchar(20) NOT NULL,
-    "Purpose" varchar(40),
-    "DPurpose" varchar(200),
-    "Valuedt" varchar(20),
-    "Totrows" varchar(20),
-    "Totamt" varchar(40),
-    "TotDrAmt" varchar(40),
-    "CrtdBy" varchar(40),
-    "ApprvdBy" varchar(40),
-    "ApprvdDt" varchar(40)
-);
-
+-- Each screen's rows, keyed by issue 11's batch header SAM_tUpldHdr and the row's place in the batch.
 CREATE TABLE "SAM_tROIUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "Consumercode" varchar(40),
-    "IntRate" numeric(9, 4)
+    "IntRate" numeric(9, 4),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tReconUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "TransactionDt" date,
     "BrID" varchar(40),
     "RefNo" varchar(40),
     "DrCr" varchar(1),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tRefinUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "Pk_Id" varchar(40),
     "AcctId" varchar(40),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tSTaxUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "DrCr" varchar(1),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tSweepUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "AcctId" varchar(40),
     "SweepType" varchar(1),                     -- I: sweep in, O: sweep out
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tTDSDepUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "AcctId" varchar(40),
-    "TDSAmt" numeric(18, 2)
+    "TDSAmt" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tTDSOthUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "PartyName" varchar(200),
-    "TDSAmt" numeric(18, 2)
+    "TDSAmt" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tTakeOverUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "Acctid" varchar(40),
     "FromBank" varchar(200),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
