@@ -91,9 +91,9 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
     ('M_SWEEPUPLD', 'Sweep in and out upload', 1, 'N'), ('M_TDSDEPUPLD', 'TDS on deposits upload', 1, 'N'),
     ('M_TDSOTHUPLD', 'TDS others upload', 1, 'N'), ('M_TKOVRUPLD', 'Take-over bulk upload', 1, 'N'),
     ('M_BULKUPLD', 'Bulk upload', 0, 'N'), ('M_DATAUPLD', 'Data upload', 0, 'N');
-INSERT INTO "SAM_tUpldPurpose" VALUES
-    ('ROI', 'ROIREV', 'Revised rates of interest'), ('RECON', 'BNKSTMT', 'Bank statement'),
-    ('REFIN', 'REFINCLM', 'Refinance claim'), ('STAX', 'STAXMON', 'Monthly service tax'),
-    ('SWEEP', 'SWEEPDAY', 'Daily sweep'), ('TDSDEP', 'TDSQTR', 'Quarterly TDS on deposits'),
-    ('TDSOTH', 'TDSCONTR', 'TDS on contractors'), ('TKOVR', 'TKOVRLOAN', 'Loans taken over'),
-    ('DATA', 'CUSTDATA', 'Customer data'), ('DATA', 'ACCTDATA', 'Account data');
+INSERT INTO "SAM_tBusnsOprtnMst" VALUES
+    ('ROIREV', 'Revised rates of interest', 'M_ROIUPLD'), ('BNKSTMT', 'Bank statement', 'M_RECONUPLD'),
+    ('REFINCLM', 'Refinance claim', 'M_REFINUPLD'), ('STAXMON', 'Monthly service tax', 'M_STAXUPLD'),
+    ('SWEEPDAY', 'Daily sweep', 'M_SWEEPUPLD'), ('TDSQTR', 'Quarterly TDS on deposits', 'M_TDSDEPUPLD'),
+    ('TDSCONTR', 'TDS on contractors', 'M_TDSOTHUPLD'), ('TKOVRLOAN', 'Loans taken over', 'M_TKOVRUPLD'),
+    ('CUSTDATA', 'Customer data', 'M_DATAUPLD'), ('ACCTDATA', 'Account data', 'M_DATAUPLD');

@@ -844,14 +844,9 @@ CREATE TABLE "SAM_tNachUpldDtl" (
 
 -- == issue 13 ==
 -- Uploads (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk
--- and data uploads): the upload purposes each screen offers and one table a screen for the rows it
--- posts. A batch waits in SAM_tUnAuth until approved.
-CREATE TABLE "SAM_tUpldPurpose" (
-    "UpldType" varchar(20) NOT NULL,            -- the screen: ROI, RECON, REFIN, STAX, SWEEP, TDSDEP, TDSOTH, TKOVR, DATA
-    "Purpose" varchar(40) NOT NULL,
-    "DPurpose" varchar(200),
-    PRIMARY KEY ("UpldType", "Purpose")
-);
+-- and data uploads): one table a screen for the rows it posts. A batch waits in SAM_tUnAuth until
+-- approved. The upload purposes each screen offers are the business operations of its menu
+-- (SAM_tBusnsOprtnMst, as issue 11's BSOPR), one list a screen (DATAUPLD: the bulk and data uploads).
 
 -- Each screen's rows, keyed by issue 11's batch header SAM_tUpldHdr and the row's place in the batch.
 CREATE TABLE "SAM_tROIUpldDtl" (
@@ -929,12 +924,12 @@ CREATE TABLE "SAM_tTakeOverUpldDtl" (
 );
 
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
-    ('ROIUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''ROI'' ORDER BY "Purpose"'),
-    ('RECONUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''RECON'' ORDER BY "Purpose"'),
-    ('REFINUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''REFIN'' ORDER BY "Purpose"'),
-    ('STAXUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''STAX'' ORDER BY "Purpose"'),
-    ('SWEEPUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''SWEEP'' ORDER BY "Purpose"'),
-    ('TDSDEPUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TDSDEP'' ORDER BY "Purpose"'),
-    ('TDSOTHUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TDSOTH'' ORDER BY "Purpose"'),
-    ('TKOVRUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TKOVR'' ORDER BY "Purpose"'),
-    ('DATAUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''DATA'' ORDER BY "Purpose"');
+    ('ROIUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_ROIUPLD'' ORDER BY "OprtnId"'),
+    ('RECONUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_RECONUPLD'' ORDER BY "OprtnId"'),
+    ('REFINUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_REFINUPLD'' ORDER BY "OprtnId"'),
+    ('STAXUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_STAXUPLD'' ORDER BY "OprtnId"'),
+    ('SWEEPUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_SWEEPUPLD'' ORDER BY "OprtnId"'),
+    ('TDSDEPUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_TDSDEPUPLD'' ORDER BY "OprtnId"'),
+    ('TDSOTHUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_TDSOTHUPLD'' ORDER BY "OprtnId"'),
+    ('TKOVRUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_TKOVRUPLD'' ORDER BY "OprtnId"'),
+    ('DATAUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_DATAUPLD'' ORDER BY "OprtnId"');
