@@ -917,7 +917,8 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 
 -- == issue 11 ==
 -- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
--- go to a table of its own, keyed by the batch and the row's place in it.
+-- go to a table of its own, keyed by the batch and the row's place in it. The accounts and GL heads
+-- that the rows name are issue 10's DEP_tAcctMst and GL_tGLHeadMst.
 CREATE TABLE "SAM_tUpldHdr" (
     "BatchNo" serial PRIMARY KEY,
     "MnuId" varchar(40) NOT NULL,
@@ -1009,19 +1010,6 @@ CREATE TABLE "SAM_tBrPostUpldDtl" (
     PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
--- The accounts (A: open, C: closed) and GL heads that the upload screens' rows name.
-CREATE TABLE "SAM_tUpldAcct" (
-    "AcctId" varchar(40) PRIMARY KEY,
-    "BrId" varchar(40) NOT NULL,
-    "AcctName" varchar(200),
-    "Status" varchar(1) NOT NULL DEFAULT 'A'
-);
-
-CREATE TABLE "SAM_tUpldGLHead" (
-    "GLHeadId" varchar(40) PRIMARY KEY,
-    "HeadName" varchar(200)
-);
-
 -- The lists of business operations (the upload purposes) and currencies that the upload and GL
 -- automatic posting screens offer.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
@@ -1029,22 +1017,8 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"');
 
 -- == issue 12 ==
--- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr, made here as there
--- where issue 11's section has not made it; each screen's rows go to a table of its own, keyed by
--- the batch and the row's place in it.
-CREATE TABLE IF NOT EXISTS "SAM_tUpldHdr" (
-    "BatchNo" serial PRIMARY KEY,
-    "MnuId" varchar(40) NOT NULL,
-    "Purpose" varchar(40),
-    "ValueDt" varchar(20),
-    "FileName" varchar(400),
-    "TotRows" varchar(20),
-    "TotAmt" varchar(40),
-    "CrtdBy" varchar(40),
-    "CrtdDt" varchar(40),
-    "ApprvdBy" varchar(40),
-    "ApprvdDt" varchar(40)
-);
+-- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr; each screen's rows go
+-- to a table of its own, keyed by the batch and the row's place in it.
 
 -- Fixed assets.
 CREATE TABLE "SAM_tFAUpldDtl" (
@@ -1127,100 +1101,92 @@ CREATE TABLE "SAM_tNachUpldDtl" (
 
 -- == issue 13 ==
 -- Uploads (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk
--- and data uploads): the upload purposes each screen offers, the header of every approved batch,
--- and one table a screen for the rows it posts. A batch waits in SAM_tUnAuth until approved.
-CREATE TABLE "SAM_tUpldPurpose" (
-    "UpldType" varchar(20) NOT NULL,            -- the screen: ROI, RECON, REFIN, STAX, SWEEP, TDSDEP, TDSOTH, TKOVR, DATA
-    "Purpose" varchar(40) NOT NULL,
-    "DPurpose" varchar(200),
-    PRIMARY KEY ("UpldType", "Purpose")
-);
+-- and data uploads): one table a screen for the rows it posts. A batch waits in SAM_tUnAuth until
+-- approved. The upload purposes each screen offers are the business operations of its menu
+-- (SAM_tBusnsOprtnMst, as issue 11's BSOPR), one list a screen (DATAUPLD: the bulk and data uploads).
 
-CREATE TABLE "SAM_tUpldBatch" (
-    "BatchId" serial PRIMARY KEY,
-    "UpldType" varchar(20) NOT NULL,
-    "Purpose" varchar(40),
-    "DPurpose" varchar(200),
-    "Valuedt" varchar(20),
-    "Totrows" varchar(20),
-    "Totamt" varchar(40),
-    "TotDrAmt" varchar(40),
-    "CrtdBy" varchar(40),
-    "ApprvdBy" varchar(40),
-    "ApprvdDt" varchar(40)
-);
-
+-- Each screen's rows, keyed by issue 11's batch header SAM_tUpldHdr and the row's place in the batch.
 CREATE TABLE "SAM_tROIUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "Consumercode" varchar(40),
-    "IntRate" numeric(9, 4)
+    "IntRate" numeric(9, 4),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tReconUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "TransactionDt" date,
     "BrID" varchar(40),
     "RefNo" varchar(40),
     "DrCr" varchar(1),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tRefinUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "Pk_Id" varchar(40),
     "AcctId" varchar(40),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tSTaxUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "DrCr" varchar(1),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tSweepUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "AcctId" varchar(40),
     "SweepType" varchar(1),                     -- I: sweep in, O: sweep out
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tTDSDepUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "AcctId" varchar(40),
-    "TDSAmt" numeric(18, 2)
+    "TDSAmt" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tTDSOthUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "GLHeadId" varchar(40),
     "PartyName" varchar(200),
-    "TDSAmt" numeric(18, 2)
+    "TDSAmt" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 CREATE TABLE "SAM_tTakeOverUpldDtl" (
-    "BatchId" integer NOT NULL REFERENCES "SAM_tUpldBatch",
-    "RowNumber" varchar(20),
+    "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
+    "RowNumber" integer NOT NULL,
     "Acctid" varchar(40),
     "FromBank" varchar(200),
-    "Amount" numeric(18, 2)
+    "Amount" numeric(18, 2),
+    PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
-    ('ROIUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''ROI'' ORDER BY "Purpose"'),
-    ('RECONUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''RECON'' ORDER BY "Purpose"'),
-    ('REFINUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''REFIN'' ORDER BY "Purpose"'),
-    ('STAXUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''STAX'' ORDER BY "Purpose"'),
-    ('SWEEPUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''SWEEP'' ORDER BY "Purpose"'),
-    ('TDSDEPUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TDSDEP'' ORDER BY "Purpose"'),
-    ('TDSOTHUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TDSOTH'' ORDER BY "Purpose"'),
-    ('TKOVRUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''TKOVR'' ORDER BY "Purpose"'),
-    ('DATAUPLD', 'SELECT "Purpose", "DPurpose" FROM "SAM_tUpldPurpose" WHERE "UpldType" = ''DATA'' ORDER BY "Purpose"');
+    ('ROIUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_ROIUPLD'' ORDER BY "OprtnId"'),
+    ('RECONUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_RECONUPLD'' ORDER BY "OprtnId"'),
+    ('REFINUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_REFINUPLD'' ORDER BY "OprtnId"'),
+    ('STAXUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_STAXUPLD'' ORDER BY "OprtnId"'),
+    ('SWEEPUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_SWEEPUPLD'' ORDER BY "OprtnId"'),
+    ('TDSDEPUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_TDSDEPUPLD'' ORDER BY "OprtnId"'),
+    ('TDSOTHUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_TDSOTHUPLD'' ORDER BY "OprtnId"'),
+    ('TKOVRUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_TKOVRUPLD'' ORDER BY "OprtnId"'),
+    ('DATAUPLD', 'SELECT "OprtnId" AS "Purpose", "OprtnName" AS "DPurpose" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = ''M_DATAUPLD'' ORDER BY "OprtnId"');
