@@ -137,6 +137,34 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 6 ==
 
 -- == issue 7 ==
+-- GL heads that the product links and the other issue 7 screens look up.
+CREATE TABLE "SAM_tGLHeadMst" (
+    "GLHeadId" varchar(40) PRIMARY KEY,
+    "HeadName" varchar(200),
+    "CyId" varchar(10)
+);
+
+-- Product links: the GL heads of a product, one row a head; history in _H (HistPKID a version).
+CREATE TABLE "SAM_tPrdGlLnk" (
+    "PrdId" varchar(40) NOT NULL,
+    "GLHeadId" varchar(40) NOT NULL,
+    "HeadName" varchar(200),
+    "CyId" varchar(10),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("PrdId", "GLHeadId")
+);
+CREATE TABLE "SAM_tPrdGlLnk_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tPrdGlLnk"
+);
 
 -- == issue 8 ==
 
