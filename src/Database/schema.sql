@@ -166,6 +166,29 @@ CREATE TABLE "SAM_tPrdGlLnk_H" (
     LIKE "SAM_tPrdGlLnk"
 );
 
+-- Account-transfer mappings: the transfers of a business operation, one row a transfer.
+CREATE TABLE "SAM_tBusnsAcctTrfmapng" (
+    "OprtnID" varchar(40) NOT NULL,
+    "SrlNo" integer NOT NULL,
+    "DrGLHeadId" varchar(40),
+    "CrGLHeadId" varchar(40),
+    "Narration" varchar(200),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("OprtnID", "SrlNo")
+);
+CREATE TABLE "SAM_tBusnsAcctTrfmapng_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tBusnsAcctTrfmapng"
+);
+
 -- == issue 8 ==
 
 -- == issue 9 ==
