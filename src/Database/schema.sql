@@ -40,6 +40,18 @@ CREATE TABLE "SAM_tSeqInitial" (
     "Suffix" varchar(40) NOT NULL DEFAULT '',
     "IncrBy" bigint NOT NULL DEFAULT 1,
     "CurrVal" bigint NOT NULL DEFAULT 1,
+    -- issue 7, the sequence creator: the first value and the record status of a defined
+    -- sequence; a sequence that GetNextValue creates by itself counts as approved.
+    "StartVal" bigint,
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
     PRIMARY KEY ("Purpose", "BrId")
 );
 
@@ -187,6 +199,12 @@ CREATE TABLE "SAM_tBusnsAcctTrfmapng" (
 CREATE TABLE "SAM_tBusnsAcctTrfmapng_H" (
     "HistPKID" integer NOT NULL,
     LIKE "SAM_tBusnsAcctTrfmapng"
+);
+
+-- Sequence definitions: the history of SAM_tSeqInitial (above), one version a HistPKID.
+CREATE TABLE "SAM_tSeqInitial_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tSeqInitial"
 );
 
 -- == issue 8 ==
