@@ -207,6 +207,42 @@ CREATE TABLE "SAM_tSeqInitial_H" (
     LIKE "SAM_tSeqInitial"
 );
 
+-- Report definitions: a report and its parameters, one row a parameter; history in _H.
+CREATE TABLE "FRW_tSchldRpts" (
+    "RoutineRptCode" varchar(40) NOT NULL,
+    "RptCode" varchar(40) NOT NULL,
+    "RptName" varchar(200),
+    "Frequency" varchar(20),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("RoutineRptCode", "RptCode")
+);
+CREATE TABLE "FRW_tSchldRptsParams" (
+    "RoutineRptCode" varchar(40) NOT NULL,
+    "RptCode" varchar(40) NOT NULL,
+    "SrlNo" integer NOT NULL,
+    "ParamName" varchar(100),
+    "ParamVal" varchar(400),
+    "ParamTblName" varchar(100),
+    PRIMARY KEY ("RoutineRptCode", "RptCode", "SrlNo"),
+    FOREIGN KEY ("RoutineRptCode", "RptCode") REFERENCES "FRW_tSchldRpts"
+);
+CREATE TABLE "FRW_tSchldRpts_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tSchldRpts"
+);
+CREATE TABLE "FRW_tSchldRptsParams_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tSchldRptsParams"
+);
+
 -- == issue 8 ==
 
 -- == issue 9 ==
