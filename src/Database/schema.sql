@@ -243,6 +243,63 @@ CREATE TABLE "FRW_tSchldRptsParams_H" (
     LIKE "FRW_tSchldRptsParams"
 );
 
+-- Business rules and their sub-rules, one row a sub-rule; history in _H.
+CREATE TABLE "FRW_tBusnsRulesEnt" (
+    "BRuleId" varchar(40) PRIMARY KEY,
+    "BRuleDesc" varchar(200),
+    "PrdId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+CREATE TABLE "FRW_tBusnssubRules" (
+    "BRuleId" varchar(40) NOT NULL REFERENCES "FRW_tBusnsRulesEnt",
+    "SubRuleID" varchar(40) NOT NULL,
+    "SubRuleDesc" varchar(200),
+    "FldName" varchar(100),
+    "Oprtr" varchar(10),
+    "FldVal" varchar(200),
+    PRIMARY KEY ("BRuleId", "SubRuleID")
+);
+CREATE TABLE "FRW_tBusnsRulesEnt_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tBusnsRulesEnt"
+);
+CREATE TABLE "FRW_tBusnssubRules_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tBusnssubRules"
+);
+
+-- Business rules linked to callers (menus or business operations), one row a rule; history in _H.
+CREATE TABLE "FRW_tBRuleLnk" (
+    "CallerType" varchar(20) NOT NULL,
+    "CallerTypeId" varchar(40) NOT NULL,
+    "SrlNo" integer NOT NULL,
+    "BruleId" varchar(40) NOT NULL,
+    "SuccessAction" varchar(100),
+    "FailureAction" varchar(100),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("CallerType", "CallerTypeId", "SrlNo")
+);
+CREATE TABLE "FRW_tBRuleLnk_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tBRuleLnk"
+);
+
 -- == issue 8 ==
 
 -- == issue 9 ==
