@@ -300,6 +300,11 @@ CREATE TABLE "FRW_tBRuleLnk_H" (
     LIKE "FRW_tBRuleLnk"
 );
 
+-- List purposes of the issue's screens.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BUSNSRULE', 'SELECT "BRuleId", "BRuleDesc" FROM "FRW_tBusnsRulesEnt" WHERE "Approve" = ''Y'' ORDER BY "BRuleId"'),
+    ('GLHEAD', 'SELECT "GLHeadId", "HeadName", "CyId" FROM "SAM_tGLHeadMst" ORDER BY "GLHeadId"');
+
 -- == issue 8 ==
 
 -- == issue 9 ==
