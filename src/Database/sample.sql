@@ -16,7 +16,13 @@ INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
     ('M_PRDLNK', 'Product links', 1, 'Y'), ('M_ACTRF', 'Account-transfer mapping', 1, 'Y'),
     ('M_SEQ', 'Sequence creator', 1, 'Y'), ('M_RPTGEN', 'Report definitions', 1, 'Y'),
-    ('M_BRULE', 'Business rules', 1, 'Y'), ('M_BRLNK', 'Business rule links', 1, 'Y');
+    ('M_BRULE', 'Business rules', 1, 'Y'), ('M_BRLNK', 'Business rule links', 1, 'Y'),
+    ('M_OPRLVL', 'Approval levels', 1, 'Y');
+-- Two customers, one on the defaulters list (not yet approved, so it may be deleted), with an address.
+INSERT INTO "CUS_tCusMst" VALUES ('C001', 'Asha Rao', 'HO01'), ('C002', 'Ravi Kumar', 'BR02');
+INSERT INTO "LON_tDefaultersList" VALUES ('C001', 'Two instalments overdue', 'N', 'SYSTEM', '2026-12-14'), ('C002', 'Verified', 'Y', 'SYSTEM', '2026-12-14');
+INSERT INTO "SAM_tAddDetl" ("PURPOSE", "ID", "ADDTYPE", "ADDR1", "CITY", "PINCODE", "CRTDBY", "APPROVE") VALUES
+    ('CUS', 'C001', 'R', '12 Lake view', 'Pune', '411002', 'SYSTEM', 'Y') ON CONFLICT DO NOTHING;
 -- Two approved business rules to link.
 INSERT INTO "FRW_tBusnsRulesEnt" ("BRuleId", "BRuleDesc", "Approve", "SendtoEdit") VALUES ('BR1', 'Minimum balance', 'Y', 'N'), ('BR2', 'Daily limit', 'Y', 'N');
 INSERT INTO "SAM_tGLHeadMst" VALUES ('GL100', 'Cash in hand', 'INR'), ('GL200', 'Savings deposits', 'INR'), ('GL300', 'Interest paid', 'INR');

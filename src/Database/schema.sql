@@ -328,6 +328,43 @@ CREATE TABLE "FRW_tBRuleLnk_H" (
     LIKE "FRW_tBRuleLnk"
 );
 
+-- Approval levels of a branch: one row a screen and operation; history in _H (HistPKID a version).
+CREATE TABLE "SAM_tBusnsOprtnLvls" (
+    "BrID" varchar(40) NOT NULL,
+    "ScreenId" varchar(40) NOT NULL,
+    "OperationID" varchar(40) NOT NULL,
+    "ApprvLvls" integer NOT NULL DEFAULT 1,
+    "AllowOverride" varchar(1) NOT NULL DEFAULT 'N',
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("BrID", "ScreenId", "OperationID")
+);
+CREATE TABLE "SAM_tBusnsOprtnLvls_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tBusnsOprtnLvls"
+);
+
+-- Customers and the defaulters list, as far as the approval levels screen reads them.
+CREATE TABLE "CUS_tCusMst" (
+    "CusID" varchar(40) PRIMARY KEY,
+    "MemberName" varchar(200),
+    "BrID" varchar(40)
+);
+CREATE TABLE "LON_tDefaultersList" (
+    "CusID" varchar(40) PRIMARY KEY REFERENCES "CUS_tCusMst",
+    "Remarks" varchar(400),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40)
+);
+
 -- List purposes of the issue's screens.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BUSNSRULE', 'SELECT "BRuleId", "BRuleDesc" FROM "FRW_tBusnsRulesEnt" WHERE "Approve" = ''Y'' ORDER BY "BRuleId"'),

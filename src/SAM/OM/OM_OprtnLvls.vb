@@ -203,10 +203,10 @@ Namespace SAM.OM
                         End If
                     Case "U"
                         ' Opens the pending record whose key is the primary key from
-                        ' TBLCONTROLDEF. Like M, the record is nested XML in the XmlStr column.
+                        ' TBLCONTROLDEF. Like M, the record is nested XML in the first column.
                         StrRet2 = objuna.FnGETUnAuth(strunqid, strPKID)
                         dsobj = objthedll.FnXMLToDS(StrRet2(1), "")
-                        dsobj = objthedll.FnXMLToDS(dsobj.Tables(0).Rows(0).Item("XmlStr"), "")
+                        dsobj = objthedll.FnXMLToDS(dsobj.Tables(0).Rows(0).Item(0), "")
                         ' The record key joins branch, screen and operation with pipes. For
                         ' example, branch 001, screen 45 and operation 7 give "001|45|7".
                         strScrMVal = dsobj.Tables("SAM_tBusnsOprtnLvls").Rows(0).Item("BrID") + "|" + dsobj.Tables("ITEMDET").Rows(0).Item("ScreenId") + "|" + dsobj.Tables("ITEMDET").Rows(0).Item("OperationID")
@@ -365,7 +365,7 @@ Namespace SAM.OM
                 temp = temp.Replace("&gt;", ">")
                 temp = temp.Replace("&amp;gt;", ">")
                 temp = temp.Replace("&amp;lt;", "<")
-                dsobj = objthedll.FnXMLToDS(temp, "")
+                dsnew = dsobj : strscreenxml = objthedll.FnDSToXML(dsobj) : dsobj = objthedll.FnXMLToDS(temp, "")
 
                 XMLStr = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                 If strmode = "NC" Or strmode = "GC" Then
@@ -676,7 +676,7 @@ Namespace SAM.OM
                         objDATxn.FuncRollbackTransaction(strunqid)
                         TxnFlag = False
                     End If
-                    Return StrLclRet
+                    Return StrRet
 
                 ElseIf strmode = "GF" Then
                     Dim dsnew1 As New DataSet
@@ -703,7 +703,7 @@ Namespace SAM.OM
                         objDATxn.FuncRollbackTransaction(strunqid)
                         TxnFlag = False
                     End If
-                    Return StrLclRet
+                    Return StrRet
 
                 ElseIf strmode = "R" Then
                     Dim strRejApp As String = "R"
