@@ -19,9 +19,9 @@ Public Class CTransferMappingTests
 
     <Fact>
     Public Sub ANewMappingNeedsAKnownOperationAndASecondUsersApproval()
-        Dim StrOp As String = "T" & StrRun
+        Dim StrOp As String = "CT" & StrRun
         FnSql("INSERT INTO ""SAM_tBusnsOprtnMst"" VALUES ($1, 'Transfer test', 'M_ACTRF')", StrOp)
-        Assert.Equal("V002", FnMsgCodes(FnFetch("N", "NO" & StrRun)(1)))
+        Assert.Equal("V002", FnMsgCodes(FnFetch("N", "CNO" & StrRun)(1)))
         Assert.Equal("-1", FnFetch("N", StrOp)(0))
         Assert.Equal("P006", FnSet("NC", "MAKER", StrOp))
         Assert.Equal("V027", FnSet("NC", "MAKER", StrOp))
@@ -34,7 +34,7 @@ Public Class CTransferMappingTests
 
     <Fact>
     Public Sub AModificationIsApprovedIntoTheHistoryAndANewRecordRejected()
-        Dim StrOp As String = "U" & StrRun
+        Dim StrOp As String = "CU" & StrRun
         FnSet("NC", "MAKER", StrOp)
         FnSet("A", "CHECKER", StrOp)
         Assert.Equal("P001", FnSet("MC", "MAKER", StrOp, "Changed"))
@@ -51,7 +51,7 @@ Public Class CTransferMappingTests
 
     <Fact>
     Public Sub ADraftIsConfirmedAndTheMappingDeleted()
-        Dim StrOp As String = "D" & StrRun
+        Dim StrOp As String = "CD" & StrRun
         Assert.Equal("P005", FnSet("NF", "MAKER", StrOp))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrOp))
         Assert.Contains("<OprtnID>" & StrOp & "</OprtnID>", FnFetch("G", "", StrPKID)(1))

@@ -19,9 +19,9 @@ Public Class FRWBusnsRuleLinkTests
 
     <Fact>
     Public Sub ANewLinkNeedsAKnownCallerAndRuleAndASecondUsersApproval()
-        Dim StrCaller As String = "A" & StrRun
+        Dim StrCaller As String = "KA" & StrRun
         FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"") VALUES ($1)", StrCaller)
-        Assert.Equal("V002", FnMsgCodes(FnFetch("N", "NO" & StrRun)(1)))
+        Assert.Equal("V002", FnMsgCodes(FnFetch("N", "KNO" & StrRun)(1)))
         Assert.Equal("-1", FnFetch("N", StrCaller)(0))
         Assert.Equal("V002", FnSet("NC", "MAKER", StrCaller, "BRX"))
         Assert.Equal("P006", FnSet("NC", "MAKER", StrCaller))
@@ -34,7 +34,7 @@ Public Class FRWBusnsRuleLinkTests
 
     <Fact>
     Public Sub AModificationIsApprovedIntoTheHistoryAndANewLinkRejected()
-        Dim StrCaller As String = "B" & StrRun
+        Dim StrCaller As String = "KB" & StrRun
         FnSet("NC", "MAKER", StrCaller)
         FnSet("A", "CHECKER", StrCaller)
         Assert.Equal("P001", FnSet("MC", "MAKER", StrCaller, "BR2"))
@@ -51,7 +51,7 @@ Public Class FRWBusnsRuleLinkTests
 
     <Fact>
     Public Sub ADraftIsConfirmedAndTheLinksDeleted()
-        Dim StrCaller As String = "D" & StrRun
+        Dim StrCaller As String = "KD" & StrRun
         Assert.Equal("P005", FnSet("NF", "MAKER", StrCaller))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrCaller & "|MNU"))
         Assert.Contains("<CallerTypeId>" & StrCaller & "</CallerTypeId>", FnFetch("G", "", StrPKID)(1))

@@ -20,7 +20,7 @@ Public Class FRWBusnsRulesEntTests
 
     <Fact>
     Public Sub ANewRuleIsApprovedByASecondUserAndATakenIdIsRefused()
-        Dim StrRule As String = "A" & StrRun
+        Dim StrRule As String = "EA" & StrRun
         Assert.Equal("V027", FnMsgCodes(FnFetch("N", "BR1")(1)))
         Assert.Equal("P006", FnSet("NC", "MAKER", StrRule))
         Assert.Equal("V027", FnSet("GC", "MAKER", StrRule))
@@ -28,12 +28,12 @@ Public Class FRWBusnsRulesEntTests
         Assert.Equal("P003", FnSet("A", "CHECKER", StrRule))
         Assert.Equal("Balance floor:YN:Balance floor", FnRule(StrRule))
         Assert.Contains("<BRuleDesc>Balance floor</BRuleDesc>", FnFetch("V", StrRule)(1))
-        Assert.Equal("V017", FnMsgCodes(New WELNONO.SAM.OM.OM_FRWBusnsRulesEnt().FnCallFrmUIEvent(FnBrReq("", "MAKER", "NO" & StrRun), "TXTGLHeadId", "TextChanged", "false")(1)))
+        Assert.Equal("V017", FnMsgCodes(New WELNONO.SAM.OM.OM_FRWBusnsRulesEnt().FnCallFrmUIEvent(FnBrReq("", "MAKER", "ENO" & StrRun), "TXTGLHeadId", "TextChanged", "false")(1)))
     End Sub
 
     <Fact>
     Public Sub AModificationIsApprovedIntoTheHistoryAndANewRuleRejected()
-        Dim StrRule As String = "B" & StrRun
+        Dim StrRule As String = "EB" & StrRun
         Assert.Equal("V017", FnMsgCodes(FnFetch("M", StrRule)(1)))
         FnSet("NC", "MAKER", StrRule)
         FnSet("A", "CHECKER", StrRule)
@@ -50,7 +50,7 @@ Public Class FRWBusnsRulesEntTests
 
     <Fact>
     Public Sub ADraftIsConfirmedAndTheRuleDeleted()
-        Dim StrRule As String = "D" & StrRun
+        Dim StrRule As String = "ED" & StrRun
         Assert.Equal("P005", FnSet("NF", "MAKER", StrRule))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrRule))
         Assert.Contains("<BRuleId>" & StrRule & "</BRuleId>", FnFetch("G", "", StrPKID)(1))

@@ -20,7 +20,7 @@ Public Class OprtnLvlsTests
 
     <Fact>
     Public Sub NewLevelsNeedAValidGridAndASecondUsersApproval()
-        Dim StrBr As String = "A" & StrRun
+        Dim StrBr As String = "LA" & StrRun
         FnNewBranch(StrBr)
         Assert.Equal("V013", FnMsgCodes(FnSet("NC", "MAKER", StrBr, "")(1)))
         Assert.Equal("V002", FnMsgCodes(FnSet("NC", "MAKER", StrBr, "<ITEMDET ScreenId=""SCR01"" OperationID=""OPX"" ApprvLvls=""1""/>")(1)))
@@ -30,12 +30,12 @@ Public Class OprtnLvlsTests
         Assert.Equal("P003", FnMsgCodes(FnSet("A", "CHECKER", StrBr)(1)))
         Assert.Equal("OP01:2YN", FnLvls(StrBr))
         Assert.Contains("ApprvLvls=""2""", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("V", "MAKER", StrBr))(1))
-        Assert.Equal("V002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("V", "MAKER", "NO" & StrRun))(1)))
+        Assert.Equal("V002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("V", "MAKER", "LNO" & StrRun))(1)))
     End Sub
 
     <Fact>
     Public Sub AModificationIsApprovedIntoTheHistoryAndNewLevelsRejected()
-        Dim StrBr As String = "B" & StrRun
+        Dim StrBr As String = "LB" & StrRun
         FnNewBranch(StrBr)
         FnSet("NC", "MAKER", StrBr)
         FnSet("A", "CHECKER", StrBr)
@@ -48,19 +48,19 @@ Public Class OprtnLvlsTests
         FnSet("NC", "MAKER", StrBr & "r")
         Assert.Equal("P004", FnMsgCodes(FnSet("R", "CHECKER", StrBr & "r")(1)))
         Assert.Equal("OP01:2NY", FnLvls(StrBr & "r"))
-        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrBr & "r"))
+        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_OPRLVL' AND ""TblVal"" = $1", StrBr & "r"))
     End Sub
 
     <Fact>
     Public Sub ADraftComesBackAndOnlyAnUnverifiedDefaulterEntryIsDeleted()
-        Dim StrBr As String = "D" & StrRun
+        Dim StrBr As String = "LD" & StrRun
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", StrBr)(1)))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrBr))
         Assert.Contains("<BrID>" & StrBr & "</BrID>", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("G", "MAKER", "", "", StrPKID))(1))
-        FnSql("INSERT INTO ""CUS_tCusMst"" VALUES ($1, 'Test', 'HO01'), ($2, 'Test', 'HO01')", "V" & StrRun, "N" & StrRun)
-        FnSql("INSERT INTO ""LON_tDefaultersList"" (""CusID"", ""Approve"") VALUES ($1, 'Y'), ($2, 'N')", "V" & StrRun, "N" & StrRun)
-        Assert.Equal("V099", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "V" & StrRun))(1)))
-        Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "N" & StrRun))(1)))
-        Assert.Null(FnSql("SELECT ""CusID"" FROM ""LON_tDefaultersList"" WHERE ""CusID"" = $1", "N" & StrRun))
+        FnSql("INSERT INTO ""CUS_tCusMst"" VALUES ($1, 'Test', 'HO01'), ($2, 'Test', 'HO01')", "LV" & StrRun, "LN" & StrRun)
+        FnSql("INSERT INTO ""LON_tDefaultersList"" (""CusID"", ""Approve"") VALUES ($1, 'Y'), ($2, 'N')", "LV" & StrRun, "LN" & StrRun)
+        Assert.Equal("V099", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LV" & StrRun))(1)))
+        Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LN" & StrRun))(1)))
+        Assert.Null(FnSql("SELECT ""CusID"" FROM ""LON_tDefaultersList"" WHERE ""CusID"" = $1", "LN" & StrRun))
     End Sub
 End Class

@@ -20,7 +20,7 @@ Public Class ReportGenerationTests
 
     <Fact>
     Public Sub ANewReportNeedsItsCodesAndASecondUsersApproval()
-        Dim StrRt As String = "A" & StrRun
+        Dim StrRt As String = "GA" & StrRun
         Assert.Equal("V013", FnMsgCodes(FnFetch("N", StrRt, "", "")(1)))
         Assert.Equal("P006", FnSet("NC", "MAKER", StrRt))
         Assert.Equal("V027", FnSet("NC", "MAKER", StrRt))
@@ -33,7 +33,7 @@ Public Class ReportGenerationTests
 
     <Fact>
     Public Sub AModificationIsApprovedIntoTheHistoryAndANewReportRejected()
-        Dim StrRt As String = "B" & StrRun
+        Dim StrRt As String = "GB" & StrRun
         FnSet("NC", "MAKER", StrRt)
         FnSet("A", "CHECKER", StrRt)
         Assert.Equal("P001", FnSet("MC", "MAKER", StrRt, "Changed"))
@@ -49,7 +49,7 @@ Public Class ReportGenerationTests
 
     <Fact>
     Public Sub ADraftIsConfirmedAndTheReportDeleted()
-        Dim StrRt As String = "D" & StrRun
+        Dim StrRt As String = "GD" & StrRun
         Assert.Equal("P005", FnSet("NF", "MAKER", StrRt))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrRt & "|R1"))
         Assert.Contains("<RoutineRptCode>" & StrRt & "</RoutineRptCode>", FnFetch("G", "", StrPKID)(1))

@@ -19,7 +19,7 @@ Public Class SAMSequenceCreatorTests
 
     <Fact>
     Public Sub AnApprovedSequenceIsTheOneTheFrameworkHandsOut()
-        Dim StrPur As String = "A" & StrRun
+        Dim StrPur As String = "SA" & StrRun
         Assert.Equal("P006", FnSet("NC", "MAKER", StrPur))
         Assert.Equal("V027", FnMsgCodes(FnFetch("N", StrPur)(1)))
         Assert.Equal("P008", FnSet("A", "MAKER", StrPur))
@@ -36,7 +36,7 @@ Public Class SAMSequenceCreatorTests
 
     <Fact>
     Public Sub AnApprovedChangeKeepsTheCurrentValueAndARejectedNewOneStaysUnapproved()
-        Dim StrPur As String = "B" & StrRun
+        Dim StrPur As String = "SB" & StrRun
         Assert.Equal("V017", FnMsgCodes(FnFetch("M", StrPur)(1)))
         FnSet("NC", "MAKER", StrPur)
         FnSet("A", "CHECKER", StrPur)
@@ -52,7 +52,7 @@ Public Class SAMSequenceCreatorTests
 
     <Fact>
     Public Sub ADraftIsConfirmedAndTheSequencesDeleted()
-        Dim StrPur As String = "D" & StrRun
+        Dim StrPur As String = "SD" & StrRun
         Assert.Equal("P005", FnSet("NF", "MAKER", StrPur))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrPur))
         Assert.Contains("<Purpose>" & StrPur & "</Purpose>", FnFetch("G", "", StrPKID)(1))
