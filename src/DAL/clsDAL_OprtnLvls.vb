@@ -33,10 +33,9 @@ Namespace SAM.DAL
 
         ''' <summary>
         ''' The stored levels' side of an approval or rejection. StrApp "R" marks the branch's levels
-        ''' as rejected (those never approved; the others only lose their change mark) and drops the
-        ''' pending change from the unauthorised store; otherwise the XML's levels are stored as
-        ''' approved, the old ones going to the history first when the menu keeps history. "-1"
-        ''' when the branch has levels, else "0".
+        ''' as rejected (those never approved; the others only lose their change mark); otherwise
+        ''' the XML's levels are stored as approved, the old ones going to the history first when
+        ''' the menu keeps history. "-1" when the branch has levels, else "0".
         ''' </summary>
         Public Function FnUpdApprvlLvls(ByVal StrMnuId As String, ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrDt As String, ByVal StrUsrId As String, ByVal StrAllowOverride As String, ByVal StrApp As String, ByVal IntAppTag As Integer, ByVal StrMode As String, ByVal StrLang As String) As String()
             Dim ds As DataSet = objTDll.FnXMLToDS(StrXml)
@@ -44,7 +43,6 @@ Namespace SAM.DAL
             If FnSelectRows(StrUnqId, StrBrId).Rows.Count = 0 Then Return {"0", ""}
             If StrApp = "R" Then
                 objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N', ""LstModBy"" = $2, ""LstModDt"" = $3 WHERE ""BrID"" = $1", StrBrId, StrUsrId, StrDt)
-                objuna.FnDeleteUnAuth(StrUnqId, StrMnuId, StrBrId, StrBrId)
             Else
                 If FnIsHistory(StrUnqId, "", StrMnuId) = "Y" Then
                     objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & "_H"" SELECT (SELECT coalesce(max(""HistPKID""), 0) + 1 FROM """ & StrTbl & "_H""), * FROM """ & StrTbl & """ WHERE ""BrID"" = $1", StrBrId)
