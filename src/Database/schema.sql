@@ -60,6 +60,18 @@ CREATE TABLE "SAM_tSeqInitial" (
     "Suffix" varchar(40) NOT NULL DEFAULT '',
     "IncrBy" bigint NOT NULL DEFAULT 1,
     "CurrVal" bigint NOT NULL DEFAULT 1,
+    -- issue 7, the sequence creator: the first value and the record status of a defined
+    -- sequence; a sequence that GetNextValue creates by itself counts as approved.
+    "StartVal" bigint,
+    "Approve" varchar(1) NOT NULL DEFAULT 'Y',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
     PRIMARY KEY ("Purpose", "BrId")
 );
 
@@ -422,6 +434,198 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('SAMOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tOprtnMst" ORDER BY "OprtnId"');
 
 -- == issue 7 ==
+-- GL heads that the product links and the other issue 7 screens look up.
+CREATE TABLE "SAM_tGLHeadMst" (
+    "GLHeadId" varchar(40) PRIMARY KEY,
+    "HeadName" varchar(200),
+    "CyId" varchar(10)
+);
+
+-- Product links: the GL heads of a product, one row a head; history in _H (HistPKID a version).
+CREATE TABLE "SAM_tPrdGlLnk" (
+    "PrdId" varchar(40) NOT NULL,
+    "GLHeadId" varchar(40) NOT NULL,
+    "HeadName" varchar(200),
+    "CyId" varchar(10),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("PrdId", "GLHeadId")
+);
+CREATE TABLE "SAM_tPrdGlLnk_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tPrdGlLnk"
+);
+
+-- Account-transfer mappings: the transfers of a business operation, one row a transfer.
+CREATE TABLE "SAM_tBusnsAcctTrfmapng" (
+    "OprtnID" varchar(40) NOT NULL,
+    "SrlNo" integer NOT NULL,
+    "DrGLHeadId" varchar(40),
+    "CrGLHeadId" varchar(40),
+    "Narration" varchar(200),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("OprtnID", "SrlNo")
+);
+CREATE TABLE "SAM_tBusnsAcctTrfmapng_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tBusnsAcctTrfmapng"
+);
+
+-- Sequence definitions: the history of SAM_tSeqInitial (above), one version a HistPKID.
+CREATE TABLE "SAM_tSeqInitial_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tSeqInitial"
+);
+
+-- Report definitions: a report and its parameters, one row a parameter; history in _H.
+CREATE TABLE "FRW_tSchldRpts" (
+    "RoutineRptCode" varchar(40) NOT NULL,
+    "RptCode" varchar(40) NOT NULL,
+    "RptName" varchar(200),
+    "Frequency" varchar(20),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("RoutineRptCode", "RptCode")
+);
+CREATE TABLE "FRW_tSchldRptsParams" (
+    "RoutineRptCode" varchar(40) NOT NULL,
+    "RptCode" varchar(40) NOT NULL,
+    "SrlNo" integer NOT NULL,
+    "ParamName" varchar(100),
+    "ParamVal" varchar(400),
+    "ParamTblName" varchar(100),
+    PRIMARY KEY ("RoutineRptCode", "RptCode", "SrlNo"),
+    FOREIGN KEY ("RoutineRptCode", "RptCode") REFERENCES "FRW_tSchldRpts"
+);
+CREATE TABLE "FRW_tSchldRpts_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tSchldRpts"
+);
+CREATE TABLE "FRW_tSchldRptsParams_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tSchldRptsParams"
+);
+
+-- Business rules and their sub-rules, one row a sub-rule; history in _H.
+CREATE TABLE "FRW_tBusnsRulesEnt" (
+    "BRuleId" varchar(40) PRIMARY KEY,
+    "BRuleDesc" varchar(200),
+    "PrdId" varchar(40),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40)
+);
+CREATE TABLE "FRW_tBusnssubRules" (
+    "BRuleId" varchar(40) NOT NULL REFERENCES "FRW_tBusnsRulesEnt",
+    "SubRuleID" varchar(40) NOT NULL,
+    "SubRuleDesc" varchar(200),
+    "FldName" varchar(100),
+    "Oprtr" varchar(10),
+    "FldVal" varchar(200),
+    PRIMARY KEY ("BRuleId", "SubRuleID")
+);
+CREATE TABLE "FRW_tBusnsRulesEnt_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tBusnsRulesEnt"
+);
+CREATE TABLE "FRW_tBusnssubRules_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tBusnssubRules"
+);
+
+-- Business rules linked to callers (menus or business operations), one row a rule; history in _H.
+CREATE TABLE "FRW_tBRuleLnk" (
+    "CallerType" varchar(20) NOT NULL,
+    "CallerTypeId" varchar(40) NOT NULL,
+    "SrlNo" integer NOT NULL,
+    "BruleId" varchar(40) NOT NULL,
+    "SuccessAction" varchar(100),
+    "FailureAction" varchar(100),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("CallerType", "CallerTypeId", "SrlNo")
+);
+CREATE TABLE "FRW_tBRuleLnk_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "FRW_tBRuleLnk"
+);
+
+-- Approval levels of a branch: one row a screen and operation; history in _H (HistPKID a version).
+CREATE TABLE "SAM_tBusnsOprtnLvls" (
+    "BrID" varchar(40) NOT NULL,
+    "ScreenId" varchar(40) NOT NULL,
+    "OperationID" varchar(40) NOT NULL,
+    "ApprvLvls" integer NOT NULL DEFAULT 1,
+    "AllowOverride" varchar(1) NOT NULL DEFAULT 'N',
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "Reject" varchar(1) NOT NULL DEFAULT 'N',
+    "SendtoEdit" varchar(1) NOT NULL DEFAULT 'Y',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40),
+    "LstModBy" varchar(40),
+    "LstModDt" varchar(40),
+    "LstApprvdBy" varchar(40),
+    "LstApprvdDt" varchar(40),
+    PRIMARY KEY ("BrID", "ScreenId", "OperationID")
+);
+CREATE TABLE "SAM_tBusnsOprtnLvls_H" (
+    "HistPKID" integer NOT NULL,
+    LIKE "SAM_tBusnsOprtnLvls"
+);
+
+-- Customers and the defaulters list, as far as the approval levels screen reads them.
+CREATE TABLE "CUS_tCusMst" (
+    "CusID" varchar(40) PRIMARY KEY,
+    "MemberName" varchar(200),
+    "BrID" varchar(40)
+);
+CREATE TABLE "LON_tDefaultersList" (
+    "CusID" varchar(40) PRIMARY KEY REFERENCES "CUS_tCusMst",
+    "Remarks" varchar(400),
+    "Approve" varchar(1) NOT NULL DEFAULT 'N',
+    "CrtdBy" varchar(40),
+    "CrtdDt" varchar(40)
+);
+
+-- List purposes of the issue's screens.
+INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
+    ('BUSNSRULE', 'SELECT "BRuleId", "BRuleDesc" FROM "FRW_tBusnsRulesEnt" WHERE "Approve" = ''Y'' ORDER BY "BRuleId"'),
+    ('GLHEAD', 'SELECT "GLHeadId", "HeadName", "CyId" FROM "SAM_tGLHeadMst" ORDER BY "GLHeadId"');
 
 -- == issue 8 ==
 -- Menu and user time restrictions: a header row per menu (user), its time windows, and the
