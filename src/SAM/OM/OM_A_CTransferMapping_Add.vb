@@ -212,9 +212,9 @@ Namespace SAM.OM
                             tempds = Nothing
                         End If
                         Ds = ObjtDll.FnXMLToDS(ReturnString(1), "")
-                        ' The returned XML wraps the screen XML in its first column, so it is
+                        ' The returned XML wraps the screen XML in an XmlStr column, so it is
                         ' parsed twice. Tags G and U below unwrap their data the same way.
-                        Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                        Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                         ObjDataLayer.FnReturnRecStatusEnt(UniqueId, StrLang, StrMnuId, StrTrfMapngID, HeaderCol, StrOpTag, StrBrId, "N", "N")
 
                         ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
@@ -252,7 +252,7 @@ Namespace SAM.OM
                 ElseIf StrOpTag = "G" Then
                     ReturnString = ObjDRFTDAL.FnGetDraft(UniqueId, strPKID)
                     Ds = ObjtDll.FnXMLToDS(ReturnString(1), "")
-                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                     ' The key is written back into the loaded draft, so a later GC or NF/GF save
                     ' deletes this same draft.
                     Ds.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID") = strPKID
@@ -262,7 +262,7 @@ Namespace SAM.OM
                 ElseIf StrOpTag = "U" Then
                     ReturnString = objAuth.FnGETUnAuth(UniqueId, strPKID)
                     Ds = ObjtDll.FnXMLToDS(ReturnString(1), "")
-                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                     ObjDataLayer.FnReturnRecStatusEnt(UniqueId, StrLang, StrMnuId, StrTrfMapngID, HeaderCol, StrOpTag, StrBrId, "N", "N")
                     ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
                     Return ReturnString

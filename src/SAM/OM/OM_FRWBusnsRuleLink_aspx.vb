@@ -307,7 +307,7 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                             DsOpStatus = Nothing
                         End If
                         Ds = ObjtDll.FnXMLToDS(strresult(1), "")
-                        Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0).Item(0), "")
+                        Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0).Item("XmlStr"), "")
 
                         'Update Rec Status
                         ObjRecStatusXml.FnReturnRecStatusEnt(UniqueId, StrLang, StrMnuId, CalTypId, HeaderCol, Operation, StrBrId, "N", "N")
@@ -354,7 +354,7 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                 strresult = objDrft.FnGetDraft(UniqueId, StrRecPKId)
 
                 Ds = ObjtDll.FnXMLToDS(strresult(1), "")
-                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0).Item(0), "")
+                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0).Item("XmlStr"), "")
                 Ds.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID") = StrRecPKId
                 strresult(0) = "-1"
                 strresult(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
@@ -363,7 +363,7 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                 'Fetch UnAuthorized Records
                 strresult = objAuth.FnGETUnAuth(UniqueId, StrRecPKId)
                 Ds = ObjtDll.FnXMLToDS(strresult(1), "")
-                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0).Item(0), "")
+                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0).Item("XmlStr"), "")
                 ObjRecStatusXml.FnReturnRecStatusEnt(UniqueId, StrLang, StrMnuId, CalTypId, HeaderCol, Operation, StrBrId, "N", "N")
                 strresult(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
                 Return strresult

@@ -393,7 +393,7 @@ Partial Public Class OM_FRWBusnsRulesEnt
                             ds = Nothing
                         End If
                         ds = objthedll.FnXMLToDS(strRetValue(1), "")
-                        ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)(0), "")
+                        ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)("XmlStr"), "")
 
                         objBSysGen.FnReturnRecStatusEnt(strUniqueCon, StrLang, strOrg, StrEvBrKeyVal, HeaderCol, StrOpRtTg, strOprBrID, "N", "N")
 
@@ -429,7 +429,7 @@ Partial Public Class OM_FRWBusnsRulesEnt
                             ds = Nothing
                         End If
                         ds = objthedll.FnXMLToDS(strRetValue(1), "")
-                        ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)(0), "")
+                        ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)("XMLstr"), "")
 
                         strXml = ds.Tables("TBLCONTROL").Rows(0)("GRDSubRules_GrdXml")
                         dsres = objthedll.FnXMLToDS(strXml, "")
@@ -482,7 +482,7 @@ Partial Public Class OM_FRWBusnsRulesEnt
                 Case "U"
                     strRetValue = objAuth.FnGETUnAuth(strUniqueCon, strKeyVal)
                     ds = objthedll.FnXMLToDS(strRetValue(1), "")
-                    ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)(0), "")
+                    ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)("XmlStr"), "")
                     objBSysGen.FnReturnRecStatusEnt(strUniqueCon, StrLang, strOrg, StrEvBrKeyVal, HeaderCol, StrOpRtTg, StrBrId, "N", "N")
                     strRetValue(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
                     Return strRetValue
@@ -577,7 +577,7 @@ Partial Public Class OM_FRWBusnsRulesEnt
                 Case "G"
                     strRetValue = objdrft.FnGetDraft(strUniqueCon, strKeyVal)
                     ds = objthedll.FnXMLToDS(strRetValue(1), "")
-                    ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)(0), "")
+                    ds = objthedll.FnXMLToDS(ds.Tables(0).Rows(0)("XmlStr"), "")
                     ds.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID") = strKeyVal
                     strRetValue(0) = "-1"
                     strRetValue(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)

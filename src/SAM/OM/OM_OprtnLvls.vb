@@ -203,10 +203,10 @@ Namespace SAM.OM
                         End If
                     Case "U"
                         ' Opens the pending record whose key is the primary key from
-                        ' TBLCONTROLDEF. Like M, the record is nested XML in the first column.
+                        ' TBLCONTROLDEF. Like M, the record is nested XML in the XmlStr column.
                         StrRet2 = objuna.FnGETUnAuth(strunqid, strPKID)
                         dsobj = objthedll.FnXMLToDS(StrRet2(1), "")
-                        dsobj = objthedll.FnXMLToDS(dsobj.Tables(0).Rows(0).Item(0), "")
+                        dsobj = objthedll.FnXMLToDS(dsobj.Tables(0).Rows(0).Item("XmlStr"), "")
                         ' The record key joins branch, screen and operation with pipes. For
                         ' example, branch 001, screen 45 and operation 7 give "001|45|7".
                         strScrMVal = dsobj.Tables("SAM_tBusnsOprtnLvls").Rows(0).Item("BrID") + "|" + dsobj.Tables("ITEMDET").Rows(0).Item("ScreenId") + "|" + dsobj.Tables("ITEMDET").Rows(0).Item("OperationID")

@@ -364,7 +364,7 @@ Partial Public Class OM_ProductLink
                     Else
                         ' A non-"0" result means a pending unauthorised copy exists. Its head
                         ' status fills the modified-status header fields, and the copy, wrapped in
-                        ' its first column, is decoded twice and shown instead of the main record.
+                        ' an XmlStr column, is decoded twice and shown instead of the main record.
                         If strReturn(0) <> "0" Then
                             Dim DsStatus As DataSet
                             ReturnRes = ObjDal.FuncGetheadStatus(UniqueId, StrUserId)
@@ -377,7 +377,7 @@ Partial Public Class OM_ProductLink
                                 DsStatus = Nothing
                             End If
                             Ds = ObjtDll.FnXMLToDS(strReturn(1), "")
-                            Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                            Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
 
                             BkDL.FnReturnRecStatusEnt(UniqueId, StrLang, MnuId, StrUserId, HeaderCol, Opr, StrBrId, "N", "N")
                             strReturn(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
@@ -415,7 +415,7 @@ Partial Public Class OM_ProductLink
             ElseIf Opr = "G" Then
                 strReturn = ObjDraft.FnGetDraft(UniqueId, PrdId)
                 Ds = ObjtDll.FnXMLToDS(strReturn(1), "")
-                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                 ' The draft key is written back so that a later draft confirm or save reads the
                 ' same HDU_PK_ID and deletes this draft.
                 Ds.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID") = PrdId
@@ -426,7 +426,7 @@ Partial Public Class OM_ProductLink
             ElseIf Opr = "U" Then
                 strReturn = objAuth.FnGETUnAuth(UniqueId, PrdId)
                 Ds = ObjtDll.FnXMLToDS(strReturn(1), "")
-                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                 BkDL.FnReturnRecStatusEnt(UniqueId, StrLang, MnuId, StrUserId, HeaderCol, Opr, StrBrId, "N", "N")
                 strReturn(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
                 FnFetchFrmDB = strReturn

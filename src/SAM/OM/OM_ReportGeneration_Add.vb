@@ -222,7 +222,7 @@ Namespace SAM.OM
                             End If
 
                             Ds = ObjtDll.FnXMLToDS(InitString(1), "")
-                            Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                            Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                             strXml = Ds.Tables("TBLCONTROL").Rows(0)("RPTGRD_GrdXml")
 
                             DsPrnt = ObjtDll.FnXMLToDS(strXml, "")
@@ -306,7 +306,7 @@ Namespace SAM.OM
                 ElseIf Operation = "G" Then
                     InitString = ObjDr.FnGetDraft(IndxValue, PrimaryKeyId)
                     Ds = ObjtDll.FnXMLToDS(InitString(1), "")
-                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                     Ds.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID") = PrimaryKeyId
                     InitString(0) = "-1"
                     InitString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
@@ -314,7 +314,7 @@ Namespace SAM.OM
                 ElseIf Operation = "U" Then
                     InitString = objAuth.FnGETUnAuth(IndxValue, PrimaryKeyId)
                     Ds = ObjtDll.FnXMLToDS(InitString(1), "")
-                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)(0), "")
+                    Ds = ObjtDll.FnXMLToDS(Ds.Tables(0).Rows(0)("XmlStr"), "")
                     ''''''''''''''''''''''This function triggers down when Operation "U" is chosen
                     objCBS.FnReturnRecStatusEnt(IndxValue, StrLang, StrMnuId, strrptParamCd, HeaderCol, Operation, StrBrId, "N", "N")
                     InitString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)

@@ -203,7 +203,7 @@ Partial Public Class OM_SAMSequenceCreator
                             objDSA = Nothing
                         End If
                         Ds = ObjtDll.FnXMLToDS(Strsuccess(1), "")
-                        Ds = ObjtDll.FnXMLToDS((Ds.Tables(0).Rows(0).Item(0)), "")
+                        Ds = ObjtDll.FnXMLToDS((Ds.Tables(0).Rows(0).Item("XmlStr")), "")
                         ObjWELNONOClient.FnReturnRecStatusEnt(UniqueId, Strlang, StrMnuId, UnActLst, HeaderCol, Operation, StrBrId, "N", "N")
                         Strsuccess(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
                     Else ''''If nochecking then the screen enters into create mode & fetch the GRD for Menuid
@@ -229,7 +229,7 @@ Partial Public Class OM_SAMSequenceCreator
             ElseIf Operation = "G" Then '' Used for Draf Mode
                 Strsuccess = objDrft.FnGetDraft(UniqueId, StrPKDraft)
                 Ds = ObjtDll.FnXMLToDS(Strsuccess(1), "")
-                Ds = ObjtDll.FnXMLToDS((Ds.Tables(0).Rows(0).Item(0)), "")
+                Ds = ObjtDll.FnXMLToDS((Ds.Tables(0).Rows(0).Item("XmlStr")), "")
                 Ds.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID") = StrPKDraft
                 Strsuccess(0) = "-1"
                 Strsuccess(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
@@ -237,7 +237,7 @@ Partial Public Class OM_SAMSequenceCreator
             ElseIf Operation = "U" Then '' Set Unauth =U user want to view Unauth Record details
                 Strsuccess = objAuth.FnGETUnAuth(UniqueId, StrPKDraft)
                 Ds = ObjtDll.FnXMLToDS(Strsuccess(1), "")
-                Ds = ObjtDll.FnXMLToDS((Ds.Tables(0).Rows(0).Item(0)), "")
+                Ds = ObjtDll.FnXMLToDS((Ds.Tables(0).Rows(0).Item("XmlStr")), "")
                 ObjWELNONOClient.FnReturnRecStatusEnt(UniqueId, Strlang, StrMnuId, UnActLst, HeaderCol, Operation, StrBrId, "N", "N")
                 Strsuccess(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
                 Return Strsuccess
