@@ -2,7 +2,7 @@ Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the branch posting upload screen: rows BrId, AcctId, GLHeadId, Consumercode,
     ''' DrCr, Amount, Narration, posted to SAM_tBrPostUpldDtl. View checks, in the handler's order:
-    ''' the accounts (DEP_tAcctMst) and their branches, the GL heads (GL_tGLHeadMst), the amounts,
+    ''' the accounts (DEP_tAcctMst) and their branches, the GL heads (SAM_tGLHeadMst), the amounts,
     ''' the file name, then FnValidationchk: a consumer code empty, repeated or already posted. The
     ''' flow is DAL_BRSUpload's.
     ''' </summary>
@@ -33,9 +33,9 @@ Namespace DAL_SysAdmin
             Return {If(FnRows(StrXml).Rows.Cast(Of DataRow).All(Function(dr) LstAcct.Contains(dr("AcctId") & "|" & dr("BrId"))), "-1", "0"), ""}
         End Function
 
-        ''' <summary>"-1" when every row's GL head is one of GL_tGLHeadMst, else "0".</summary>
+        ''' <summary>"-1" when every row's GL head is one of SAM_tGLHeadMst, else "0".</summary>
         Public Function FnValidateGlheadid(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            Dim LstGL As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""GLHeadId"" FROM ""GL_tGLHeadMst""")
+            Dim LstGL As HashSet(Of String) = FnKeys(StrUnqId, "SELECT ""GLHeadId"" FROM ""SAM_tGLHeadMst""")
             Return {If(FnRows(StrXml).Rows.Cast(Of DataRow).All(Function(dr) LstGL.Contains(dr("GLHeadId") & "")), "-1", "0"), ""}
         End Function
 

@@ -2,14 +2,14 @@ Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the education cess upload screen: rows GLHeadId, DrCr, Amount, Narration,
     ''' posted to SAM_tCessUpldDtl. A bad row's GL head is empty, repeated in the batch or not a GL
-    ''' head (GL_tGLHeadMst), or its amount is not above zero. The batch has no purpose: it waits
+    ''' head (SAM_tGLHeadMst), or its amount is not above zero. The batch has no purpose: it waits
     ''' under its narration (DPurpose) alone. Otherwise the flow is DAL_BRSUpload's.
     ''' </summary>
     Public Class DAL_EduCess
         Inherits DAL_BRSUpload
 
         Public Sub New()
-            MyBase.New("SAM_tCessUpldDtl", "GLHeadId", "Amount", {"GLHeadId", "DrCr", "Amount numeric", "Narration"}, True, False, "SELECT ""GLHeadId"" FROM ""GL_tGLHeadMst""")
+            MyBase.New("SAM_tCessUpldDtl", "GLHeadId", "Amount", {"GLHeadId", "DrCr", "Amount numeric", "Narration"}, True, False, "SELECT ""GLHeadId"" FROM ""SAM_tGLHeadMst""")
         End Sub
 
         ''' <summary>

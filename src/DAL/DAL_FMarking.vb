@@ -2,7 +2,7 @@ Imports TTDataAccess.FRW.TTDataAccess
 ''' <summary>
 ''' Data access of the marking screen: the certificate details of a deposit account (table
 ''' DEP_tDupCertDetl, keyed by BrID, PrdID and AcctID, with its history DEP_tDupCertDetl_H), the
-''' accounts (DEP_tAcctMst) and the GL heads (GL_tGLHeadMst). The receipt-number screen keeps its
+''' accounts (DEP_tAcctMst) and the GL heads (SAM_tGLHeadMst). The receipt-number screen keeps its
 ''' fields of the same record; each screen writes only the columns its screen XML holds.
 ''' </summary>
 Public Class DAL_FMarking
@@ -35,7 +35,7 @@ Public Class DAL_FMarking
 
     ''' <summary>The GL head: "-1" and its row, or "0" and V031.</summary>
     Public Function FnGetHeadDetails(ByVal StrUnqId As String, ByVal StrGLHeadId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-        Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""GLHeadId"", ""GLHeadName"" FROM ""GL_tGLHeadMst"" WHERE ""GLHeadId"" = $1", StrGLHeadId)
+        Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""GLHeadId"", ""HeadName"" AS ""GLHeadName"" FROM ""SAM_tGLHeadMst"" WHERE ""GLHeadId"" = $1", StrGLHeadId)
         If ds.Tables(0).Rows.Count > 0 Then Return {"-1", objTDll.FnDSToXML(ds)}
         Dim StrCaption As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrXmlCaption, "TBLCONTROL", "GLHeadId")
         Dim StrText As String = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrCaption, objTDll.FNReadResource("V031", StrLang, "MSG"))

@@ -106,7 +106,7 @@ INSERT INTO "NACH_tClaim" ("BrID", "PrdID", "AcctID", "TxnType", "ClaimDt", "Amt
 INSERT INTO "SAM_tBusnsRuleChk" VALUES ('M_NACHREV', 1, 'SAM_tClaim', 'TotNoPrint', '>', '0', 'V082', 'N');
 -- Marking and receipt numbers (one approval each, with history) and GL heads.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_FMARK', 'Marking', 1, 'Y'), ('M_RCPTMOD', 'Receipt number modification', 1, 'Y');
-INSERT INTO "GL_tGLHeadMst" VALUES ('GL2001', 'Clearing adjustment'), ('GL3001', 'Interest payable');
+INSERT INTO "SAM_tGLHeadMst" VALUES ('GL2001', 'Clearing adjustment', 'INR'), ('GL3001', 'Interest payable', 'INR');
 -- == issue 11 ==
 -- Upload menus, each needing one approval; the upload purposes.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRSUPLD', 'Bank statement upload', 1, 'N'),
@@ -115,10 +115,9 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('
 INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('BRS', 'Bank statement upload', 'M_BRSUPLD'), ('BRPOST', 'Branch posting', 'M_BRPOST'),
     ('CLOSE', 'Account closure', 'M_CLOSEUP'), ('CORP', 'Corporate account', 'M_COROUP'), ('DIFFINT', 'Interest difference', 'M_DIFFINT'),
     ('ECS', 'ECS debit', 'M_ECSUPLD');
--- Savings accounts (A: open, C: closed) and GL heads that the upload rows name.
+-- Savings accounts (A: open, C: closed) that the upload rows name.
 INSERT INTO "DEP_tAcctMst" VALUES ('BR01', 'SB01', 'SB1001', 'Anil Rao', 'A'), ('BR01', 'SB01', 'SB1002', 'Meena Iyer', 'A'), ('BR02', 'SB01', 'SB2001', 'Ravi Das', 'A'),
     ('BR01', 'SB01', 'SB1003', 'Old account', 'C');
-INSERT INTO "GL_tGLHeadMst" VALUES ('GL100', 'Education cess payable'), ('GL200', 'Branch adjustments'), ('GL300', 'Interest paid');
 
 -- == issue 12 ==
 -- Upload menus, each needing one approval (FUTMRK: future marking posted by its maker at once);

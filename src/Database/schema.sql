@@ -434,7 +434,7 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('SAMOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tOprtnMst" ORDER BY "OprtnId"');
 
 -- == issue 7 ==
--- GL heads that the product links and the other issue 7 screens look up.
+-- GL heads, which the product links, marking, charge link and upload screens look up.
 CREATE TABLE "SAM_tGLHeadMst" (
     "GLHeadId" varchar(40) PRIMARY KEY,
     "HeadName" varchar(200),
@@ -1060,7 +1060,7 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 
 -- The certificate details of a deposit account: its marking (lien, auto-renewal, tax slabs, payee
 -- bank) from the marking screen, and its receipt number and old bank fields from the
--- receipt-number screen; and the GL heads those screens look up.
+-- receipt-number screen.
 CREATE TABLE "DEP_tDupCertDetl" (
     "CustID" varchar(200),
     "BrID" varchar(40) NOT NULL,
@@ -1110,11 +1110,6 @@ CREATE TABLE "DEP_tDupCertDetl_H" (
     LIKE "DEP_tDupCertDetl"
 );
 
-CREATE TABLE "GL_tGLHeadMst" (
-    "GLHeadId" varchar(40) PRIMARY KEY,
-    "GLHeadName" varchar(200)
-);
-
 -- The active accounts of the user's branch (@p_BrID), for the marking and receipt-number screens.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('MARKACCT', 'SELECT "PrdID", "AcctID", "AcctName" FROM "DEP_tAcctMst" WHERE "BrID" = @p_BrID AND "Status" = ''A'' ORDER BY "PrdID", "AcctID"');
@@ -1122,7 +1117,7 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
 -- == issue 11 ==
 -- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
 -- go to a table of its own, keyed by the batch and the row's place in it. The accounts and GL heads
--- that the rows name are issue 10's DEP_tAcctMst and GL_tGLHeadMst.
+-- that the rows name are DEP_tAcctMst and SAM_tGLHeadMst.
 CREATE TABLE "SAM_tUpldHdr" (
     "BatchNo" serial PRIMARY KEY,
     "MnuId" varchar(40) NOT NULL,
