@@ -1,5 +1,5 @@
 Imports WELNONO.OM_SysAdmin
-''' <summary>The upload screens of issue 11, each call as the start makes it.</summary>
+''' <summary>The bank statement, branch posting, closure, corporate account, interest difference, cess and ECS upload screens, each call as the start makes it.</summary>
 Public Class UploadTests
     ''' <summary>A request of an upload screen: its SAM_tPurpose row (file name made unique to the run), the rows, and the entity variables.</summary>
     Friend Shared Function FnUpReq(ByVal StrMnu As String, ByVal StrPurpose As String, ByVal StrFile As String, ByVal StrRows As String, ByVal StrTag As String, ByVal StrUsr As String, Optional ByVal StrPKID As String = "", Optional ByVal StrValueDt As String = "2026-12-14") As String

@@ -1,5 +1,5 @@
 Imports WELNONO.OM_SysAdmin
-''' <summary>The upload screens of issue 13 (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk and data), each call as the start makes it.</summary>
+''' <summary>The upload screens of rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk and data, each call as the start makes it.</summary>
 Public Class UploadThirdPartTests
     ''' <summary>
     ''' A screen: its handler, menu, upload purpose, whether its pending key is Purpose|DPurpose (else

@@ -2,8 +2,8 @@ Imports TTDataAccess.FRW.TTDataAccess
 Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the bank statement upload screen (rows: REF_CHQ_NO, TxnDt, Narration, DrCr,
-    ''' Amount), and the flow of every upload screen, which inherits it (issue 11's directly, issue
-    ''' 12's through DAL_NachUpload, issue 13's through DAL_ROIUpload). How the rows travel:
+    ''' Amount), and the flow of every upload screen, which inherits it (directly, through
+    ''' DAL_NachUpload or through DAL_ROIUpload). How the rows travel:
     ''' <list type="number">
     ''' <item>The request holds one SAM_tPurpose row (Purpose, Valuedt, Totrows, Totamt, DPurpose: the
     ''' file name) and the uploaded rows as rows of the table StrRowTbl of the screen XML (here

@@ -1,7 +1,7 @@
 Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the NACH mandate upload screen (rows: Umrn, Acctid, Amount, DueDt; a UMRN is
-    ''' posted once), and of issue 12's upload screens that inherit it (OM_FAUpload,
+    ''' posted once), and of the upload screens that inherit it (OM_FAUpload,
     ''' OM_FutureMarkingUpld, OM_HighEdu, OM_LSWant, OM_Micrupload, OM_NHBClaim). The flow (value
     ''' date, View check, approval posting to SAM_tUpldHdr and the screen's table, rejection) is
     ''' DAL_BRSUpload's; these screens add the count of batches posted from a file of a name.

@@ -1,7 +1,7 @@
 Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the rates of interest upload (rows: RowNumber, Consumercode, IntRate), and of
-    ''' issue 13's upload screens that inherit it (refinance, take-over, reconciliation, and through
+    ''' the upload screens that inherit it (refinance, take-over, reconciliation, and through
     ''' DAL_ServiceTax the service tax, TDS and sweep uploads). The flow (value date by the screen's
     ''' rule, approval posting to SAM_tUpldHdr and the screen's table, rejection) is DAL_BRSUpload's;
     ''' the rows' RowNumber there is the row's place in the batch. These screens' View check is their

@@ -7,7 +7,6 @@ INSERT INTO "SAM_tScrFldMst" VALUES ('SCR01', 'TXTAcctId', 'Account'), ('SCR01',
 INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('OP01', 'Cash deposit', 'M_DATASRC'), ('OP02', 'Cash withdrawal', 'M_DATASRC');
 INSERT INTO "SAM_tBusnsOprtnDetls" VALUES ('OP01', 'Amt'), ('OP01', 'Cur'), ('OP02', 'Amt');
 
--- == issue 5 ==
 -- Users (U1 has a session open), and the menus of the user screens; changes to users, roles,
 -- leave blocks and user rights need one approval.
 INSERT INTO "SAM_tUsr" ("UsrId", "UsrName", "BrId", "DefaultRoleId", "UsrGroups", "Lang", "EmpId", "DEmpId", "LogInStatus", "LogInTime", "CrtdBy", "CrtdDt")
@@ -19,7 +18,6 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
     ('M_LVBLK', 'User leave block', 1, 'N'), ('M_LVUNBLK', 'User leave unblock', 1, 'N'),
     ('M_USRROLE', 'User role change', 1, 'Y'), ('M_USRPRIV', 'User rights', 1, 'Y');
 
--- == issue 6 ==
 -- The menu tree: M_SAM holds the bank, data source and the six screens of roles, rights, menus,
 -- screens, UI mapping and business operations (each needs one approval and keeps history).
 UPDATE "SAM_tMenu" SET "HLevel" = 'M_SAM', "MenuSlNo" = '1' WHERE "MnuId" IN ('M_BANK', 'M_DATASRC');
@@ -43,8 +41,7 @@ INSERT INTO "SAM_tRolePrvlg" ("UserRoleId", "MnuId", "BrId", "CrtdBy", "CrtdDt")
 INSERT INTO "SAM_tRoleMnuOprtn" SELECT p."UserRoleId", p."MnuId", mo."OprtnId" FROM "SAM_tRolePrvlg" p JOIN "SAM_tMnuOprtn" mo ON mo."MnuId" = p."MnuId"
     WHERE p."UserRoleId" = 'ADMIN' OR mo."OprtnId" IN ('N', 'V');
 
--- == issue 7 ==
--- Menus of the issue's screens (each needs one approval and keeps history), GL heads.
+-- Menus of the rules, sequence, report, product link and approval-level screens (each needs one approval and keeps history), GL heads.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
     ('M_PRDLNK', 'Product links', 1, 'Y'), ('M_ACTRF', 'Account-transfer mapping', 1, 'Y'),
     ('M_SEQ', 'Sequence creator', 1, 'Y'), ('M_RPTGEN', 'Report definitions', 1, 'Y'),
@@ -59,7 +56,6 @@ INSERT INTO "SAM_tAddDetl" ("PURPOSE", "ID", "ADDTYPE", "ADDR1", "CITY", "PINCOD
 INSERT INTO "FRW_tBusnsRulesEnt" ("BRuleId", "BRuleDesc", "Approve", "SendtoEdit") VALUES ('BR1', 'Minimum balance', 'Y', 'N'), ('BR2', 'Daily limit', 'Y', 'N');
 INSERT INTO "SAM_tGLHeadMst" VALUES ('GL100', 'Cash in hand', 'INR'), ('GL200', 'Savings deposits', 'INR'), ('GL300', 'Interest paid', 'INR');
 
--- == issue 8 ==
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_STREST', 'Menu time restriction', 1, 'Y'), ('M_UTREST', 'User time restriction', 1, 'Y');
 INSERT INTO "SAM_tUsr" ("UsrId", "UsrName") VALUES ('U8A', 'Teller one'), ('U8B', 'Teller two') ON CONFLICT DO NOTHING;
 
@@ -67,9 +63,8 @@ INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('
 INSERT INTO "SAM_tChargeEntity" VALUES ('CH01', 'Cheque book charge'), ('CH02', 'SMS alert charge');
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BODET', 'Business operation details', 1, 'N');
 INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('OP81', 'Cheque deposit', 'M_BODET');
-INSERT INTO "SAM_tBrMst" ("BrId", "BrName") VALUES ('BR81', 'Issue 8 branch');
+INSERT INTO "SAM_tBrMst" ("BrId", "BrName") VALUES ('BR81', 'Camp branch');
 
--- == issue 9 ==
 -- The menus of the six screens, each needing one approval (a test names a menu missing here,
 -- such as M_BRANCH_AUTO, to save without approval); a head office with its address and a branch
 -- below it; the target purposes; one instrument link and one bills receivable entry.
@@ -87,7 +82,6 @@ INSERT INTO "SAM_tAddDetl" ("PURPOSE", "ID", "ADDTYPE", "ADDR1", "CITY", "PINCOD
 INSERT INTO "BRS_tInstrAcctLink" VALUES ('HO01', 'OP01', 'AC001', 'Meera Joshi');
 INSERT INTO "BRS_tBillsReceivDet" VALUES ('HO01', 'BP01', 'AC001', 'SBIN', 'Bills purchased', 'Meera Joshi', 'State Bank');
 
--- == issue 10 ==
 -- Payout types (M_PAYOUT needs one approval): two deposit products and the business operations above.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_PAYOUT', 'Payout types', 1, 'Y');
 INSERT INTO "DEP_tPrdMst" VALUES ('FD01', 'Fixed deposit'), ('SB01', 'Savings');
@@ -107,7 +101,6 @@ INSERT INTO "SAM_tBusnsRuleChk" VALUES ('M_NACHREV', 1, 'SAM_tClaim', 'TotNoPrin
 -- Marking and receipt numbers (one approval each, with history) and GL heads.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_FMARK', 'Marking', 1, 'Y'), ('M_RCPTMOD', 'Receipt number modification', 1, 'Y');
 INSERT INTO "SAM_tGLHeadMst" VALUES ('GL2001', 'Clearing adjustment', 'INR'), ('GL3001', 'Interest payable', 'INR');
--- == issue 11 ==
 -- Upload menus, each needing one approval; the upload purposes.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BRSUPLD', 'Bank statement upload', 1, 'N'),
     ('M_BRPOST', 'Branch posting upload', 1, 'N'), ('M_CLOSEUP', 'Account closure upload', 1, 'N'), ('M_COROUP', 'Corporate account upload', 1, 'N'),
@@ -119,7 +112,6 @@ INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('BRS', 'Bank statement upload', 'M_BRSU
 INSERT INTO "DEP_tAcctMst" VALUES ('BR01', 'SB01', 'SB1001', 'Anil Rao', 'A'), ('BR01', 'SB01', 'SB1002', 'Meena Iyer', 'A'), ('BR02', 'SB01', 'SB2001', 'Ravi Das', 'A'),
     ('BR01', 'SB01', 'SB1003', 'Old account', 'C');
 
--- == issue 12 ==
 -- Upload menus, each needing one approval (FUTMRK: future marking posted by its maker at once);
 -- the upload purposes.
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_FAUPLD', 'Fixed asset upload', 1, 'N'),
@@ -129,7 +121,6 @@ INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('FA', 'Fixed asset upload', 'M_FAUPLD')
     ('HIGHEDU', 'Higher education upload', 'M_HIGHEDU'), ('LSWANT', 'LS want upload', 'M_LSWANT'), ('MICR', 'MICR upload', 'M_MICR'),
     ('NHB', 'NHB claim upload', 'M_NHBCLM'), ('NACH', 'NACH upload', 'M_NACH');
 
--- == issue 13 ==
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES
     ('M_ROIUPLD', 'Rates of interest upload', 1, 'N'), ('M_RECONUPLD', 'Reconciliation upload', 1, 'N'),
     ('M_REFINUPLD', 'Refinance upload', 1, 'N'), ('M_STAXUPLD', 'Service tax upload', 1, 'N'),

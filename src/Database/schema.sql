@@ -7,7 +7,7 @@ CREATE TABLE "SAM_tMenu" (
     "MnuName" varchar(200),
     "ApprvLvls" integer NOT NULL DEFAULT 0,     -- approvals a change needs; 0: none
     "IsHistory" varchar(1) NOT NULL DEFAULT 'N', -- Y: the menu keeps its records' history
-    -- The menu tree (owner: issue 6, menu master): the parent menu, "M" for a menu that holds
+    -- The menu tree (the menu master screen): the parent menu, "M" for a menu that holds
     -- others or "S" for one that opens a screen, the order under the parent; a row inserted with
     -- only the columns above stands approved at the top of the tree.
     "HLevel" varchar(40) NOT NULL DEFAULT '',
@@ -60,7 +60,7 @@ CREATE TABLE "SAM_tSeqInitial" (
     "Suffix" varchar(40) NOT NULL DEFAULT '',
     "IncrBy" bigint NOT NULL DEFAULT 1,
     "CurrVal" bigint NOT NULL DEFAULT 1,
-    -- issue 7, the sequence creator: the first value and the record status of a defined
+    -- The sequence creator: the first value and the record status of a defined
     -- sequence; a sequence that GetNextValue creates by itself counts as approved.
     "StartVal" bigint,
     "Approve" varchar(1) NOT NULL DEFAULT 'Y',
@@ -98,7 +98,7 @@ CREATE TABLE "SAM_tBanksysInit" (
 CREATE TABLE "SAM_tScrMst" (
     "ScrID" varchar(40) PRIMARY KEY,
     "ScrName" varchar(200),
-    -- The screen master (owner: issue 6): its table, schema text, key fields, approval levels,
+    -- The screen master: its table, schema text, key fields, approval levels,
     -- base table and product; a row inserted with only the columns above stands approved.
     "TblName" varchar(100),
     "SchTxt" text,
@@ -128,7 +128,7 @@ CREATE TABLE "SAM_tBusnsOprtnMst" (
     "OprtnId" varchar(40) PRIMARY KEY,
     "OprtnName" varchar(200),
     "MnuId" varchar(40),
-    -- The business operations master (owner: issue 6): product, operation type, approval state;
+    -- The business operations master: product, operation type, approval state;
     -- a row inserted with only the columns above stands approved.
     "PrdId" varchar(40),
     "OprtnTypeID" varchar(40),
@@ -147,7 +147,7 @@ CREATE TABLE "SAM_tBusnsOprtnMst" (
 CREATE TABLE "SAM_tBusnsOprtnDetls" (
     "OprtnId" varchar(40) NOT NULL REFERENCES "SAM_tBusnsOprtnMst",
     "HeadName" varchar(100) NOT NULL,
-    -- The head's option number and order on the business operations screen (owner: issue 6).
+    -- The head's option number and order on the business operations screen.
     "OptnID" varchar(10),
     "SeqNo" varchar(10),
     PRIMARY KEY ("OprtnId", "HeadName")
@@ -180,9 +180,8 @@ CREATE TABLE "SAM_tBOGrdDetls_H" (
     LIKE "SAM_tBOGrdDetls"
 );
 
--- Tables several screens share. Each has one owning issue that may add columns (nullable or with
--- a default) to it; the other screens only use the columns already here.
--- Users (owner: issue 5, user administration); every screen's evUsrId names one of them.
+-- Tables several screens share: each is kept by one screen and read by the others.
+-- Users (the user administration screen); every screen's evUsrId names one of them.
 CREATE TABLE "SAM_tUsr" (
     "UsrId" varchar(40) PRIMARY KEY,
     "UsrName" varchar(200),
@@ -206,7 +205,7 @@ CREATE TABLE "SAM_tUsr" (
     "LstApprvdDt" varchar(40)
 );
 
--- Branches (owner: issue 9, branch entity); evBrId and the branch list items name them.
+-- Branches (the branch entity screen); evBrId and the branch list items name them.
 CREATE TABLE "SAM_tBrMst" (
     "BrId" varchar(40) PRIMARY KEY,
     "BrName" varchar(200),
@@ -244,7 +243,6 @@ CREATE TABLE "SAM_tBrMst" (
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BANKNAME', 'SELECT "BnkName", "CmpName" FROM "SAM_tBanksysInit" ORDER BY "BnkName"');
 
--- == issue 5 ==
 -- Users: the earlier versions of a user, kept on each approved change when the menu keeps history.
 CREATE TABLE "SAM_tUsr_H" (
     "HistPKID" serial PRIMARY KEY,
@@ -304,7 +302,6 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('USRLOGGEDIN', 'SELECT "UsrId", "UsrName", "LogInTime" FROM "SAM_tUsr" WHERE "LogInStatus" = ''Y'' ORDER BY "UsrId"'),
     ('USRLEAVEBLK', 'SELECT b."UsrId", u."UsrName", b."FromDate", b."ToDate" FROM "SAM_tUsrLeaveBlock" b JOIN "SAM_tUsr" u USING ("UsrId") WHERE b."BlockStatus" = ''B'' ORDER BY b."UsrId"');
 
--- == issue 6 ==
 -- Menu history (SAM_tMenu before each approved change, with its operations), the operations a
 -- menu can offer (N new, M modify, A approve ...) and the ones each menu offers.
 CREATE TABLE "SAM_tMenu_H" (
@@ -433,7 +430,6 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('SAMMENU', 'SELECT "MnuId", "MnuName" FROM "SAM_tMenu" WHERE "Approve" = ''Y'' AND "MnuType" = ''S'' ORDER BY "MnuId"'),
     ('SAMOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tOprtnMst" ORDER BY "OprtnId"');
 
--- == issue 7 ==
 -- GL heads, which the product links, marking, charge link and upload screens look up.
 CREATE TABLE "SAM_tGLHeadMst" (
     "GLHeadId" varchar(40) PRIMARY KEY,
@@ -622,12 +618,11 @@ CREATE TABLE "LON_tDefaultersList" (
     "CrtdDt" varchar(40)
 );
 
--- List purposes of the issue's screens.
+-- List purposes of the rules, report and product link screens.
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BUSNSRULE', 'SELECT "BRuleId", "BRuleDesc" FROM "FRW_tBusnsRulesEnt" WHERE "Approve" = ''Y'' ORDER BY "BRuleId"'),
     ('GLHEAD', 'SELECT "GLHeadId", "HeadName", "CyId" FROM "SAM_tGLHeadMst" ORDER BY "GLHeadId"');
 
--- == issue 8 ==
 -- Menu and user time restrictions: a header row per menu (user), its time windows, and the
 -- windows replaced by each change under one HistPKID.
 CREATE TABLE "SAM_tScrTimeRstrctHdr" (
@@ -753,7 +748,6 @@ CREATE TABLE "SAM_tBusnsOprtnBrchProfileDtl" (
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BOOPRTN', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" WHERE "MnuId" = @p_MnuID AND EXISTS (SELECT 1 FROM "SAM_tBrMst" WHERE "BrId" = @p_BrID) ORDER BY "OprtnId"');
 
--- == issue 9 ==
 -- Addresses of branches ("BRAN"), customers ("CUS") and other entities, one row an address type,
 -- kept by purpose, key and sub key; the upper-case names are those the screens' address XML uses.
 CREATE TABLE "SAM_tAddDetl" (
@@ -927,7 +921,6 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BRANCH', 'SELECT "BrId", "BrName" FROM "SAM_tBrMst" WHERE "Approve" = ''Y'' ORDER BY "BrId"'),
     ('TARGETPURPOSE', 'SELECT "ItemCode", "ItemDesc" FROM "SAM_tGeneralDet" WHERE "Code" = ''TARGETPURPOSE'' ORDER BY "ItemCode"');
 
--- == issue 10 ==
 -- Deposit products and accounts, which the payout type, marking and receipt-number screens check.
 CREATE TABLE "DEP_tPrdMst" (
     "PrdID" varchar(40) PRIMARY KEY,
@@ -1114,8 +1107,7 @@ CREATE TABLE "DEP_tDupCertDetl_H" (
 INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('MARKACCT', 'SELECT "PrdID", "AcctID", "AcctName" FROM "DEP_tAcctMst" WHERE "BrID" = @p_BrID AND "Status" = ''A'' ORDER BY "PrdID", "AcctID"');
 
--- == issue 11 ==
--- Upload screens (issue 11, read by issues 12 and 13): one header a posted batch; each screen's rows
+-- Upload screens: one header a posted batch; each screen's rows
 -- go to a table of its own, keyed by the batch and the row's place in it. The accounts and GL heads
 -- that the rows name are DEP_tAcctMst and SAM_tGLHeadMst.
 CREATE TABLE "SAM_tUpldHdr" (
@@ -1215,8 +1207,7 @@ INSERT INTO "SAM_tListItem" ("Purpose", "QryText") VALUES
     ('BSOPR', 'SELECT "OprtnId", "OprtnName" FROM "SAM_tBusnsOprtnMst" ORDER BY "OprtnId"'),
     ('CY', 'SELECT DISTINCT "BnkCurr" FROM "SAM_tBanksysInit" ORDER BY "BnkCurr"');
 
--- == issue 12 ==
--- Upload screens: the header of a posted batch is issue 11's SAM_tUpldHdr; each screen's rows go
+-- Upload screens: the header of a posted batch is SAM_tUpldHdr; each screen's rows go
 -- to a table of its own, keyed by the batch and the row's place in it.
 
 -- Fixed assets.
@@ -1298,13 +1289,12 @@ CREATE TABLE "SAM_tNachUpldDtl" (
     PRIMARY KEY ("BatchNo", "RowNumber")
 );
 
--- == issue 13 ==
 -- Uploads (rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk
 -- and data uploads): one table a screen for the rows it posts. A batch waits in SAM_tUnAuth until
 -- approved. The upload purposes each screen offers are the business operations of its menu
--- (SAM_tBusnsOprtnMst, as issue 11's BSOPR), one list a screen (DATAUPLD: the bulk and data uploads).
+-- (SAM_tBusnsOprtnMst, as BSOPR), one list a screen (DATAUPLD: the bulk and data uploads).
 
--- Each screen's rows, keyed by issue 11's batch header SAM_tUpldHdr and the row's place in the batch.
+-- Each screen's rows, keyed by the batch header SAM_tUpldHdr and the row's place in the batch.
 CREATE TABLE "SAM_tROIUpldDtl" (
     "BatchNo" integer NOT NULL REFERENCES "SAM_tUpldHdr",
     "RowNumber" integer NOT NULL,
