@@ -6,8 +6,6 @@ Namespace SAM.BL
         Private objtxn As New DAComCon
         Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Private objXMLMsg As New clsXMLMessage
-        Private _ScrXmlSchema As String
-        Private _ScrXmlCaption As String
 
         ''' <summary>
         ''' Whether the screen's code is still free: "-1" with V031 when no code of that name is
@@ -32,22 +30,8 @@ Namespace SAM.BL
             Return {StrStatus, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)}
         End Function
 
-        Public Property ScrXmlSchema() As String
-            Get
-                Return _ScrXmlSchema
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlSchema = value
-            End Set
-        End Property
+        Public Property ScrXmlSchema As String
 
-        Public Property ScrXmlCaption() As String
-            Get
-                Return _ScrXmlCaption
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlCaption = value
-            End Set
-        End Property
+        Public Property ScrXmlCaption As String
     End Class
 End Namespace

@@ -10,8 +10,6 @@ Namespace SAM_BL
         Private objtxn As New DAComCon
         Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Private objXMLMsg As New clsXMLMessage
-        Private _ScrXmlSchema As String
-        Private _ScrXmlCaption As String
 
         ''' <summary>"0" with V023 when the screen's branch is already stored, else "-1".</summary>
         Public Function FnChkBranch(ByVal StrXml As String, ByVal StrUnqId As String) As String()
@@ -65,22 +63,8 @@ Namespace SAM_BL
             Return objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tBrMst", StrColumn), StrText), "")
         End Function
 
-        Public Property ScrXmlSchema() As String
-            Get
-                Return _ScrXmlSchema
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlSchema = value
-            End Set
-        End Property
+        Public Property ScrXmlSchema As String
 
-        Public Property ScrXmlCaption() As String
-            Get
-                Return _ScrXmlCaption
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlCaption = value
-            End Set
-        End Property
+        Public Property ScrXmlCaption As String
     End Class
 End Namespace

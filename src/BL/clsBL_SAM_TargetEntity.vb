@@ -5,8 +5,6 @@ Public Class clsBL_SAM_TargetEntity
     Private objtxn As New DAComCon
     Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Private objXMLMsg As New clsXMLMessage
-    Private _ScrXmlSchema As String
-    Private _ScrXmlCaption As String
 
     ''' <summary>
     ''' The target's branch is a stored branch (V031) and, for any operation but a new entry ("N"),
@@ -32,21 +30,7 @@ Public Class clsBL_SAM_TargetEntity
         Return {"0", objXMLMsg.FuncSetXMLString(ColnEntVar, ds, objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "VALIDATION", StrText, ""))}
     End Function
 
-    Public Property ScrXmlSchema() As String
-        Get
-            Return _ScrXmlSchema
-        End Get
-        Set(ByVal value As String)
-            _ScrXmlSchema = value
-        End Set
-    End Property
+    Public Property ScrXmlSchema As String
 
-    Public Property ScrXmlCaption() As String
-        Get
-            Return _ScrXmlCaption
-        End Get
-        Set(ByVal value As String)
-            _ScrXmlCaption = value
-        End Set
-    End Property
+    Public Property ScrXmlCaption As String
 End Class

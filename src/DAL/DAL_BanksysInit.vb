@@ -10,7 +10,6 @@ Public Class DAL_BanksysInit
     Private objtxn As New DAComCon
     Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Private objXMLMsg As New clsXMLMessage
-    Private _ScrXmlSchema As String
     Private Shared ReadOnly StrBnkCols() As String = {"BnkName", "BussDt", "PrdDescr", "VerNo", "RevisionNo", "BnkCurr", "CmpName", "CurrRndFormat", "IsDenmReq"}
     Private Shared ReadOnly StrDetlCols() As String = {"BankLogo", "EnableNewAcctId", "AcctBridLength", "AcctPridLength", "AcctSeqidLength", "AcctSeqidGenSP", "IsDDAutoGen"}
     Private Shared ReadOnly StrHistCols() As String = StrDetlCols.Concat({"FirstBrId", "Approve", "LstModBy", "LstModDt", "LstApprvdBy", "LstApprvdDt"}).ToArray
@@ -107,12 +106,5 @@ Public Class DAL_BanksysInit
         Return objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrParam, objTDll.FNReadResource(StrCode, StrLang, "MSG")), "")
     End Function
 
-    Public Property ScrXmlSchema() As String
-        Get
-            Return _ScrXmlSchema
-        End Get
-        Set(ByVal value As String)
-            _ScrXmlSchema = value
-        End Set
-    End Property
+    Public Property ScrXmlSchema As String
 End Class

@@ -12,8 +12,6 @@ Namespace DAL_SAM_General
         Private objtxn As New DAComCon
         Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Private objXMLMsg As New clsXMLMessage
-        Private _ScrXmlSchema As String
-        Private _ScrXmlCaption As String
         Private Shared ReadOnly StrRecCols() As String = {"DCode", "BrID", "BRDID"}
         Private Shared ReadOnly StrFlagCols() As String = {"Approve", "Reject", "SendToEdit", "LstModBy", "LstModDt", "LstApprvdBy", "LstApprvdDt"}
 
@@ -151,22 +149,8 @@ Namespace DAL_SAM_General
             Next
         End Sub
 
-        Public Property ScrXmlSchema() As String
-            Get
-                Return _ScrXmlSchema
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlSchema = value
-            End Set
-        End Property
+        Public Property ScrXmlSchema As String
 
-        Public Property ScrXmlCaption() As String
-            Get
-                Return _ScrXmlCaption
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlCaption = value
-            End Set
-        End Property
+        Public Property ScrXmlCaption As String
     End Class
 End Namespace

@@ -9,7 +9,6 @@ Namespace SAM.DAL
         Private objtxn As New DAComCon
         Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Private objXMLMsg As New clsXMLMessage
-        Private _ScrXmlSchema As String
         Private Const StrTbl As String = "SAM_tBrMst"
         Private Shared ReadOnly StrCols() As String = {"BrId", "BrName", "BrType", "Category", "Grade", "IsParent", "HLevel", "LowLevel", "BrRefCode", "BrLimit", "BrLCy", "BrMICR", "StatutoryId", "BrManager", "Designation", "DtofBegin", "AlterBrId", "GLHeadId"}
         Private Shared ReadOnly StrAudCols() As String = {"Approve", "CrtdBy", "CrtdDt", "LstApprvdBy", "LstApprvdDt"}
@@ -97,13 +96,6 @@ Namespace SAM.DAL
             Return CStr(dr(StrCol))
         End Function
 
-        Public Property ScrXmlSchema() As String
-            Get
-                Return _ScrXmlSchema
-            End Get
-            Set(ByVal value As String)
-                _ScrXmlSchema = value
-            End Set
-        End Property
+        Public Property ScrXmlSchema As String
     End Class
 End Namespace
