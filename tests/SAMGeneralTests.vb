@@ -31,6 +31,13 @@ Public Class SAMGeneralTests
     End Sub
 
     <Fact>
+    Public Sub ASecondUserApprovesANewCode()
+        FnSet("NC", "MAKER", StrCode & "n")
+        Assert.Equal("P003", FnMsgCodes(FnSet("A", "CHECKER", StrCode & "n")(1)))
+        Assert.Equal("Y", FnGen("Approve", StrCode & "n"))
+    End Sub
+
+    <Fact>
     Public Sub ATakenCodeARejectAndDeletesFollowTheApprovalState()
         FnSet("NC", "MAKER", StrCode & "b")
         Assert.Equal("V023", FnMsgCodes(New OM_SAM_General().FnFetchFrmDB(FnGenReq("N", "MAKER", StrCode & "b"), False)(1)))

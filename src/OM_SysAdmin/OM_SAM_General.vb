@@ -686,7 +686,7 @@ Public Class OM_SAM_General
                     Next
                     ' The queued payload may already carry the flag columns. Here they are
                     ' overwritten instead of added, because FnAssignToDS would throw on a
-                    ' duplicate name. SENDTOEDIT is assumed to be present whenever Approve is.
+                    ' duplicate name. SENDTOEDIT and REJECT are present whenever Approve is.
                     If Not (dsTemp2.Tables(0).Columns.Contains("Approve")) Then
                         FnAssignToDS(dsTemp2, "APPROVE", "Y")
                         FnAssignToDS(dsTemp2, "SENDTOEDIT", "N")
@@ -695,7 +695,7 @@ Public Class OM_SAM_General
                         dsTemp2.Tables(0).Rows(0).Item("SENDTOEDIT") = "N"
                     End If
 
-                    FnAssignToDS(dsTemp2, "REJECT", "N")
+                    If dsTemp2.Tables(0).Columns.Contains("REJECT") Then dsTemp2.Tables(0).Rows(0).Item("REJECT") = "N" Else FnAssignToDS(dsTemp2, "REJECT", "N")
                     strRetval = objdal.FnSAM_sGeneral_UPD(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, dsTemp2, StrErrMsg), AllowOverride)
                     If strRetval(0) = "-1" Then
                         If strRetval(0) = "-1" Then
