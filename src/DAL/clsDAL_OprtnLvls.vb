@@ -9,14 +9,14 @@ Namespace SAM.DAL
     ''' XML or as the text of TBLCONTROL.GrdAprvlLvls_GrdXml.
     ''' </summary>
     Public Class clsDAL_OprtnLvls
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
-        Private Const StrTbl As String = "SAM_tBusnsOprtnLvls"
-        Private Const StrCols As String = """BrID"", ""ScreenId"", ""OperationID"", ""ApprvLvls"", ""AllowOverride"", ""Approve"", ""Reject"", ""SendtoEdit"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"""
+        Inherits clsDAL_A_CTransferMapping_Add
 
-        Public Property ScrXmlSchema As String
+        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+        Protected Overrides ReadOnly Property StrTbl As String = "SAM_tBusnsOprtnLvls"
+        Protected Overrides ReadOnly Property StrKeyCols As String() = {"BrID"}
+        Protected Overrides ReadOnly Property StrRowCols As String() = {"ScreenId", "OperationID", "ApprvLvls", "AllowOverride"}
+        Protected Overrides ReadOnly Property BlnSrlNo As Boolean = False
+        Protected Overrides ReadOnly Property StrOrder As String = """ScreenId"", ""OperationID"""
 
         ''' <summary>
         ''' Writes the grid's levels of the branch. On a menu without approval, or with IntAppTag 1,
@@ -38,18 +38,7 @@ Namespace SAM.DAL
         ''' the menu keeps history. "-1" when the branch has levels, else "0".
         ''' </summary>
         Public Function FnUpdApprvlLvls(ByVal StrMnuId As String, ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrDt As String, ByVal StrUsrId As String, ByVal StrAllowOverride As String, ByVal StrApp As String, ByVal IntAppTag As Integer, ByVal StrMode As String, ByVal StrLang As String) As String()
-            Dim ds As DataSet = objTDll.FnXMLToDS(StrXml)
-            Dim StrBrId As String = ds.Tables(StrTbl).Rows(0)("BrID")
-            If FnSelectRows(StrUnqId, StrBrId).Rows.Count = 0 Then Return {"0", ""}
-            If StrApp = "R" Then
-                objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N', ""LstModBy"" = $2, ""LstModDt"" = $3 WHERE ""BrID"" = $1", StrBrId, StrUsrId, StrDt)
-            Else
-                If FnIsHistory(StrUnqId, "", StrMnuId) = "Y" Then
-                    objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & "_H"" SELECT (SELECT coalesce(max(""HistPKID""), 0) + 1 FROM """ & StrTbl & "_H""), * FROM """ & StrTbl & """ WHERE ""BrID"" = $1", StrBrId)
-                End If
-                FnPutRows(StrUnqId, ds, True, StrUsrId, StrDt)
-            End If
-            Return {"-1", ""}
+            Return FnUpdate(StrUnqId, StrXml, "", If(StrApp = "R", "N", FnIsHistory(StrUnqId, "", StrMnuId)), StrUsrId, StrDt, StrApp, "N")
         End Function
 
         ''' <summary>"1" and the branch's levels (table SAM_tBusnsOprtnLvls; a screen or operation given narrows them), "0" when there are none.</summary>
@@ -67,7 +56,7 @@ Namespace SAM.DAL
         ''' CUS_tCusMst. "0" when there is no such version.
         ''' </summary>
         Public Function FnFetchHis(ByVal StrUnqId As String, ByVal StrMainVal As String, ByVal StrPKID As String) As String()
-            Dim dtLvls As DataTable = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""HistPKID"", " & StrCols & " FROM """ & StrTbl & "_H"" WHERE ""HistPKID""::text = $1 ORDER BY ""ScreenId"", ""OperationID""", StrPKID & "").Tables(0).Copy
+            Dim dtLvls As DataTable = FnHistRows(StrUnqId, """HistPKID""::text = $1", StrPKID & "").Copy
             If dtLvls.Rows.Count = 0 Then Return {"0", ""}
             dtLvls.TableName = StrTbl
             Dim dtRemarks As DataTable = objtxn.FuncExecuteDS(StrUnqId, "SELECT coalesce(h.""LstApprvdBy"" || ' ' || h.""LstApprvdDt"", '') AS ""Remarks"", coalesce(b.""BrName"", h.""BrID"") AS ""AccountName"" FROM """ & StrTbl & "_H"" h LEFT JOIN ""SAM_tBrMst"" b ON b.""BrId"" = h.""BrID"" WHERE h.""HistPKID""::text = $1 LIMIT 1", StrPKID).Tables(0).Copy
@@ -121,9 +110,10 @@ Namespace SAM.DAL
             Return If(dsGrid.Tables.Count > 0, dsGrid.Tables(0), New DataTable)
         End Function
 
-        Private Function FnSelectRows(ByVal StrUnqId As String, ByVal StrBrId As String) As DataTable
-            Return objtxn.FuncExecuteDS(StrUnqId, "SELECT " & StrCols & " FROM """ & StrTbl & """ WHERE ""BrID"" = $1", StrBrId).Tables(0)
-        End Function
+        ''' <summary>The approving side of FnUpdate (through FnUpdApprvlLvls): the XML's levels are stored as approved.</summary>
+        Protected Overrides Sub FnPutApproved(ByVal StrUnqId As String, ByVal ds As DataSet, ByVal ObjKeys() As Object, ByVal drOld As DataRow, ByVal StrUsrId As String, ByVal StrDt As String)
+            FnPutRows(StrUnqId, ds, True, StrUsrId, StrDt)
+        End Sub
 
         ''' <summary>
         ''' One grid row a screen and operation of the branch. As approved, a row is inserted or its
