@@ -1,29 +1,11 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.BL
-    ''' <summary>Checks of the account-transfer mapping screen: whether an operation has a mapping, and whether the operation is known.</summary>
+    ''' <summary>Checks of the account-transfer mapping screen: whether an operation has a mapping (as BL_SAMSequenceCreator checks), and whether the operation is known.</summary>
     Public Class BL_A_CTransferMapping_Add
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-
-        Public Property ScrXmlCaption As String
-        Public Property ScrXmlSchema As String
+        Inherits BL_SAMSequenceCreator
 
         ''' <summary>"-1" and the message block with V027 when the operation has a mapping; else "0" and the block unchanged.</summary>
         Public Function FnChkComIDExist(ByVal StrUnqId As String, ByVal StrOprtnId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-            If Not FnHasMapping(StrUnqId, StrOprtnId) Then Return {"0", StrErrMsg}
-            Return {"-1", objXMLMsg.FuncAppendMessage(StrErrMsg, "V027", "Validation", objTDll.FNReadResource("V027", StrLang, "MSG"), "")}
-        End Function
-
-        ''' <summary>As FnChkComIDExist: the new entry's check that the operation has no mapping yet.</summary>
-        Public Function FnChkOperationIDExixts(ByVal StrUnqId As String, ByVal StrOprtnId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-            Return FnChkComIDExist(StrUnqId, StrOprtnId, StrErrMsg, StrLang)
-        End Function
-
-        ''' <summary>"-1" when the operation has a mapping; else "0" and the message block with V017.</summary>
-        Public Function FnChkOperationID(ByVal StrUnqId As String, ByVal StrOprtnId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-            If FnHasMapping(StrUnqId, StrOprtnId) Then Return {"-1", StrErrMsg}
-            Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V017", "Validation", objTDll.FNReadResource("V017", StrLang, "MSG"), "")}
+            Return FnChkOperationIDExixts(StrUnqId, StrOprtnId, StrErrMsg, StrLang)
         End Function
 
         ''' <summary>"-1" when the business operation exists (SAM_tBusnsOprtnMst); else "0" and the message block with V002.</summary>
@@ -33,8 +15,9 @@ Namespace SAM.BL
             Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "Validation", objXMLMsg.FnGetMsg("V002", StrLang, "Operation ID " & StrOprtnId, "", ""), "")}
         End Function
 
-        Private Function FnHasMapping(ByVal StrUnqId As String, ByVal StrOprtnId As String) As Boolean
-            Return objtxn.FuncExecuteDS(StrUnqId, "SELECT ""OprtnID"" FROM ""SAM_tBusnsAcctTrfmapng"" WHERE ""OprtnID"" = $1 LIMIT 1", StrOprtnId & "").Tables(0).Rows.Count > 0
+        ''' <summary>Whether the operation has a mapping.</summary>
+        Protected Overrides Function FnHasRec(ByVal StrUnqId As String, ByVal StrOprtnId As String) As Boolean
+            Return New SAM.DAL.clsDAL_A_CTransferMapping_Add().FuncGetheadStatus(StrUnqId, StrOprtnId)(0) = "-1"
         End Function
     End Class
 End Namespace

@@ -1,22 +1,14 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.BL
-    ''' <summary>Checks of the business rule link screen: whether a caller has links, what a caller may be, and the grid of its rules.</summary>
+    ''' <summary>Checks of the business rule link screen: whether a caller has links (as BL_SAMSequenceCreator checks a record), what a caller may be, and the grid of its rules.</summary>
     Public Class BL_FRWBusnsRuleLink_aspx
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-
-        Public Property ScrXmlCaption As String
-        Public Property ScrXmlSchema As String
+        Inherits BL_SAMSequenceCreator
 
         ''' <summary>
         ''' "-1" when the caller has links (the message block with V027 added, for a new entry),
         ''' "0" when it has none (with V017, for a modify or view).
         ''' </summary>
         Public Function FnChkCallerType(ByVal StrUnqId As String, ByVal StrCallerType As String, ByVal StrCallerTypeId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""BruleId"" FROM ""FRW_tBRuleLnk"" WHERE ""CallerType"" = $1 AND ""CallerTypeId"" = $2 LIMIT 1", StrCallerType & "", StrCallerTypeId & "")
-            Dim StrCode As String = If(ds.Tables(0).Rows.Count > 0, "V027", "V017")
-            Return {If(StrCode = "V027", "-1", "0"), objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "Validation", objTDll.FNReadResource(StrCode, StrLang, "MSG"), "")}
+            Return FnChkRec(New SAM.DAL.clsDAL_FRWBusnsRuleLink_aspx().FuncGetheadStatus(StrUnqId, StrCallerType & "", StrCallerTypeId & "")(0) = "-1", StrErrMsg, StrLang)
         End Function
 
         ''' <summary>

@@ -1,22 +1,14 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.BL
-    ''' <summary>Checks of the product link screen: whether a product has links, and the grid of its GL heads.</summary>
+    ''' <summary>Checks of the product link screen: whether a product has links (as BL_SAMSequenceCreator checks a record), and the grid of its GL heads.</summary>
     Public Class BL_ProductLink
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-
-        Public Property ScrXmlCaption As String
-        Public Property ScrXmlSchema As String
+        Inherits BL_SAMSequenceCreator
 
         ''' <summary>
         ''' "-1" when the product has links (the message block with V027 added, for a new entry),
         ''' "0" when it has none (with V017, for a modify or view).
         ''' </summary>
         Public Function FnChkPrd(ByVal StrUnqId As String, ByVal StrPrdId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""PrdId"" FROM ""SAM_tPrdGlLnk"" WHERE ""PrdId"" = $1 LIMIT 1", StrPrdId & "")
-            Dim StrCode As String = If(ds.Tables(0).Rows.Count > 0, "V027", "V017")
-            Return {If(StrCode = "V027", "-1", "0"), objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "Validation", objTDll.FNReadResource(StrCode, StrLang, "MSG"), "")}
+            Return FnChkRec(FnHasRec(StrUnqId, StrPrdId & ""), StrErrMsg, StrLang)
         End Function
 
         ''' <summary>
@@ -34,6 +26,11 @@ Namespace SAM.BL
                 If StrRet(0) <> "-1" Then Return StrRet
             Next
             Return {"-1", StrErrMsg}
+        End Function
+
+        ''' <summary>Whether the product has links.</summary>
+        Protected Overrides Function FnHasRec(ByVal StrUnqId As String, ByVal StrPrdId As String) As Boolean
+            Return New SAM.DAL.ClsDAL_ProductLink().FuncGetheadStatus(StrUnqId, StrPrdId)(0) = "-1"
         End Function
     End Class
 End Namespace

@@ -1,13 +1,7 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.BL
     ''' <summary>Checks of the approval levels screen: the branch, and the grid of levels.</summary>
     Public Class clsBL_OprtnLvls
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-
-        Public Property ScrXmlCaption As String
-        Public Property ScrXmlSchema As String
+        Inherits BL_SAMSequenceCreator
 
         ''' <summary>"1" when the screen's branch (SAM_tBusnsOprtnLvls.BrID) is a branch of SAM_tBrMst; else "0" and a message block with V002.</summary>
         Public Function FnRecValdtn(ByVal StrUnqId As String, ByVal StrXml As String) As String()
