@@ -1,15 +1,7 @@
 Namespace SAM.BL
-    ''' <summary>Checks of the product link screen: whether a product has links (as BL_SAMSequenceCreator checks a record), and the grid of its GL heads.</summary>
+    ''' <summary>Checks of the product link screen: whether a product has links (FnChkPrd of BL_SAMSequenceCreator), and the grid of its GL heads.</summary>
     Public Class BL_ProductLink
         Inherits BL_SAMSequenceCreator
-
-        ''' <summary>
-        ''' "-1" when the product has links (the message block with V027 added, for a new entry),
-        ''' "0" when it has none (with V017, for a modify or view).
-        ''' </summary>
-        Public Function FnChkPrd(ByVal StrUnqId As String, ByVal StrPrdId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
-            Return FnChkRec(FnHasRec(StrUnqId, StrPrdId & ""), StrErrMsg, StrLang)
-        End Function
 
         ''' <summary>
         ''' The grid must hold at least one GL head (V013), each known to SAM_tGLHeadMst (V002):

@@ -26,6 +26,15 @@ Namespace SAM.BL
             Return FnChkRec(True, StrErrMsg, StrLang)
         End Function
 
+        ''' <summary>
+        ''' "-1" when the record of the key exists (the message block with V027 added, for a new
+        ''' entry), "0" when it does not (with V017, for a modify or view): the product link and
+        ''' business rule screens' check of their product or rule.
+        ''' </summary>
+        Public Function FnChkPrd(ByVal StrUnqId As String, ByVal StrKey As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
+            Return FnChkRec(FnHasRec(StrUnqId, StrKey & ""), StrErrMsg, StrLang)
+        End Function
+
         ''' <summary>Whether the screen's record of the key given is stored.</summary>
         Protected Overridable Function FnHasRec(ByVal StrUnqId As String, ByVal StrKey As String) As Boolean
             Return New SAM.DAL.DAL_SAMSequenceCreator().FuncGetheadStatus(StrUnqId, StrKey)(0) = "-1"
