@@ -1,56 +1,49 @@
 Namespace SAM.BL
-    ''' <summary>Checks of the role rights screen: the role and menu named, rights new or existing, approved for a view.</summary>
+    ''' <summary>
+    ''' Checks of the role rights screen: the holder (StrHolderCol, a role) and menu named, rights new
+    ''' or existing and approved for a view (the menu screen's key checks on the rights' status). The
+    ''' user rights screen (clsBL_UserRightsAssign) inherits them, naming its holder.
+    ''' </summary>
     Public Class clsBL_RolePrivilages
+        Inherits CLsBL_MenuMaster
         Private objdal As New DAL.ClsDAL_RolePrivilages
         Private objRoleDal As New DAL.clsDAL_RoleAdministration
         Private objComm As New DAL.ClsCommon
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
 
-        Public Property ScrXmlSchema As String
-        Public Property ScrXmlCaption As String
+        ''' <summary>The column of the rights' holder in the screen's row.</summary>
+        Protected Overridable ReadOnly Property StrHolderCol As String = "UserRoleId"
+
+        ''' <summary>True when the holder given exists.</summary>
+        Protected Overridable Function FnHolderExists(ByVal StrUnqId As String, ByVal StrHolderId As String) As Boolean
+            Return objRoleDal.FuncGetRoleStatus(StrUnqId, StrHolderId)(0) = "-1"
+        End Function
+
+        ''' <summary>What V031 names when the holder or menu (column StrCol, value StrId) is not there.</summary>
+        Protected Overridable Function FnMissCaption(ByVal StrCol As String, ByVal StrId As String) As String
+            Return StrCol
+        End Function
+
+        Protected Overrides Function FnStatus(ByVal StrUnqId As String, ByVal dr As DataRow) As String()
+            Return objdal.FuncGetRoleStatus(StrUnqId, dr(StrHolderCol) & "", dr("MnuId") & "")
+        End Function
 
         ''' <summary>
-        ''' A fetch (tag N or M): "0" and V031 when UserRoleId is no role or MnuId no menu, V027 when
-        ''' the role already has rights on the menu for a new entry (N), V017 when it has none to
+        ''' A fetch (tag N or M): "0" and V031 when the holder or MnuId names nothing, V027 when the
+        ''' holder already has rights on the menu for a new entry (N), V017 when it has none to
         ''' modify (M); else "-1".
         ''' </summary>
-        Public Function FnRecordValidation(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = Nothing
-            Dim StrErrMsg As String = ""
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
+        Public Overrides Function FnRecordValidation(ByVal StrUnqId As String, ByVal StrXml As String) As String()
+            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = Nothing
+            Dim dr As DataRow = FnKeyRow(StrXml, ColnEntVar, StrErrMsg)
             Dim StrLang As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            Dim StrRoleId As String = ds.Tables(0).Rows(0)("UserRoleId") & ""
-            Dim StrMnuId As String = ds.Tables(0).Rows(0)("MnuId") & ""
-            If objRoleDal.FuncGetRoleStatus(StrUnqId, StrRoleId)(0) <> "-1" Then
-                Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V031", "Validation", objXMLMsg.FnGetMsg("V031", StrLang, "UserRoleId", "", ""), "")}
-            End If
-            If objComm.GetMnuName(StrUnqId, StrMnuId) = "" Then
-                Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V031", "Validation", objXMLMsg.FnGetMsg("V031", StrLang, "MnuId", "", ""), "")}
-            End If
-            Dim BlnNew As Boolean = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag") = "N"
-            If (objdal.FuncGetRoleStatus(StrUnqId, StrRoleId, StrMnuId)(0) = "-1") = BlnNew Then
-                Dim StrCode As String = If(BlnNew, "V027", "V017")
-                Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "Validation", objTDll.FNReadResource(StrCode, StrLang, "MSG"), "")}
-            End If
-            Return {"-1", StrErrMsg}
+            If Not FnHolderExists(StrUnqId, dr(StrHolderCol) & "") Then Return FnChkFail(StrErrMsg, "V031", StrLang, FnMissCaption(StrHolderCol, dr(StrHolderCol) & ""))
+            If objComm.GetMnuName(StrUnqId, dr("MnuId") & "") = "" Then Return FnChkFail(StrErrMsg, "V031", StrLang, FnMissCaption("MnuId", dr("MnuId") & ""))
+            Return FnChkNew(StrUnqId, StrXml, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag") = "N")
         End Function
 
         ''' <summary>Rights to view: "-1" when they are approved, else "0" and V017 (none) or P019 (not yet approved).</summary>
         Public Function FnViewRecordValidation(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = Nothing
-            Dim StrErrMsg As String = ""
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
-            Dim StrRet() As String = objdal.FuncGetRoleStatus(StrUnqId, ds.Tables(0).Rows(0)("UserRoleId") & "", ds.Tables(0).Rows(0)("MnuId") & "")
-            Dim StrCode As String = "V017"
-            If StrRet(0) = "-1" Then
-                If objTDll.FnXMLToDS(StrRet(1)).Tables(0).Rows(0)("Approve") & "" = "Y" Then Return {"-1", StrErrMsg}
-                StrCode = "P019"
-            End If
-            Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "Validation", objTDll.FNReadResource(StrCode, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "MSG"), "")}
+            Return FnChkApproved(StrUnqId, StrXml)
         End Function
     End Class
 End Namespace

@@ -1,30 +1,25 @@
 Namespace SAM.BL
-    ''' <summary>Checks of the UI mapping screen: the screen named, and the business operations of its grid.</summary>
+    ''' <summary>Checks of the UI mapping screen: the screen named (the menu screen's key checks on ScrID), and the business operations of its grid.</summary>
     Public Class clsBL_UIMapping
+        Inherits CLsBL_MenuMaster
         Private objScrDal As New DAL.clsDAL_ScreenMaster
         Private objOprDal As New DAL.clsDAL_BusOprMaster
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
 
-        Public Property ScrXmlSchema As String
-        Public Property ScrXmlCaption As String
+        Protected Overrides ReadOnly Property StrKeyTbl As String = "SAM_tBusnsOprtnUIMapng"
+        Protected Overrides ReadOnly Property StrKeyCol As String = "ScrID"
+
+        Protected Overrides Function FnStatus(ByVal StrUnqId As String, ByVal dr As DataRow) As String()
+            Return objScrDal.FuncGetScreenStatus(StrUnqId, dr("ScrID") & "")
+        End Function
 
         ''' <summary>"0" and V013 when ScrID is empty or V031 when it is no screen, else "-1".</summary>
         Public Function FnKeyvaldtn(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = Nothing
-            Dim StrErrMsg As String = ""
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
-            Dim StrLang As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            Dim StrScrId As String = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)("ScrID") & ""
-            If StrScrId.Trim = "" Then
-                Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V013", "Validation", objXMLMsg.FnGetMsg("V013", StrLang, "ScrID", "", ""), "")}
-            End If
-            If objScrDal.FuncGetScreenStatus(StrUnqId, StrScrId)(0) <> "-1" Then
-                Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V031", "Validation", objXMLMsg.FnGetMsg("V031", StrLang, "ScrID", "", ""), "")}
-            End If
-            Return {"-1", StrErrMsg}
+            Dim StrRet() As String = FnChkGiven(StrXml)
+            If StrRet(0) = "0" Then Return StrRet
+            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = Nothing
+            Dim dr As DataRow = FnKeyRow(StrXml, ColnEntVar, StrErrMsg)
+            If FnStatus(StrUnqId, dr)(0) <> "-1" Then Return FnChkFail(StrErrMsg, "V031", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "ScrID")
+            Return StrRet
         End Function
 
         ''' <summary>The key checks, then every OprtnId of the Details_GrdXml rows must be a business operation (V031).</summary>
@@ -38,7 +33,7 @@ Namespace SAM.BL
             If dsGrd.Tables.Count = 0 Then Return StrRet
             For Each drGrd As DataRow In dsGrd.Tables(0).Rows
                 If objOprDal.FuncGetOprStatus(StrUnqId, drGrd("OprtnId") & "")(0) <> "-1" Then
-                    Return {"0", objXMLMsg.FuncAppendMessage(StrRet(1), "V031", "Validation", objXMLMsg.FnGetMsg("V031", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "OprtnId " & drGrd("OprtnId"), "", ""), "")}
+                    Return FnChkFail(StrRet(1), "V031", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "OprtnId " & drGrd("OprtnId"))
                 End If
             Next
             Return StrRet
