@@ -1,4 +1,3 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.DAL
     ''' <summary>
     ''' Data access of the business operations master: the operations (SAM_tBusnsOprtnMst, keyed
@@ -9,14 +8,14 @@ Namespace SAM.DAL
     ''' its entity variables; the menu of the screen is its evMnuId.
     ''' </summary>
     Public Class clsDAL_BusOprMaster
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
-        Private Const StrKey As String = " WHERE ""OprtnId"" = $1"
+        Inherits clsDAL_ScreenMaster
 
-        Public Property ScrXmlSchema As String
+        Protected Overrides ReadOnly Property StrTbl As String = "SAM_tBusnsOprtnMst"
+        Protected Overrides ReadOnly Property StrRowTbl As String = "SAM_tBusnsOprtnMst"
+        Protected Overrides ReadOnly Property StrKeyCol As String = "OprtnId"
+        Protected Overrides ReadOnly Property StrRowKeyCol As String = "OprtnId"
+        Protected Overrides ReadOnly Property StrSetCols As String() = {"OprtnName", "PrdId", "OprtnTypeID", "OprtnType"}
+        Protected Overrides ReadOnly Property StrDetTbl As String = "SAM_tBusnsOprtnDetls"
 
         ''' <summary>
         ''' Inserts the operation of the screen XML with its heads and settlement options, approved
@@ -25,14 +24,7 @@ Namespace SAM.DAL
         ''' </summary>
         Public Function FuncSAM_sBusMaster_Ins(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrHist As String, ByVal StrAllowOverride As String) As String()
             Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnMst").Rows(0)
-            Dim StrApprv As String = If(objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) = "0", "Y", "N")
-            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnMst"" (""OprtnId"", ""OprtnName"", ""PrdId"", ""OprtnTypeID"", ""OprtnType"", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") " &
-                                                               "VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $7, $8, CASE WHEN $6 = 'Y' THEN 'AUTO' END, CASE WHEN $6 = 'Y' THEN $8 END) ON CONFLICT DO NOTHING",
-                                                               dr("OprtnId"), dr("OprtnName"), dr("PrdId"), dr("OprtnTypeID"), dr("OprtnType"), StrApprv,
-                                                               objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId"), objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt"))
-            If IntRows > 0 Then FnSetGrids(StrUnqId, ds)
+            Dim IntRows As Integer = FnInsRecord(StrUnqId, FnScrDS(StrXml, ColnEntVar), ColnEntVar)
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
 
@@ -46,31 +38,13 @@ Namespace SAM.DAL
         Public Function FuncSAM_sBusMaster_Upd(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrEdit As String, ByVal StrHist As String) As String()
             Dim ColnEntVar() As Collection = Nothing
             Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnMst").Rows(0)
-            Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
-            Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
-            Dim IntRows As Integer
-            If StrEdit = "R" Then
-                IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnMst"" SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr("OprtnId"))
-            ElseIf StrEdit = "Y" AndAlso objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) <> "0" Then
-                IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnMst"" SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr("OprtnId"), StrUsr, StrDt)
-            Else
-                If StrHist = "Y" Then
-                    objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnMst_H"" SELECT nextval('""SAM_tBusnsOprtnMst_H_HistPKID_seq""'), * FROM ""SAM_tBusnsOprtnMst""" & StrKey, dr("OprtnId"))
-                End If
-                IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnMst"" SET ""OprtnName"" = $2, ""PrdId"" = $3, ""OprtnTypeID"" = $4, ""OprtnType"" = $5, ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', " &
-                                                     """LstModBy"" = CASE WHEN $6 = 'N' THEN ""LstModBy"" ELSE $7 END, ""LstModDt"" = CASE WHEN $6 = 'N' THEN ""LstModDt"" ELSE $8 END, ""LstApprvdBy"" = CASE WHEN $6 = 'N' THEN $7 ELSE 'AUTO' END, ""LstApprvdDt"" = $8" & StrKey,
-                                                     dr("OprtnId"), dr("OprtnName"), dr("PrdId"), dr("OprtnTypeID"), dr("OprtnType"), StrEdit, StrUsr, StrDt)
-                If IntRows > 0 Then FnSetGrids(StrUnqId, ds)
-            End If
+            Dim IntRows As Integer = FnUpdRecord(StrUnqId, ds, ColnEntVar, StrEdit = "R", StrEdit = "Y", StrEdit = "N", StrHist = "Y")
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
 
         ''' <summary>"-1" and the operation's SendToEdit, LstModBy, LstModDt and Approve when it exists, else "0".</summary>
         Public Function FuncGetOprStatus(ByVal StrUnqId As String, ByVal StrOprtnId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""SendtoEdit"" AS ""SendToEdit"", ""LstModBy"", ""LstModDt"", ""Approve"" FROM ""SAM_tBusnsOprtnMst""" & StrKey, StrOprtnId)
-            If ds.Tables(0).Rows.Count = 0 Then Return {"0", ""}
-            Return {"-1", objTDll.FnDSToXML(ds)}
+            Return FuncGetScreenStatus(StrUnqId, StrOprtnId)
         End Function
 
         ''' <summary>
@@ -92,25 +66,12 @@ Namespace SAM.DAL
             Return objTDll.FnDSToXML(ds)
         End Function
 
-        ''' <summary>Deletes the operation with its heads and settlement options.</summary>
-        Public Function FnDelete(ByVal StrUnqId As String, ByVal StrOprtnId As String) As String()
-            objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tBusnsOprtnDetls""" & StrKey, StrOprtnId)
-            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tBusnsOprtnMst""" & StrKey, StrOprtnId)
-            Return {If(IntRows > 0, "-1", "0"), ""}
-        End Function
-
-        Private Function FnScrDS(ByVal StrXml As String, ByRef ColnEntVar() As Collection) As DataSet
-            Dim ds As DataSet = Nothing
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, "")
-            Return ds
-        End Function
-
         Private Function FnCol(ByVal dr As DataRow, ByVal StrCol As String) As Object
             Return If(dr.Table.Columns.Contains(StrCol), dr(StrCol), Nothing)
         End Function
 
         ''' <summary>The heads and settlement options of the two grids replace the operation's.</summary>
-        Private Sub FnSetGrids(ByVal StrUnqId As String, ByVal ds As DataSet)
+        Protected Overrides Sub FnAfterApply(ByVal StrUnqId As String, ByVal ds As DataSet)
             Dim ObjOprtnId As Object = ds.Tables("SAM_tBusnsOprtnMst").Rows(0)("OprtnId")
             Dim drCtl As DataRow = ds.Tables("TBLCONTROL").Rows(0)
             objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM ""SAM_tBusnsOprtnDetls""" & StrKey, ObjOprtnId)

@@ -1,4 +1,3 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.DAL
     ''' <summary>
     ''' Data access of the UI mapping screen: which business operations (and so which menu
@@ -9,14 +8,14 @@ Namespace SAM.DAL
     ''' screen is its evMnuId) and, having no key, run in a transaction of their own.
     ''' </summary>
     Public Class clsDAL_UIMapping
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
-        Private Const StrKey As String = " WHERE ""ScrID"" = $1"
+        Inherits clsDAL_ScreenMaster
 
-        Public Property ScrXmlSchema As String
+        Protected Overrides ReadOnly Property StrTbl As String = "SAM_tBusnsOprtnUIMapng"
+        Protected Overrides ReadOnly Property StrRowTbl As String = "SAM_tBusnsOprtnUIMapng"
+        Protected Overrides ReadOnly Property StrKeyCol As String = "ScrID"
+        Protected Overrides ReadOnly Property StrRowKeyCol As String = "ScrID"
+        Protected Overrides ReadOnly Property StrSetCols As String() = {"ShowApprop", "WOAcct"}
+        Protected Overrides ReadOnly Property StrDetTbl As String = "SAM_tBusnsOprtnUIMapngDtl"
 
         ''' <summary>
         ''' The mapping of the screen in the DataSet XML given (its SAM_tBusnsOprtnUIMapng ScrID):
@@ -39,15 +38,9 @@ Namespace SAM.DAL
         Public Function FuncSAM_sINSUIMapping(ByVal StrXml As String, ByVal StrURec As String, ByVal StrAllowOverride As String) As String()
             Dim ColnEntVar() As Collection = Nothing
             Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)
             Dim StrUnqId As String = FnOwnTxn()
             Try
-                Dim StrApprv As String = If(objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) = "0", "Y", "N")
-                Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
-                Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
-                Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnUIMapng"" (""ScrID"", ""ShowApprop"", ""WOAcct"", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") " &
-                                                                   "VALUES ($1, $2, $3, $4, $5, $6, $5, $6, CASE WHEN $4 = 'Y' THEN 'AUTO' END, CASE WHEN $4 = 'Y' THEN $6 END) ON CONFLICT DO NOTHING", dr("ScrID"), dr("ShowApprop"), dr("WOAcct"), StrApprv, StrUsr, StrDt)
-                If IntRows > 0 Then FnSetOprtns(StrUnqId, ds)
+                Dim IntRows As Integer = FnInsRecord(StrUnqId, ds, ColnEntVar)
                 objtxn.FuncCommitTransaction(StrUnqId)
                 Return {If(IntRows > 0, "-1", "0"), ""}
             Finally
@@ -65,27 +58,10 @@ Namespace SAM.DAL
         Public Function FuncSAM_sUPDUIMapping(ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrAction As String, ByVal StrURec As String) As String()
             Dim ColnEntVar() As Collection = Nothing
             Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)
-            Dim StrScrMnu As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
-            Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
-            Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             Dim StrUnqId As String = FnOwnTxn()
             Try
-                Dim IntRows As Integer
-                If StrAction = "R" Then
-                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnUIMapng"" SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr("ScrID"))
-                ElseIf StrAction <> "A" AndAlso objuna.FnChkApprv(StrUnqId, StrScrMnu)(0) <> "0" Then
-                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnUIMapng"" SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr("ScrID"), StrUsr, StrDt)
-                Else
-                    If FnIsHistory(StrUnqId, "", StrScrMnu) = "Y" Then
-                        objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnUIMapng_H"" SELECT nextval('""SAM_tBusnsOprtnUIMapng_H_HistPKID_seq""'), m.*, (SELECT string_agg(d.""OprtnId"", '|' ORDER BY d.""OprtnId"") " &
-                                                   "FROM ""SAM_tBusnsOprtnUIMapngDtl"" d WHERE d.""ScrID"" = m.""ScrID"") FROM ""SAM_tBusnsOprtnUIMapng"" m" & StrKey, dr("ScrID"))
-                    End If
-                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tBusnsOprtnUIMapng"" SET ""ShowApprop"" = $2, ""WOAcct"" = $3, ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', ""LstModBy"" = CASE WHEN $4 = 'A' THEN ""LstModBy"" ELSE $5 END, " &
-                                                         """LstModDt"" = CASE WHEN $4 = 'A' THEN ""LstModDt"" ELSE $6 END, ""LstApprvdBy"" = CASE WHEN $4 = 'A' THEN $5 ELSE 'AUTO' END, ""LstApprvdDt"" = $6" & StrKey,
-                                                         dr("ScrID"), dr("ShowApprop"), dr("WOAcct"), StrAction, StrUsr, StrDt)
-                    If IntRows > 0 Then FnSetOprtns(StrUnqId, ds)
-                End If
+                Dim IntRows As Integer = FnUpdRecord(StrUnqId, ds, ColnEntVar, StrAction = "R", StrAction <> "A", StrAction = "A",
+                                                     FnIsHistory(StrUnqId, "", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")) = "Y")
                 objtxn.FuncCommitTransaction(StrUnqId)
                 Return {If(IntRows > 0, "-1", "0"), ""}
             Finally
@@ -127,11 +103,11 @@ Namespace SAM.DAL
             Return {"0", objXMLMsg.FuncAppendMessage("", "E001", "ERROR", objTDll.FNReadResource("E001", StrLang, "MSG"), "")}
         End Function
 
-        Private Function FnScrDS(ByVal StrXml As String, ByRef ColnEntVar() As Collection) As DataSet
-            Dim ds As DataSet = Nothing
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, "")
-            Return ds
-        End Function
+        ''' <summary>Keeps the mapping with its operations (as a list "B01|B02") in the history.</summary>
+        Protected Overrides Sub FnHistory(ByVal StrUnqId As String, ByVal ObjKey As Object)
+            objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tBusnsOprtnUIMapng_H"" SELECT nextval('""SAM_tBusnsOprtnUIMapng_H_HistPKID_seq""'), m.*, (SELECT string_agg(d.""OprtnId"", '|' ORDER BY d.""OprtnId"") " &
+                                       "FROM ""SAM_tBusnsOprtnUIMapngDtl"" d WHERE d.""ScrID"" = m.""ScrID"") FROM ""SAM_tBusnsOprtnUIMapng"" m" & StrKey, ObjKey)
+        End Sub
 
         ''' <summary>A connection and transaction of this call's own, by a new key.</summary>
         Private Function FnOwnTxn() As String
@@ -142,7 +118,7 @@ Namespace SAM.DAL
         End Function
 
         ''' <summary>The operations of the Details_GrdXml rows (their OprtnId) replace the mapping's.</summary>
-        Private Sub FnSetOprtns(ByVal StrUnqId As String, ByVal ds As DataSet)
+        Protected Overrides Sub FnAfterApply(ByVal StrUnqId As String, ByVal ds As DataSet)
             Dim dr As DataRow = ds.Tables("SAM_tBusnsOprtnUIMapng").Rows(0)
             Dim dsGrd As DataSet = objTDll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("Details_GrdXml") & "")
             Dim StrIds() As String = If(dsGrd.Tables.Count = 0, {}, dsGrd.Tables(0).Rows.Cast(Of DataRow).Select(Function(drGrd) CStr(drGrd("OprtnId") & "")).Where(Function(StrId) StrId <> "").Distinct.ToArray)
