@@ -20,13 +20,8 @@ Namespace SAM.DAL
         ''' approval. "-1" and the message block with P006, or "0" and V027 when the role exists.
         ''' </summary>
         Public Function FuncRoleInsert(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrIsHist As String, ByVal StrAllowOverride As String) As String()
-            Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = Nothing
-            Dim StrErrMsg As String = ""
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
-            Dim dr As DataRow = ds.Tables(0).Rows(0)
-            Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
-            Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = "", StrUsr As String = Nothing, StrDt As String = Nothing
+            Dim dr As DataRow = FnScrRow(StrXml, ColnEntVar, StrErrMsg, StrUsr, StrDt)
             Dim StrLang As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             Dim StrApprv As String = If(objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) = "0", "Y", "N")
             Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & """ (""UsrRoleID"", ""Description"", ""KeyFields"", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $5, $6, CASE WHEN $4 = 'Y' THEN 'AUTO' END, CASE WHEN $4 = 'Y' THEN $6 END) ON CONFLICT DO NOTHING",
@@ -42,13 +37,8 @@ Namespace SAM.DAL
         ''' rejected). "-1" when the role was there, else "0".
         ''' </summary>
         Public Function FuncRoleUpdate(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrRecStatus As String, ByVal StrModHist As String) As String()
-            Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = Nothing
-            Dim StrErrMsg As String = ""
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
-            Dim dr As DataRow = ds.Tables(0).Rows(0)
-            Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
-            Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = "", StrUsr As String = Nothing, StrDt As String = Nothing
+            Dim dr As DataRow = FnScrRow(StrXml, ColnEntVar, StrErrMsg, StrUsr, StrDt)
             Dim IntRows As Integer
             Select Case StrRecStatus
                 Case "N"
@@ -85,6 +75,15 @@ Namespace SAM.DAL
         Public Function FnDeleteRole(ByVal StrUnqId As String, ByVal StrRoleId As String) As String()
             Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM """ & StrTbl & """" & StrKey, StrRoleId)
             Return {If(IntRows > 0, "-1", "0"), ""}
+        End Function
+
+        ''' <summary>The role row of the screen XML, with its entity variables, message block, user and date.</summary>
+        Private Function FnScrRow(ByVal StrXml As String, ByRef ColnEntVar() As Collection, ByRef StrErrMsg As String, ByRef StrUsr As String, ByRef StrDt As String) As DataRow
+            Dim ds As DataSet = Nothing
+            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
+            StrUsr = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            StrDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            Return ds.Tables(0).Rows(0)
         End Function
 
         Private Function FnRoleXml(ByVal ds As DataSet) As String
