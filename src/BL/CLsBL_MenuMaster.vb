@@ -53,7 +53,19 @@ Namespace SAM.BL
 
         ''' <summary>A menu to view: "-1" when it is approved, else "0" and V017 (no menu) or P019 (not yet approved).</summary>
         Public Function FuncApprovedMenuId(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Return FnChkApproved(StrUnqId, StrXml)
+            Return FnViewRecordValidation(StrUnqId, StrXml)
+        End Function
+
+        ''' <summary>A record to view (a screen, rights): "-1" when it is approved, else "0" and V017 (none) or P019 (not yet approved).</summary>
+        Public Function FnViewRecordValidation(ByVal StrUnqId As String, ByVal StrXml As String) As String()
+            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = Nothing
+            Dim StrRet() As String = FnStatus(StrUnqId, FnKeyRow(StrXml, ColnEntVar, StrErrMsg))
+            Dim StrCode As String = "V017"
+            If StrRet(0) = "-1" Then
+                If objTDll.FnXMLToDS(StrRet(1)).Tables(0).Rows(0)("Approve") & "" = "Y" Then Return {"-1", StrErrMsg}
+                StrCode = "P019"
+            End If
+            Return FnChkFail(StrErrMsg, StrCode, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"))
         End Function
 
         ''' <summary>The key row of the screen XML, with its entity variables and the empty message block.</summary>
@@ -91,18 +103,6 @@ Namespace SAM.BL
             Dim StrRet() As String = FnChkGiven(StrXml)
             If StrRet(0) = "0" Then Return StrRet
             Return FnChkNew(StrUnqId, StrXml, BlnNew)
-        End Function
-
-        ''' <summary>A record to view: "-1" when it is approved, else "0" and V017 (none) or P019 (not yet approved).</summary>
-        Protected Function FnChkApproved(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = Nothing
-            Dim StrRet() As String = FnStatus(StrUnqId, FnKeyRow(StrXml, ColnEntVar, StrErrMsg))
-            Dim StrCode As String = "V017"
-            If StrRet(0) = "-1" Then
-                If objTDll.FnXMLToDS(StrRet(1)).Tables(0).Rows(0)("Approve") & "" = "Y" Then Return {"-1", StrErrMsg}
-                StrCode = "P019"
-            End If
-            Return FnChkFail(StrErrMsg, StrCode, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"))
         End Function
     End Class
 End Namespace

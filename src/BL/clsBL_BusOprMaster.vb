@@ -27,7 +27,7 @@ Namespace SAM.BL
             Dim StrTag As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
             Dim StrRet() As String = FnChkKey(StrUnqId, StrXml, StrTag = "N")
             If StrRet(0) = "0" OrElse StrTag <> "V" Then Return StrRet
-            Return FnChkApproved(StrUnqId, StrXml)
+            Return FnViewRecordValidation(StrUnqId, StrXml)
         End Function
 
         ''' <summary>The screen's DataSet XML: "0" and V013 when the operation has no head (OperationDetails_GrdXml), else "-1".</summary>

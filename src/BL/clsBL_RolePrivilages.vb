@@ -40,10 +40,5 @@ Namespace SAM.BL
             If objComm.GetMnuName(StrUnqId, dr("MnuId") & "") = "" Then Return FnChkFail(StrErrMsg, "V031", StrLang, FnMissCaption("MnuId", dr("MnuId") & ""))
             Return FnChkNew(StrUnqId, StrXml, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evOprtnTag") = "N")
         End Function
-
-        ''' <summary>Rights to view: "-1" when they are approved, else "0" and V017 (none) or P019 (not yet approved).</summary>
-        Public Function FnViewRecordValidation(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Return FnChkApproved(StrUnqId, StrXml)
-        End Function
     End Class
 End Namespace

@@ -20,10 +20,5 @@ Namespace SAM.BL
         Public Function FnChkScreen(ByVal StrUnqId As String, ByVal StrXml As String) As String()
             Return FnChkKey(StrUnqId, StrXml, True)
         End Function
-
-        ''' <summary>A screen to view: "-1" when it is approved, else "0" and V017 (no screen) or P019 (not yet approved).</summary>
-        Public Function FnViewRecordValidation(ByVal StrUnqId As String, ByVal StrXml As String) As String()
-            Return FnChkApproved(StrUnqId, StrXml)
-        End Function
     End Class
 End Namespace

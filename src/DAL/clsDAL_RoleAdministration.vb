@@ -1,33 +1,29 @@
-Imports TTDataAccess.FRW.TTDataAccess
 Namespace SAM.DAL
     ''' <summary>
     ''' Data access of the role screen: the roles (SAM_tRole, keyed UsrRoleID) and their history
-    ''' SAM_tRole_H. Every call takes the screen XML or the key and runs on the caller's key.
+    ''' SAM_tRole_H. Every call takes the screen XML or the key and runs on the caller's key. A role
+    ''' is a master record: the steps it shares (new, rejected, changed, history, status, delete)
+    ''' are the screen master's (clsDAL_ScreenMaster).
     ''' </summary>
     Public Class clsDAL_RoleAdministration
-        Private objtxn As New DAComCon
-        Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
-        Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
-        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
-        Private Const StrTbl As String = "SAM_tRole"
-        Private Const StrKey As String = " WHERE ""UsrRoleID"" = $1"
+        Inherits clsDAL_ScreenMaster
 
-        Public Property ScrXmlSchema As String
+        Protected Overrides ReadOnly Property StrTbl As String = "SAM_tRole"
+        Protected Overrides ReadOnly Property StrRowTbl As String = "SAM_tRole"
+        Protected Overrides ReadOnly Property StrKeyCol As String = "UsrRoleID"
+        Protected Overrides ReadOnly Property StrRowKeyCol As String = "UsrRoleID"
+        Protected Overrides ReadOnly Property StrSetCols As String() = {"Description", "KeyFields"}
+        Protected Overrides ReadOnly Property StrDetTbl As String = ""
 
         ''' <summary>
         ''' Inserts the role of the screen XML, approved at once when its menu (evMnuId) needs no
         ''' approval. "-1" and the message block with P006, or "0" and V027 when the role exists.
         ''' </summary>
         Public Function FuncRoleInsert(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrIsHist As String, ByVal StrAllowOverride As String) As String()
-            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = "", StrUsr As String = Nothing, StrDt As String = Nothing
-            Dim dr As DataRow = FnScrRow(StrXml, ColnEntVar, StrErrMsg, StrUsr, StrDt)
-            Dim StrLang As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            Dim StrApprv As String = If(objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) = "0", "Y", "N")
-            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & """ (""UsrRoleID"", ""Description"", ""KeyFields"", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $5, $6, CASE WHEN $4 = 'Y' THEN 'AUTO' END, CASE WHEN $4 = 'Y' THEN $6 END) ON CONFLICT DO NOTHING",
-                                                               dr("UsrRoleID"), dr("Description"), dr("KeyFields"), StrApprv, StrUsr, StrDt)
+            Dim ColnEntVar() As Collection = Nothing
+            Dim IntRows As Integer = FnInsRecord(StrUnqId, FnScrDS(StrXml, ColnEntVar), ColnEntVar)
             Dim StrCode As String = If(IntRows > 0, "P006", "V027")
-            Return {If(IntRows > 0, "-1", "0"), objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "Process", objTDll.FNReadResource(StrCode, StrLang, "MSG"), "")}
+            Return {If(IntRows > 0, "-1", "0"), objXMLMsg.FuncAppendMessage("", StrCode, "Process", objTDll.FNReadResource(StrCode, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang"), "MSG"), "")}
         End Function
 
         ''' <summary>
@@ -37,57 +33,45 @@ Namespace SAM.DAL
         ''' rejected). "-1" when the role was there, else "0".
         ''' </summary>
         Public Function FuncRoleUpdate(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrRecStatus As String, ByVal StrModHist As String) As String()
-            Dim ColnEntVar() As Collection = Nothing, StrErrMsg As String = "", StrUsr As String = Nothing, StrDt As String = Nothing
-            Dim dr As DataRow = FnScrRow(StrXml, ColnEntVar, StrErrMsg, StrUsr, StrDt)
+            Dim ColnEntVar() As Collection = Nothing
+            Dim dr As DataRow = FnScrDS(StrXml, ColnEntVar).Tables(0).Rows(0)
+            Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             Dim IntRows As Integer
             Select Case StrRecStatus
                 Case "N"
-                    If StrModHist = "Y" Then
-                        objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO """ & StrTbl & "_H"" SELECT nextval('""SAM_tRole_H_HistPKID_seq""'), * FROM """ & StrTbl & """" & StrKey, dr("UsrRoleID"))
-                    End If
-                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Description"" = $2, ""KeyFields"" = $3, ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', ""LstApprvdBy"" = $4, ""LstApprvdDt"" = $5" & StrKey,
+                    If StrModHist = "Y" Then FnHistory(StrUnqId, dr("UsrRoleID"))
+                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE ""SAM_tRole"" SET ""Description"" = $2, ""KeyFields"" = $3, ""Approve"" = 'Y', ""Reject"" = 'N', ""SendtoEdit"" = 'N', ""LstApprvdBy"" = $4, ""LstApprvdDt"" = $5" & StrKey,
                                                          dr("UsrRoleID"), dr("Description"), dr("KeyFields"), StrUsr, StrDt)
                 Case "M"
-                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr("UsrRoleID"), StrUsr, StrDt)
+                    IntRows = FnMarkEdited(StrUnqId, dr("UsrRoleID"), StrUsr, StrDt)
                 Case "R"
-                    IntRows = objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr("UsrRoleID"))
+                    IntRows = FnRejectRec(StrUnqId, dr("UsrRoleID"))
             End Select
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
 
         ''' <summary>"-1" and the role's SendToEdit, LstModBy, LstModDt and Approve when it exists, else "0".</summary>
         Public Function FuncGetRoleStatus(ByVal StrUnqId As String, ByVal StrRoleId As String) As String()
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""SendtoEdit"" AS ""SendToEdit"", ""LstModBy"", ""LstModDt"", ""Approve"" FROM """ & StrTbl & """" & StrKey, StrRoleId)
-            If ds.Tables(0).Rows.Count = 0 Then Return {"0", ""}
-            Return {"-1", objTDll.FnDSToXML(ds)}
+            Return FuncGetScreenStatus(StrUnqId, StrRoleId)
         End Function
 
         ''' <summary>The role (UsrRoleID, Description) as table SAM_tRole; no row when there is none.</summary>
         Public Function FuncRoleSelect(ByVal StrUnqId As String, ByVal StrRoleId As String) As String
-            Return FnRoleXml(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""UsrRoleID"", ""Description"" FROM """ & StrTbl & """" & StrKey, StrRoleId))
+            Return FnRoleXml(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""UsrRoleID"", ""Description"" FROM ""SAM_tRole""" & StrKey, StrRoleId))
         End Function
 
         ''' <summary>The history entry of the HistPKID given, as table SAM_tRole.</summary>
         Public Function SelectRole_H(ByVal StrUnqId As String, ByVal StrHistPKID As String) As String
-            Return FnRoleXml(objtxn.FuncExecuteDS(StrUnqId, "SELECT * FROM """ & StrTbl & "_H"" WHERE ""HistPKID""::text = $1", StrHistPKID))
+            Return FnRoleXml(objtxn.FuncExecuteDS(StrUnqId, "SELECT * FROM ""SAM_tRole_H"" WHERE ""HistPKID""::text = $1", StrHistPKID))
         End Function
 
         Public Function FnDeleteRole(ByVal StrUnqId As String, ByVal StrRoleId As String) As String()
-            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM """ & StrTbl & """" & StrKey, StrRoleId)
-            Return {If(IntRows > 0, "-1", "0"), ""}
-        End Function
-
-        ''' <summary>The role row of the screen XML, with its entity variables, message block, user and date.</summary>
-        Private Function FnScrRow(ByVal StrXml As String, ByRef ColnEntVar() As Collection, ByRef StrErrMsg As String, ByRef StrUsr As String, ByRef StrDt As String) As DataRow
-            Dim ds As DataSet = Nothing
-            objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
-            StrUsr = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
-            StrDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
-            Return ds.Tables(0).Rows(0)
+            Return FnDelete(StrUnqId, StrRoleId)
         End Function
 
         Private Function FnRoleXml(ByVal ds As DataSet) As String
-            ds.Tables(0).TableName = StrTbl
+            ds.Tables(0).TableName = "SAM_tRole"
             Return objTDll.FnDSToXML(ds)
         End Function
     End Class

@@ -26,7 +26,7 @@ Namespace SAM.DAL
         Protected Overridable ReadOnly Property StrRowKeyCol As String = "ScrId"
         ''' <summary>The columns a save writes besides the key, named alike in the row.</summary>
         Protected Overridable ReadOnly Property StrSetCols As String() = {"ScrName", "TblName", "SchTxt", "KeyFlds", "ApprvLvl", "BaseTbl", "PrdID"}
-        ''' <summary>The detail table deleted with the record.</summary>
+        ''' <summary>The detail table deleted with the record ("" for none).</summary>
         Protected Overridable ReadOnly Property StrDetTbl As String = "SAM_tScrFldMst"
 
         Protected ReadOnly Property StrKey As String
@@ -97,7 +97,7 @@ Namespace SAM.DAL
 
         ''' <summary>Deletes the record with its details (a screen with its fields).</summary>
         Public Function FnDelete(ByVal StrUnqId As String, ByVal StrScrId As String) As String()
-            objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM """ & StrDetTbl & """" & StrKey, StrScrId)
+            If StrDetTbl <> "" Then objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM """ & StrDetTbl & """" & StrKey, StrScrId)
             Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "DELETE FROM """ & StrTbl & """" & StrKey, StrScrId)
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
@@ -140,12 +140,8 @@ Namespace SAM.DAL
             Dim dr As DataRow = ds.Tables(StrRowTbl).Rows(0)
             Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
-            If BlnReject Then
-                Return objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, dr(StrRowKeyCol))
-            End If
-            If BlnModify AndAlso objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) <> "0" Then
-                Return objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, dr(StrRowKeyCol), StrUsr, StrDt)
-            End If
+            If BlnReject Then Return FnRejectRec(StrUnqId, dr(StrRowKeyCol))
+            If BlnModify AndAlso objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) <> "0" Then Return FnMarkEdited(StrUnqId, dr(StrRowKeyCol), StrUsr, StrDt)
             If BlnHist Then FnHistory(StrUnqId, dr(StrRowKeyCol))
             Dim IntN As Integer = StrSetCols.Length + 1
             Dim ObjVals As New List(Of Object) From {dr(StrRowKeyCol)}
@@ -157,6 +153,16 @@ Namespace SAM.DAL
                                                                """LstModDt"" = CASE WHEN " & StrA & " = 'Y' THEN ""LstModDt"" ELSE " & StrD & " END, ""LstApprvdBy"" = CASE WHEN " & StrA & " = 'Y' THEN " & StrU & " ELSE 'AUTO' END, ""LstApprvdDt"" = " & StrD & StrKey, ObjVals.ToArray)
             If IntRows > 0 Then FnAfterApply(StrUnqId, ds)
             Return IntRows
+        End Function
+
+        ''' <summary>Follows a rejection of the record of the key given: one never approved is marked rejected. The rows changed.</summary>
+        Protected Function FnRejectRec(ByVal StrUnqId As String, ByVal ObjKey As Object) As Integer
+            Return objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""Reject"" = CASE WHEN ""Approve"" = 'Y' THEN 'N' ELSE 'Y' END, ""SendtoEdit"" = 'N'" & StrKey, ObjKey)
+        End Function
+
+        ''' <summary>Marks the record of the key given as changed by StrUsr on StrDt and awaiting approval. The rows changed.</summary>
+        Protected Function FnMarkEdited(ByVal StrUnqId As String, ByVal ObjKey As Object, ByVal StrUsr As String, ByVal StrDt As String) As Integer
+            Return objtxn.FuncExecuteNonQuery(StrUnqId, "UPDATE """ & StrTbl & """ SET ""SendtoEdit"" = 'Y', ""LstModBy"" = $2, ""LstModDt"" = $3" & StrKey, ObjKey, StrUsr, StrDt)
         End Function
 
         ''' <summary>Keeps the record of the key given in the history table.</summary>

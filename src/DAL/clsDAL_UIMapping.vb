@@ -38,14 +38,7 @@ Namespace SAM.DAL
         Public Function FuncSAM_sINSUIMapping(ByVal StrXml As String, ByVal StrURec As String, ByVal StrAllowOverride As String) As String()
             Dim ColnEntVar() As Collection = Nothing
             Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim StrUnqId As String = FnOwnTxn()
-            Try
-                Dim IntRows As Integer = FnInsRecord(StrUnqId, ds, ColnEntVar)
-                objtxn.FuncCommitTransaction(StrUnqId)
-                Return {If(IntRows > 0, "-1", "0"), ""}
-            Finally
-                objtxn.FuncCloseConnection(StrUnqId)
-            End Try
+            Return FnInOwnTxn(Function(StrUnqId) FnInsRecord(StrUnqId, ds, ColnEntVar))
         End Function
 
         ''' <summary>
@@ -58,15 +51,8 @@ Namespace SAM.DAL
         Public Function FuncSAM_sUPDUIMapping(ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrAction As String, ByVal StrURec As String) As String()
             Dim ColnEntVar() As Collection = Nothing
             Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim StrUnqId As String = FnOwnTxn()
-            Try
-                Dim IntRows As Integer = FnUpdRecord(StrUnqId, ds, ColnEntVar, StrAction = "R", StrAction <> "A", StrAction = "A",
-                                                     FnIsHistory(StrUnqId, "", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")) = "Y")
-                objtxn.FuncCommitTransaction(StrUnqId)
-                Return {If(IntRows > 0, "-1", "0"), ""}
-            Finally
-                objtxn.FuncCloseConnection(StrUnqId)
-            End Try
+            Return FnInOwnTxn(Function(StrUnqId) FnUpdRecord(StrUnqId, ds, ColnEntVar, StrAction = "R", StrAction <> "A", StrAction = "A",
+                                                             FnIsHistory(StrUnqId, "", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")) = "Y"))
         End Function
 
         ''' <summary>"1" and the mapping's SendToEdit, LstModBy and LstModDt when it exists, else "0".</summary>
@@ -109,12 +95,18 @@ Namespace SAM.DAL
                                        "FROM ""SAM_tBusnsOprtnUIMapngDtl"" d WHERE d.""ScrID"" = m.""ScrID"") FROM ""SAM_tBusnsOprtnUIMapng"" m" & StrKey, ObjKey)
         End Sub
 
-        ''' <summary>A connection and transaction of this call's own, by a new key.</summary>
-        Private Function FnOwnTxn() As String
+        ''' <summary>Runs the save FnSave on a connection and transaction of its own (a new key) and commits it: "-1" when it changed a row, else "0".</summary>
+        Private Function FnInOwnTxn(ByVal FnSave As Func(Of String, Integer)) As String()
             Dim StrUnqId As String = Guid.NewGuid.ToString
             objtxn.FuncCreateConnection(StrUnqId, New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr)
-            objtxn.FuncBeginTransaction(StrUnqId)
-            Return StrUnqId
+            Try
+                objtxn.FuncBeginTransaction(StrUnqId)
+                Dim IntRows As Integer = FnSave(StrUnqId)
+                objtxn.FuncCommitTransaction(StrUnqId)
+                Return {If(IntRows > 0, "-1", "0"), ""}
+            Finally
+                objtxn.FuncCloseConnection(StrUnqId)
+            End Try
         End Function
 
         ''' <summary>The operations of the Details_GrdXml rows (their OprtnId) replace the mapping's.</summary>
