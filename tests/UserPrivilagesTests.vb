@@ -1,58 +1,54 @@
 Imports WELNONO.SAM.OM
 
-''' <summary>The user rights screen, each call as the start makes it.</summary>
+''' <summary>The user rights screen, each call as the start makes it: the role rights screen's facts on its own screen, tables and users, and a pending change.</summary>
 Public Class UserPrivilagesTests
-    Private ReadOnly StrUsr As String = "UP" & StrRun
+    Inherits RolePrivilagesTests
 
-    Public Sub New()
-        For Each StrSfx As String In {"a", "b", "c"}
-            FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Rights user') ON CONFLICT DO NOTHING", StrUsr & StrSfx)
-        Next
+    Protected Overrides ReadOnly Property StrTbl As String
+        Get
+            Return "SAM_tUsrPrvlg"
+        End Get
+    End Property
+    Protected Overrides ReadOnly Property StrOprtnTbl As String
+        Get
+            Return "SAM_tUsrMnuOprtn"
+        End Get
+    End Property
+    Protected Overrides ReadOnly Property StrHolderCol As String
+        Get
+            Return "UserId"
+        End Get
+    End Property
+
+    Protected Overrides Function StrHolder(ByVal StrSfx As String) As String
+        Return "UP" & StrRun & StrSfx
+    End Function
+    Protected Overrides Sub FnAddHolder(ByVal StrId As String)
+        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Rights user') ON CONFLICT DO NOTHING", StrId)
     End Sub
 
-    Private Function FnPrvReq(ByVal StrTag As String, ByVal StrBy As String, ByVal StrUserId As String, Optional ByVal StrOprtns As String = "V~View|M~Modify", Optional ByVal StrPKID As String = "") As String
-        Return FnReq("<SAM_tUsrPrvlg><UserId>" & StrUserId & "</UserId><MnuId>M_BANK</MnuId><MnuName/><BrId/><TreeControl_TreeData/><OprtnNew_AssignValueApplicable/>" &
-                     "<OprtnNew_AssignValueAvailable>" & StrOprtns & "</OprtnNew_AssignValueAvailable><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID></SAM_tUsrPrvlg>",
-                     "evUsrId", StrBy, "evMnuId", "M_USRPRIV", "evScrId", "SCR_USRPRV", "evLogDt", "2026-12-15", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
+    Protected Overrides Function FnSetToDB(ByVal StrXml As String) As String()
+        Return New OM_UserPrivilages().FnSetToDB(StrXml, False)
     End Function
-
-    Private Function FnSet(ByVal StrTag As String, ByVal StrBy As String, ByVal StrUserId As String, Optional ByVal StrOprtns As String = "V~View|M~Modify") As String
-        Return FnMsgCodes(New OM_UserPrivilages().FnSetToDB(FnPrvReq(StrTag, StrBy, StrUserId, StrOprtns), False)(1))
+    Protected Overrides Function FnFetchFrmDB(ByVal StrXml As String) As String()
+        Return New OM_UserPrivilages().FnFetchFrmDB(StrXml)
     End Function
-
-    Private Function FnOprtns(ByVal StrUserId As String) As String
-        Return CStr(FnSql("SELECT string_agg(""OprtnId"", '|' ORDER BY ""OprtnId"") FROM ""SAM_tUsrMnuOprtn"" WHERE ""UserId"" = $1", StrUserId))
+    Protected Overrides Function FnDeleteFrmDB(ByVal StrXml As String) As String()
+        Return New OM_UserPrivilages().FnDeleteFrmDB(StrXml)
     End Function
-
-    <Fact>
-    Public Sub NewRightsCountOnceASecondUserApprovesThem()
-        Assert.Contains("<OprtnNew_AssignValueApplicable>A~Approve|D~Delete|M~Modify|N~New|R~Reject|V~View</OprtnNew_AssignValueApplicable>", New OM_UserPrivilages().FnFetchFrmDB(FnPrvReq("N", "MAKER", StrUsr & "a"))(1))
-        Assert.Equal("P006", FnSet("NC", "MAKER", StrUsr & "a"))
-        Assert.Equal("M|V", FnOprtns(StrUsr & "a"))
-        Assert.Equal("V040", FnSet("A", "MAKER", StrUsr & "a"))
-        Assert.Equal("P003", FnSet("A", "CHECKER", StrUsr & "a"))
-        Dim StrRet As String = New OM_UserPrivilages().FnFetchFrmDB(FnPrvReq("V", "MAKER", StrUsr & "a", ""))(1)
-        Assert.Contains("<OprtnNew_AssignValueAvailable>M~Modify|V~View</OprtnNew_AssignValueAvailable>", StrRet)
-        Assert.Contains("<MnuName>Bank settings</MnuName>", StrRet)
-    End Sub
-
-    <Fact>
-    Public Sub AnUnknownUserOrTakenRightsAreRefused()
-        Assert.Equal("V031", FnMsgCodes(New OM_UserPrivilages().FnFetchFrmDB(FnPrvReq("N", "MAKER", StrUsr & "x"))(1)))
-        FnSet("NC", "MAKER", StrUsr & "b")
-        Assert.Equal("V027", FnMsgCodes(New OM_UserPrivilages().FnFetchFrmDB(FnPrvReq("N", "MAKER", StrUsr & "b"))(1)))
-        Assert.Equal("P019", FnMsgCodes(New OM_UserPrivilages().FnFetchFrmDB(FnPrvReq("V", "MAKER", StrUsr & "b"))(1)))
-    End Sub
+    Protected Overrides Function FnEnt(ByVal StrTag As String, ByVal StrUsr As String) As String()
+        Return {"evUsrId", StrUsr, "evMnuId", "M_USRPRIV", "evScrId", "SCR_USRPRV", "evLogDt", "2026-12-15", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag}
+    End Function
 
     <Fact>
     Public Sub AChangeWaitsAsPendingAndARejectKeepsTheRightsAsTheyWere()
-        FnSql("INSERT INTO ""SAM_tUsrPrvlg"" (""UserId"", ""MnuId"") VALUES ($1, 'M_BANK')", StrUsr & "c")
-        FnSql("INSERT INTO ""SAM_tUsrMnuOprtn"" VALUES ($1, 'M_BANK', 'V')", StrUsr & "c")
-        Assert.Equal("P001", FnSet("MC", "MAKER", StrUsr & "c", "N~New"))
-        Dim StrPKID As String = CStr(FnSql("SELECT ""PKID""::text FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrUsr & "c|M_BANK"))
-        Assert.Contains("<OprtnNew_AssignValueAvailable>N~New</OprtnNew_AssignValueAvailable>", New OM_UserPrivilages().FnFetchFrmDB(FnPrvReq("U", "CHECKER", StrUsr & "c", "", StrPKID))(1))
-        Assert.Equal("P004", FnSet("R", "CHECKER", StrUsr & "c"))
-        Assert.Equal("V", FnOprtns(StrUsr & "c"))
-        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrUsr & "c|M_BANK"))
+        FnSql("INSERT INTO ""SAM_tUsrPrvlg"" (""UserId"", ""MnuId"") VALUES ($1, 'M_BANK')", StrHolder("e"))
+        FnSql("INSERT INTO ""SAM_tUsrMnuOprtn"" VALUES ($1, 'M_BANK', 'V')", StrHolder("e"))
+        Assert.Equal("P001", FnSet("MC", "MAKER", StrHolder("e"), "N~New"))
+        Dim StrPKID As String = CStr(FnSql("SELECT ""PKID""::text FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrHolder("e") & "|M_BANK"))
+        Assert.Contains("<OprtnNew_AssignValueAvailable>N~New</OprtnNew_AssignValueAvailable>", FnFetch("U", StrHolder("e"), StrPKID, "CHECKER")(1))
+        Assert.Equal("P004", FnSet("R", "CHECKER", StrHolder("e")))
+        Assert.Equal("V", FnOprtns(StrHolder("e")))
+        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrHolder("e") & "|M_BANK"))
     End Sub
 End Class
