@@ -5,13 +5,13 @@ Namespace SAM.DAL
     ''' settlement options (SAM_tBusnsSetlmntOptns). The screen sends the heads as rows (HeadName,
     ''' OptnID, SeqNo) in TBLCONTROL's OperationDetails_GrdXml and the options as rows (SNo,
     ''' SetlmntType, SetlmntDesc) in its SettlementDetails_GrdXml. The saves take the screen XML with
-    ''' its entity variables; the menu of the screen is its evMnuId.
+    ''' its entity variables; the menu of the screen is its evMnuId. The save steps are the screen
+    ''' master's (clsDAL_ScreenMaster); the grids are written after an applied save.
     ''' </summary>
     Public Class clsDAL_BusOprMaster
         Inherits clsDAL_ScreenMaster
 
         Protected Overrides ReadOnly Property StrTbl As String = "SAM_tBusnsOprtnMst"
-        Protected Overrides ReadOnly Property StrRowTbl As String = "SAM_tBusnsOprtnMst"
         Protected Overrides ReadOnly Property StrKeyCol As String = "OprtnId"
         Protected Overrides ReadOnly Property StrRowKeyCol As String = "OprtnId"
         Protected Overrides ReadOnly Property StrSetCols As String() = {"OprtnName", "PrdId", "OprtnTypeID", "OprtnType"}

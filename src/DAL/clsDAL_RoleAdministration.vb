@@ -9,7 +9,6 @@ Namespace SAM.DAL
         Inherits clsDAL_ScreenMaster
 
         Protected Overrides ReadOnly Property StrTbl As String = "SAM_tRole"
-        Protected Overrides ReadOnly Property StrRowTbl As String = "SAM_tRole"
         Protected Overrides ReadOnly Property StrKeyCol As String = "UsrRoleID"
         Protected Overrides ReadOnly Property StrRowKeyCol As String = "UsrRoleID"
         Protected Overrides ReadOnly Property StrSetCols As String() = {"Description", "KeyFields"}

@@ -4,8 +4,8 @@ Namespace SAM.DAL
     ''' Data access of the screen master: the screens (SAM_tScrMst, keyed ScrID, which the screen
     ''' calls ScrId) and their history SAM_tScrMst_H. The saves take the screen XML with its entity
     ''' variables; the menu of the screen is its evMnuId. The save steps of a master record (new,
-    ''' rejected, changed awaiting approval, applied and approved, its status) serve the business
-    ''' operations and UI mapping screens too: each names its table, key and columns.
+    ''' rejected, changed awaiting approval, applied and approved, its status, delete) serve the
+    ''' business operations, UI mapping and role screens too: each names its table, key and columns.
     ''' </summary>
     Public Class clsDAL_ScreenMaster
         Protected objtxn As New DAComCon
@@ -17,10 +17,8 @@ Namespace SAM.DAL
 
         Public Property ScrXmlSchema As String
 
-        ''' <summary>The master table; its history is this name with "_H".</summary>
+        ''' <summary>The master table, also the table of the screen XML's row; its history is this name with "_H".</summary>
         Protected Overridable ReadOnly Property StrTbl As String = "SAM_tScrMst"
-        ''' <summary>The table of the screen XML's row.</summary>
-        Protected Overridable ReadOnly Property StrRowTbl As String = "SAM_tScrMst"
         ''' <summary>The key column in the table and in the screen XML's row.</summary>
         Protected Overridable ReadOnly Property StrKeyCol As String = "ScrID"
         Protected Overridable ReadOnly Property StrRowKeyCol As String = "ScrId"
@@ -114,7 +112,7 @@ Namespace SAM.DAL
         ''' the screen's menu needs no approval, then FnAfterApply. The rows inserted (0 when the key exists).
         ''' </summary>
         Protected Function FnInsRecord(ByVal StrUnqId As String, ByVal ds As DataSet, ByVal ColnEntVar() As Collection) As Integer
-            Dim dr As DataRow = ds.Tables(StrRowTbl).Rows(0)
+            Dim dr As DataRow = ds.Tables(StrTbl).Rows(0)
             Dim IntN As Integer = StrSetCols.Length + 1
             Dim ObjVals As New List(Of Object) From {dr(StrRowKeyCol)}
             ObjVals.AddRange(StrSetCols.Select(Function(StrCol) dr(StrCol)))
@@ -137,7 +135,7 @@ Namespace SAM.DAL
         ''' FnAfterApply. The rows changed (0 when the record is not there).
         ''' </summary>
         Protected Function FnUpdRecord(ByVal StrUnqId As String, ByVal ds As DataSet, ByVal ColnEntVar() As Collection, ByVal BlnReject As Boolean, ByVal BlnModify As Boolean, ByVal BlnApprove As Boolean, ByVal BlnHist As Boolean) As Integer
-            Dim dr As DataRow = ds.Tables(StrRowTbl).Rows(0)
+            Dim dr As DataRow = ds.Tables(StrTbl).Rows(0)
             Dim StrUsr As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             Dim StrDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             If BlnReject Then Return FnRejectRec(StrUnqId, dr(StrRowKeyCol))

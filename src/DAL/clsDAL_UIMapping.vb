@@ -5,13 +5,13 @@ Namespace SAM.DAL
     ''' approval state, SAM_tBusnsOprtnUIMapngDtl the operations, SAM_tBusnsOprtnUIMapng_H the
     ''' history. The screen sends the operations as rows with an OprtnId in TBLCONTROL's
     ''' Details_GrdXml. The saves take the screen XML with its entity variables (the menu of the
-    ''' screen is its evMnuId) and, having no key, run in a transaction of their own.
+    ''' screen is its evMnuId) and, having no key, run in a transaction of their own. The save steps
+    ''' are the screen master's (clsDAL_ScreenMaster); the operations are written after an applied save.
     ''' </summary>
     Public Class clsDAL_UIMapping
         Inherits clsDAL_ScreenMaster
 
         Protected Overrides ReadOnly Property StrTbl As String = "SAM_tBusnsOprtnUIMapng"
-        Protected Overrides ReadOnly Property StrRowTbl As String = "SAM_tBusnsOprtnUIMapng"
         Protected Overrides ReadOnly Property StrKeyCol As String = "ScrID"
         Protected Overrides ReadOnly Property StrRowKeyCol As String = "ScrID"
         Protected Overrides ReadOnly Property StrSetCols As String() = {"ShowApprop", "WOAcct"}
