@@ -9,7 +9,7 @@ Public Class UserLeaveTests
     End Function
 
     Public Sub New()
-        For Each StrSfx As String In {"a", "b", "c"}
+        For Each StrSfx As String In {"a", "b", "c", "d", "e"}
             FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""BrId"") VALUES ($1, 'On leave', 'BR01') ON CONFLICT DO NOTHING", StrUsr & StrSfx)
         Next
     End Sub
@@ -42,5 +42,24 @@ Public Class UserLeaveTests
         Assert.Contains("<FromDate>2026-12-20</FromDate>", New OM_UserLeaveBlock().FnFetchFrmDB(FnLvReq("M_LVBLK", "U", "CHECKER", StrUsr & "c", "", "", FnPendingPKID("M_LVBLK", StrUsr & "c")))(1))
         Assert.Equal("P004", FnMsgCodes(New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "R", "CHECKER", StrUsr & "c"), "false")(1)))
         Assert.Null(FnPendingPKID("M_LVBLK", StrUsr & "c"))
+    End Sub
+
+    <Fact>
+    Public Sub AChangedLeaveApprovedByASecondUserMovesTheBlock()
+        Call New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "d"), "false")
+        Assert.Equal("P001", FnMsgCodes(New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "MC", "MAKER", StrUsr & "d", "2027-01-05", "2027-01-10"), "false")(1)))
+        Assert.Equal("P003", FnMsgCodes(New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "A", "CHECKER", StrUsr & "d"), "false")(1)))
+        Assert.Equal("2027-01-05|2027-01-10", CStr(FnSql("SELECT ""FromDate"" || '|' || ""ToDate"" FROM ""SAM_tUsrLeaveBlock"" WHERE ""UsrId"" = $1 AND ""BlockStatus"" = 'B'", StrUsr & "d")))
+        Assert.Null(FnPendingPKID("M_LVBLK", StrUsr & "d"))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnblockApprovedByASecondUserLiftsTheBlock()
+        Call New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "e"), "false")
+        Assert.Equal("P001", FnMsgCodes(New OM_UserLeaveUnBlock().FnSetToDB(FnLvReq("M_LVUNBLK", "MZ", "MAKER", StrUsr & "e"), "false")(1)))
+        Assert.Equal("P003", FnMsgCodes(New OM_UserLeaveUnBlock().FnSetToDB(FnLvReq("M_LVUNBLK", "A", "CHECKER", StrUsr & "e"), "false")(1)))
+        Assert.Equal(1, FnBlocks(StrUsr & "e", "U"))
+        Assert.Equal("N", FnUsr("Blocked", StrUsr & "e"))
+        Assert.Null(FnPendingPKID("M_LVUNBLK", StrUsr & "e"))
     End Sub
 End Class

@@ -32,6 +32,17 @@ Namespace DAL_SysAdmin
             Return {"-1", ""}
         End Function
 
+        ''' <summary>
+        ''' Writes the approved change of the screen's row (FromDate, ToDate) to the user's open leave
+        ''' block, the user staying blocked. "-1", or "0" when the user has no open block.
+        ''' </summary>
+        Public Function FuncUpdateLeaveBlock(ByVal StrUnqId As String, ByVal ds As DataSet) As String()
+            Dim dr As DataRow = ds.Tables(0).Rows(0)
+            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "WITH b AS (UPDATE ""SAM_tUsrLeaveBlock"" SET ""FromDate"" = $2, ""ToDate"" = $3 WHERE ""UsrId"" = $1 AND ""BlockStatus"" = 'B' RETURNING ""UsrId"") " &
+                                                               "UPDATE ""SAM_tUsr"" u SET ""Blocked"" = 'Y' FROM b WHERE u.""UsrId"" = b.""UsrId""", dr("UsrID"), dr("FromDate"), dr("ToDate"))
+            Return {If(IntRows > 0, "-1", "0"), ""}
+        End Function
+
         ''' <summary>"-1" and the rows when there are any, else "0" and the empty table.</summary>
         Protected Function FnRtnRow(ByVal ds As DataSet) As String()
             Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}

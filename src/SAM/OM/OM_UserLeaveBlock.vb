@@ -351,6 +351,7 @@ Public Class OM_UserLeaveBlock
                     Dim AprRej As String, AprOrNot As String
                     AprRej = "N"
                     AprOrNot = "Y"
+                    StrLclRet = objdal.FuncUpdateLeaveBlock(struniqueid, ds)
 
                     ' This runs under the same struniqueid as the approval and before the
                     ' commit-or-rollback below.
