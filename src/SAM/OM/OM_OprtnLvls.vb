@@ -135,6 +135,8 @@ Namespace SAM.OM
                         StrRet1(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                         Return StrRet1
                     Case "M"
+                        strScrMVal = dsobj.Tables("SAM_tBusnsOprtnLvls").Rows(0).Item("BrID")
+                        StrRet1 = objbl.FnRecValdtn(strunqid, objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg))
                         If StrRet1(0) = "-1" Then
                             XMLStr = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                             StrRet1(0) = "-1"
@@ -349,8 +351,8 @@ Namespace SAM.OM
                 Dim strtempnew As String
                 Dim strScrXml As String
                 FnAssgnEvToStr(XMLStr, colnEntVar, dsobj)
-                ' In this method the pending queue is keyed by branch id alone, not by the piped
-                ' key built in FnFetchFrmDB.
+                ' The pending queue is keyed by branch id alone, as in FnFetchFrmDB's M, not by
+                ' the piped key that its U builds.
                 strScrMVal = dsobj.Tables("SAM_tBusnsOprtnLvls").Rows(0).Item("BrID")
                 objDATxn.FuncCreateConnection(strunqid, strconn)
                 mode = objWELNONOGEN.FnRtnEntColValue(colnEntVar, "evOprtnTag")
@@ -502,7 +504,7 @@ Namespace SAM.OM
                                 End If
                             End If
 
-                            strscreenxml = objthedll.FnDSToXML(dsnew)
+                            strscreenxml = objthedll.FnXMLInEltFrmt(dsnew).Replace("&lt;", "<").Replace("&gt;", ">").Replace("&amp;gt;", ">").Replace("&amp;lt;", "<")
                             ' When the screen was opened from a parent menu, the parent needs a
                             ' pending record too. A missing parent record is inserted first, and
                             ' this screen's record is inserted only if that succeeds.
@@ -550,7 +552,7 @@ Namespace SAM.OM
                                     dsnew.Tables("TBLCONTROL").Rows(0).Item("GrdAprvlLvls_GrdXml") = objthedll.FnXMLInAttrFrmt(dsTempRec)
                                 End If
                             End If
-                            strscreenxml = objthedll.FnDSToXML(dsnew)
+                            strscreenxml = objthedll.FnXMLInEltFrmt(dsnew).Replace("&lt;", "<").Replace("&gt;", ">").Replace("&amp;gt;", ">").Replace("&amp;lt;", "<")
                             StrLclRet = objuna.FnUpdateUnAuth(strunqid, strMnuID, strScrMVal, stropbrid, strdispfld, strscreenxml, strUsrID, StrDtTime)
                             If StrLclRet(0) <> "-1" Then
                                 strtempnew = "0"
@@ -558,6 +560,7 @@ Namespace SAM.OM
                             If strmode = "MC" Then StrErrMsg = objxmlmsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", "en-US", "MSG"), "")
                         End If
                     End If
+                    StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                     Return StrLclRet
                 ElseIf strmode = "GC" Then
                     StrLclRet = objdraft.FnDeleteDraft(strunqid, strPKID)
