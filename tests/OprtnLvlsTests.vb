@@ -52,6 +52,23 @@ Public Class OprtnLvlsTests
     End Sub
 
     <Fact>
+    Public Sub APendingModificationShowsUnderMAndUAndASecondUserAppliesIt()
+        Dim StrBr As String = "LM" & StrRun
+        FnNewBranch(StrBr)
+        FnSet("NC", "MAKER", StrBr)
+        FnSet("A", "CHECKER", StrBr)
+        Dim StrMC As String() = FnSet("MC", "MAKER", StrBr, "<ITEMDET ScreenId=""SCR01"" OperationID=""OP01"" ApprvLvls=""3"" GrdRecStatus=""""/>")
+        Assert.Equal({"-1", "P001"}, {StrMC(0), FnMsgCodes(StrMC(1))})
+        Assert.Contains("<ApprvLvls>3</ApprvLvls>", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("M", "MAKER", StrBr, ""))(1))
+        Assert.Equal("P001", FnMsgCodes(FnSet("MC", "MAKER", StrBr, "<ITEMDET ScreenId=""SCR01"" OperationID=""OP01"" ApprvLvls=""4"" GrdRecStatus=""""/>")(1)))
+        Dim StrPKID As String = CStr(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_OPRLVL' AND ""TblVal"" = $1", StrBr))
+        Assert.Contains("<ApprvLvls>4</ApprvLvls>", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("U", "MAKER", StrBr, "", StrPKID))(1))
+        Assert.Equal("P003", FnMsgCodes(FnSet("A", "CHECKER", StrBr)(1)))
+        Assert.Equal("OP01:4YN", FnLvls(StrBr))
+        Assert.Equal("V002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("M", "MAKER", "LNO" & StrRun, ""))(1)))
+    End Sub
+
+    <Fact>
     Public Sub ADraftComesBackAndOnlyAnUnverifiedDefaulterEntryIsDeleted()
         Dim StrBr As String = "LD" & StrRun
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", StrBr)(1)))
