@@ -103,6 +103,16 @@ Public Class UploadPart2Tests
     End Sub
 
     <Fact>
+    Public Sub FAAndNHBViewPassGoodRowsAndWriteBadOnes()
+        Assert.Equal({"-1"}, FnView(New OM_FAUpload(), FnUpReq("M_FAUPLD", "FA", "fav", FnRows("AssetId", "Amount", "FA1", "FA2"), "U", "MAKER")))
+        Assert.Equal({"0", "AssetId:|Row Number:2"}, FnView(New OM_FAUpload(), FnUpReq("M_FAUPLD", "FA", "fav", FnRows("AssetId", "Amount", "FA1", ""), "U", "MAKER")))
+        Assert.Equal({"-1"}, FnView(New OM_NHBClaim(), FnUpReq("M_NHBCLM", "NHB", "nhbv", FnRows("Acctid", "ClaimAmt", "H1"), "U", "MAKER")))
+        Dim StrFile As String = IO.Path.GetTempFileName
+        Dim StrRet() As String = FnUi(New OM_NHBClaim(), FnUpReq("M_NHBCLM", "NHB", "nhbv", FnRows("Acctid", "", "H1"), "U", "MAKER"), "BTNBtnView", StrFile)
+        Assert.Equal({"0", "V002", "Acctid:H1|Row Number:1"}, {StrRet(0), FnMsgCodes(StrRet(1))}.Concat(IO.File.ReadAllLines(StrFile)))
+    End Sub
+
+    <Fact>
     Public Sub FutureMarkingDirectMenuExportViewAndApproval()
         FnUi(New OM_FutureMarkingUpld(), FnUpReq("FUTMRK", "FUTMRK" & StrRun, "fd", FnRows("Acctid", "MarkAmt", "S3"), "U", "MAKER"), "BTNBtnUpload")
         Assert.Equal("P020", FnMsgCodes(New OM_FutureMarkingUpld().FnSetToDB(FnUpReq("FUTMRK", "FUTMRK" & StrRun, "fd", "", "N", "MAKER"), False)(1)))

@@ -19,7 +19,7 @@ Public Class UploadThirdPartTests
                         FnRow("RowNumber", "1", "Acctid", "HL1", "FromBank", "", "Amount", "900") & FnRow("RowNumber", "2", "Acctid", "HL2", "FromBank", "ABC", "Amount", "0"), New String() {"Acctid:HL1|Row Number:1", "Acctid:HL2|Row Number:2"}, "SAM_tTakeOverUpldDtl"}
             Case "RECON"
                 Return {New OM_ReconUpload_Add(), "M_RECONUPLD", "BNKSTMT", True, FnRow("TransactionDt", "2026-12-09", "BrID", "BR01", "RefNo", "Q1", "DrCr", "D", "Amount", "10") & FnRow("TransactionDt", "2026-12-10", "BrID", "BR01", "RefNo", "Q2", "DrCr", "C", "Amount", "20"),
-                        "", Array.Empty(Of String)(), "SAM_tReconUpldDtl"}
+                        FnRow("TransactionDt", "2026-12-09", "BrID", "NOBR", "RefNo", "Q1", "DrCr", "D", "Amount", "10"), New String() {"TransactionDt:2026-12-09|Brid :NOBR"}, "SAM_tReconUpldDtl"}
             Case "STAX"
                 Return {New OM_ServiceTax(), "M_STAXUPLD", "STAXMON", False, FnRow("RowNumber", "1", "GLHeadId", "GL21", "DrCr", "C", "Amount", "15") & FnRow("RowNumber", "2", "GLHeadId", "GL10", "DrCr", "D", "Amount", "15"),
                         FnRow("RowNumber", "1", "GLHeadId", "", "DrCr", "C", "Amount", "15") & FnRow("RowNumber", "2", "GLHeadId", "GL10", "DrCr", "X", "Amount", "15"), New String() {"GLHeadId:|Row Number:1", "GLHeadId:GL10|Row Number:2"}, "SAM_tSTaxUpldDtl"}
@@ -86,7 +86,7 @@ Public Class UploadThirdPartTests
     End Sub
 
     <Theory>
-    <InlineData("ROI")> <InlineData("REFIN")> <InlineData("TKOVR")> <InlineData("STAX")> <InlineData("TDSDEP")> <InlineData("TDSOTH")> <InlineData("SWEEP")>
+    <InlineData("ROI")> <InlineData("REFIN")> <InlineData("TKOVR")> <InlineData("RECON")> <InlineData("STAX")> <InlineData("TDSDEP")> <InlineData("TDSOTH")> <InlineData("SWEEP")>
     Public Sub ViewWritesTheRowsItsChecksRefuse(ByVal StrName As String)
         Dim objScr() As Object = FnScreen(StrName)
         Dim StrFile As String = IO.Path.GetTempFileName

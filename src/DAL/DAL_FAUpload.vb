@@ -2,7 +2,7 @@ Namespace DAL_SysAdmin
     ''' <summary>
     ''' Data access of the fixed asset upload screen: rows AssetId, AssetDesc, BrId, PurchDt, Amount,
     ''' posted to SAM_tFAUpldDtl. The flow (value date, approval posting, rejection, the file name
-    ''' check) is DAL_NachUpload's; the screen's View checks no rows.
+    ''' check) is DAL_NachUpload's; View reports a row by AssetId.
     ''' </summary>
     Public Class DAL_FAUpload
         Inherits DAL_NachUpload

@@ -193,32 +193,38 @@ Public Class OM_FAUpload
                 Else
 
                 End If
-                If (System.IO.File.Exists(filnm)) Then
-                    System.IO.File.Delete(filnm)
-                End If
-                If (Not System.IO.File.Exists(filnm)) Then
-                    file = System.IO.File.Create(filnm)
-                    Using file
+                strreturn = objdal.FnValidationchk(strscreenxml, strUnqID)
+                If strreturn(0) = "-1" Then
+                    strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsScrData, StrErrMsg)
+                Else
+                    If (System.IO.File.Exists(filnm)) Then
+                        System.IO.File.Delete(filnm)
+                    End If
+                    If (Not System.IO.File.Exists(filnm)) Then
+                        file = System.IO.File.Create(filnm)
+                        Using file
 
-                    End Using
-                End If
-                objsal = strreturn
-                dsData = objTheDll.FnXMLToDS(strreturn(1), "")
-                If dsData.Tables(0).Rows.Count > 0 Then
-                    Dim cs As Integer = dsData.Tables(0).Rows.Count
-                    count = cs
-                End If
-                strmsg = objXMLMsg.FnAssgnMsgParam(count.ToString, objTTDepr.FNReadResource("V002", strLang, "MSG"))
-                If System.IO.File.Exists(filnm) Then
+                        End Using
+                    End If
+                    objsal = strreturn
+                    dsData = objTheDll.FnXMLToDS(strreturn(1), "")
+                    If dsData.Tables(0).Rows.Count > 0 Then
+                        Dim cs As Integer = dsData.Tables(0).Rows.Count
+                        count = cs
+                    End If
+                    strmsg = objXMLMsg.FnAssgnMsgParam(count.ToString, objTTDepr.FNReadResource("V002", strLang, "MSG"))
+                    If System.IO.File.Exists(filnm) Then
 
-                    For i As Integer = 0 To count - 1 Step 1
-                        Dim objWriter As System.IO.StreamWriter = System.IO.File.AppendText(filnm)
-                        objWriter.WriteLine(strXML)
-                        objWriter.Close()
-                    Next
+                        For i As Integer = 0 To count - 1 Step 1
+                            strXML = "AssetId:" + dsData.Tables(0).Rows(i)("AssetId") + "|" + "Row Number:" + dsData.Tables(0).Rows(i)("RowNumber")
+                            Dim objWriter As System.IO.StreamWriter = System.IO.File.AppendText(filnm)
+                            objWriter.WriteLine(strXML)
+                            objWriter.Close()
+                        Next
+                    End If
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strmsg)
+                    strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsScrData, StrErrMsg)
                 End If
-                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", strmsg)
-                strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsScrData, StrErrMsg)
             End If
             If ctrlname = "BTNBtnUpload" Then
                 StrDispFld = ""

@@ -264,32 +264,38 @@ Namespace OM_SysAdmin
                             Return (StrLclRet)
                         End If
 
-                        Dim fs As FileStream = Nothing
-                        If File.Exists(filnm) Then
-                            File.Delete(filnm)
-                        End If
-                        If Not File.Exists(filnm) Then
-                            fs = File.Create(filnm)
-                            Using fs
-                            End Using
-                        End If
+                        strreturn = objdal.FnValidationchk(strscreenxml, strUnqID)
+                        If strreturn(0) = "-1" Then
+                            strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
+                        Else
+                            Dim fs As FileStream = Nothing
+                            If File.Exists(filnm) Then
+                                File.Delete(filnm)
+                            End If
+                            If Not File.Exists(filnm) Then
+                                fs = File.Create(filnm)
+                                Using fs
+                                End Using
+                            End If
 
-                        ds = objTheDll.FnXMLToDS(strreturn(1), "")
-                        If ds.Tables(0).Rows.Count > 0 Then
-                            tot = ds.Tables(0).Rows.Count
-                        End If
-                        str = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(tot.ToString(), objTTDepr.FNReadResource("V002", strLang, "MSG"))
+                            ds = objTheDll.FnXMLToDS(strreturn(1), "")
+                            If ds.Tables(0).Rows.Count > 0 Then
+                                tot = ds.Tables(0).Rows.Count
+                            End If
+                            str = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(tot.ToString(), objTTDepr.FNReadResource("V002", strLang, "MSG"))
 
-                        If File.Exists(filnm) Then
-                            For i As Integer = 0 To tot - 1
-                                Dim tw As StreamWriter = File.AppendText(filnm)
-                                tw.WriteLine(ln)
-                                tw.Close()
-                            Next
-                        End If
+                            If File.Exists(filnm) Then
+                                For i As Integer = 0 To tot - 1
+                                    ln = "Acctid:" & ds.Tables(0).Rows(i).Item("Acctid") & "|" & "Row Number:" & ds.Tables(0).Rows(i).Item("RowNumber")
+                                    Dim tw As StreamWriter = File.AppendText(filnm)
+                                    tw.WriteLine(ln)
+                                    tw.Close()
+                                Next
+                            End If
 
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", str, "")
-                        strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "VALIDATION", str, "")
+                            strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
+                        End If
 
                     Case "BTNBtnUpload"
 

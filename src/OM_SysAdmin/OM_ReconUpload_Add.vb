@@ -223,7 +223,6 @@ Public Class OM_ReconUpload_Add
                         Return StrLclRet
                     End If
                     strreturn = objdal.FnValidationchk(strscreenxml, strUnqID)
-                    strreturn(0) = "-1"
                     If strreturn(0) = "-1" Then
                         strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSScr, StrErrMsg)
                     Else
