@@ -125,6 +125,9 @@ Public Class UploadTests
     <Fact>
     Public Sub BranchPostingPostsCheckedRows()
         FnUploadFlow(Function() New OM_BranchPosting, "M_BRPOST", FnBrRow("B1") & FnBrRow("B2"), FnBrRow("B3") & FnBrRow("B3"), "Consumer Code:B3" & StrRun & "|Row Number:2", "SAM_tBrPostUpldDtl")
+        FnUi(New OM_BranchPosting, FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "m", FnBrRow("B4"), "U", "MAKER"), "BTNBtnUpload")
+        Assert.Equal("P010", FnMsgCodes(New OM_BranchPosting().FnSetToDB(FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "m", "", "A", "MAKER"), False)(1)))
+        FnEndKey("MAKER")
     End Sub
 
     <Fact>

@@ -211,6 +211,7 @@ Public Class OM_BranchPosting
                     ElseIf Ret(0) = "5" Then
                         strMsgId = "P007"
                     End If
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgId, "PROCESS", objTheDll.FNReadResource(strMsgId, strLang, "MSG"), "")
 
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.dalIsoLatest)
