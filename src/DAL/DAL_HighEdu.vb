@@ -18,10 +18,10 @@ Namespace DAL_SysAdmin
 
         ''' <summary>
         ''' As DAL_NachUpload's, for the batch of the file name given (the business date as its value
-        ''' date; the header keeps no purpose and no debit total).
+        ''' date; the header keeps no purpose).
         ''' </summary>
         Public Overrides Function FnInsertHdrDetl(ByVal StrUnqId As String, ByVal StrUsrId As String, ByVal StrDt As String, ByVal StrBusnsDt As String, ByVal StrFileName As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrTotDrAmt As String, ByVal StrMode As String) As String()
-            Return FnPostPending(StrUnqId, StrFileName, StrUsrId, StrDt, Nothing, StrBusnsDt, StrFileName, StrTotRows, StrTotAmt, StrMode)
+            Return FnPostPending(StrUnqId, StrFileName, StrUsrId, StrDt, Nothing, StrBusnsDt, StrFileName, StrTotRows, StrTotAmt, StrMode, StrTotDrAmt)
         End Function
     End Class
 End Namespace
