@@ -100,6 +100,14 @@ Public Class UploadPart2Tests
         Assert.Equal({"0", "GLHeadId:0|Row Number:0"}, FnView(New OM_Micrupload(), StrReq))
         Assert.Equal("P003", FnUploadApprove(Function() New OM_Micrupload(), "M_MICR", "MICR", "mi", ""))
         Assert.Equal(1L, FnPosted("SAM_tMicrUpldDtl", "mi"))
+        Assert.Equal("15", CStr(FnSql("SELECT ""TotDrAmt"" FROM ""SAM_tUpldHdr"" WHERE ""FileName"" = $1", "mi" & StrRun)))
+    End Sub
+
+    <Fact>
+    Public Sub ApprovalPostsTheBatchOfItsOwnMenuWhereTwoScreensShareAFileName()
+        FnUi(New OM_EduCess(), FnUpReq("M_EDUCESS", "", "sh", FnRows("GLHeadId", "Amount", "GL100"), "U", "MAKER"), "BTNBtnUpload")
+        Assert.Equal("P003", FnUploadApprove(Function() New OM_HighEdu(), "M_HIGHEDU", "HIGHEDU", "sh", FnRows("GLHeadId", "Amount", "GL1", "GL2")))
+        Assert.Equal({2L, 1L}, {FnPosted("SAM_tHighEduUpldDtl", "sh"), FnPending("sh")})
     End Sub
 
     <Fact>

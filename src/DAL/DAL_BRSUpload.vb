@@ -18,7 +18,8 @@ Namespace DAL_SysAdmin
     ''' approver from the request) and the copy's rows to StrDtlTbl (BatchNo, RowNumber and the
     ''' screen's columns), and answers "-1" with the number of rows (message P023); "0" when no
     ''' pending copy, no rows, or a value that cannot be read as its column's type (the handler
-    ''' rolls back). The handler then deletes the pending copy.</item>
+    ''' rolls back). The handler then deletes the pending copy. The copy read is the one FnApprove
+    ''' locked in that transaction: the approving menu's, where two menus keep a batch by one TblVal.</item>
     ''' <item>Rejection (R): FnReject has dropped the pending copy; FnInsertHdrDetl answers "-1" so that
     ''' the handler commits.</item>
     ''' <item>Fetch U: the handler reads the pending copy by its PKID (no SQL here).</item>
@@ -132,10 +133,10 @@ Namespace DAL_SysAdmin
             Return FnPostPending(StrUnqId, StrPurpose & "|" & StrFileName, StrUsrId, StrDt, StrPurpose, StrValueDt, StrFileName, StrTotRows, StrTotAmt, StrMode)
         End Function
 
-        ''' <summary>The posting of FnInsertHdrDetl, for the pending batch kept under StrTblVal.</summary>
+        ''' <summary>The posting of FnInsertHdrDetl, for the pending batch kept under StrTblVal that FnApprove has locked in this transaction.</summary>
         Protected Function FnPostPending(ByVal StrUnqId As String, ByVal StrTblVal As String, ByVal StrUsrId As String, ByVal StrDt As String, ByVal StrPurpose As String, ByVal StrValueDt As String, ByVal StrFileName As String, ByVal StrTotRows As String, ByVal StrTotAmt As String, ByVal StrMode As String, Optional ByVal StrTotDrAmt As String = Nothing) As String()
             If StrMode = "R" Then Return {"-1", ""}
-            Dim dsUna As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""MnuId"", ""ScreenXml"", ""CrtdBy"", ""CrtdDt"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1 ORDER BY ""PKID"" LIMIT 1", StrTblVal)
+            Dim dsUna As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""MnuId"", ""ScreenXml"", ""CrtdBy"", ""CrtdDt"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1 AND xmax = pg_current_xact_id()::xid ORDER BY ""PKID"" LIMIT 1", StrTblVal)
             If dsUna.Tables(0).Rows.Count = 0 Then Return {"0", ""}
             Dim drUna As DataRow = dsUna.Tables(0).Rows(0)
             Dim dtRows As DataTable = FnRows(drUna("ScreenXml"))
