@@ -100,6 +100,24 @@ Public Class UploadPart2Tests
         Assert.Equal({"0", "GLHeadId:0|Row Number:0"}, FnView(New OM_Micrupload(), StrReq))
         Assert.Equal("P003", FnUploadApprove(Function() New OM_Micrupload(), "M_MICR", "MICR", "mi", ""))
         Assert.Equal(1L, FnPosted("SAM_tMicrUpldDtl", "mi"))
+        Assert.Equal("15", CStr(FnSql("SELECT ""TotDrAmt"" FROM ""SAM_tUpldHdr"" WHERE ""FileName"" = $1", "mi" & StrRun)))
+    End Sub
+
+    <Fact>
+    Public Sub ApprovalPostsTheBatchOfItsOwnMenuWhereTwoScreensShareAFileName()
+        FnUi(New OM_EduCess(), FnUpReq("M_EDUCESS", "", "sh", FnRows("GLHeadId", "Amount", "GL100"), "U", "MAKER"), "BTNBtnUpload")
+        Assert.Equal("P003", FnUploadApprove(Function() New OM_HighEdu(), "M_HIGHEDU", "HIGHEDU", "sh", FnRows("GLHeadId", "Amount", "GL1", "GL2")))
+        Assert.Equal({2L, 1L}, {FnPosted("SAM_tHighEduUpldDtl", "sh"), FnPending("sh")})
+    End Sub
+
+    <Fact>
+    Public Sub FAAndNHBViewPassGoodRowsAndWriteBadOnes()
+        Assert.Equal({"-1"}, FnView(New OM_FAUpload(), FnUpReq("M_FAUPLD", "FA", "fav", FnRows("AssetId", "Amount", "FA1", "FA2"), "U", "MAKER")))
+        Assert.Equal({"0", "AssetId:|Row Number:2"}, FnView(New OM_FAUpload(), FnUpReq("M_FAUPLD", "FA", "fav", FnRows("AssetId", "Amount", "FA1", ""), "U", "MAKER")))
+        Assert.Equal({"-1"}, FnView(New OM_NHBClaim(), FnUpReq("M_NHBCLM", "NHB", "nhbv", FnRows("Acctid", "ClaimAmt", "H1"), "U", "MAKER")))
+        Dim StrFile As String = IO.Path.GetTempFileName
+        Dim StrRet() As String = FnUi(New OM_NHBClaim(), FnUpReq("M_NHBCLM", "NHB", "nhbv", FnRows("Acctid", "", "H1"), "U", "MAKER"), "BTNBtnView", StrFile)
+        Assert.Equal({"0", "V002", "Acctid:H1|Row Number:1"}, {StrRet(0), FnMsgCodes(StrRet(1))}.Concat(IO.File.ReadAllLines(StrFile)))
     End Sub
 
     <Fact>
