@@ -9,13 +9,15 @@ Public Class TimeRestrictionTests
         For Each StrSfx As String In {"a", "b", "c", "d"}
             FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"", ""MnuName"") VALUES ($1, 'Test menu') ON CONFLICT DO NOTHING", StrMnu & StrSfx)
         Next
-        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Test user') ON CONFLICT DO NOTHING", StrUsr)
+        For Each StrSfx As String In {"", "m"}
+            FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Test user') ON CONFLICT DO NOTHING", StrUsr & StrSfx)
+        Next
     End Sub
 
     Private Function FnStReq(ByVal StrTag As String, ByVal StrUser As String, ByVal StrMenu As String, Optional ByVal StrGrid As String = StrDay, Optional ByVal StrPKID As String = "") As String
         Return FnReq("<SAM_tScrTimeRstrctHdr><Menu_Id>" & StrMenu & "</Menu_Id><DMenu_Id/><IsParent>false</IsParent></SAM_tScrTimeRstrctHdr><SAM_tScrTimeRstrctGrd><Address_GrdXml>" & StrGrid & "</Address_GrdXml></SAM_tScrTimeRstrctGrd>" &
                      "<TBLCONTROL><HdnOprBrId/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID></TBLCONTROLDEF>",
-                     "evUsrId", StrUser, "evMnuId", "M_STREST", "evScrId", "M_STREST", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
+                     "evUsrId", StrUser, "evMnuId", "M_STREST", "evScrId", "S_STREST", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
     End Function
 
     Private Function FnSet(ByVal StrTag As String, ByVal StrUser As String, ByVal StrMenu As String, Optional ByVal StrGrid As String = StrDay) As String
@@ -55,6 +57,8 @@ Public Class TimeRestrictionTests
         Assert.Equal("N", FnHdr("SendToEdit", StrMnu & "c"))
         Assert.Equal("09:00", CStr(FnSql("SELECT ""FromTime"" FROM ""SAM_tScrTimeRstrctDtl"" WHERE ""Menu_Id"" = $1", StrMnu & "c")))
         FnSet("MC", "MAKER", StrMnu & "c", StrEve)
+        FnSet("MC", "MAKER", StrMnu & "c", StrEve)
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrMnu & "c")))
         Dim StrPKID As String = CStr(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrMnu & "c"))
         Assert.Contains("14:00", New SAM.OM.OM_STRestriction().FnFetchFrmDB(FnStReq("U", "CHECKER", StrMnu & "c", "", StrPKID))(1))
         Assert.Equal("P003", FnSet("A", "CHECKER", StrMnu & "c", StrEve))
@@ -82,14 +86,31 @@ Public Class TimeRestrictionTests
         Assert.Contains("<Menu_Id>DRAFT" & StrRun & "</Menu_Id>", StrRet(1))
     End Sub
 
+    Private Function FnUtReq(ByVal StrTag As String, ByVal StrUser As String, ByVal StrKey As String) As String
+        Return FnReq("<SAM_tUsrTimeRstrct_h><UsrId>" & StrKey & "</UsrId><DUsrId/><AllowHolidayAccess>Y</AllowHolidayAccess></SAM_tUsrTimeRstrct_h><SAM_tUsrTimeRstrctGrd><Address_GrdXml>" & StrDay & "</Address_GrdXml></SAM_tUsrTimeRstrctGrd>" &
+                     "<TBLCONTROL><HdnOprBrId/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID/></TBLCONTROLDEF>", "evUsrId", StrUser, "evMnuId", "M_UTREST", "evScrId", "S_UTREST", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evOprtnTag", StrTag)
+    End Function
+
+    Private Function FnUtSet(ByVal StrTag As String, ByVal StrUser As String, ByVal StrKey As String) As String
+        Return FnMsgCodes(New SAM.OM.OMUTRestriction().FnSetToDB(FnUtReq(StrTag, StrUser, StrKey), "false")(1))
+    End Function
+
     <Fact>
     Public Sub AUserRestrictionNeedsAKnownUserAndIsApproved()
-        Dim FnUtReq As Func(Of String, String, String, String) = Function(StrTag, StrUser, StrKey) FnReq("<SAM_tUsrTimeRstrct_h><UsrId>" & StrKey & "</UsrId><DUsrId/><AllowHolidayAccess>Y</AllowHolidayAccess></SAM_tUsrTimeRstrct_h><SAM_tUsrTimeRstrctGrd><Address_GrdXml>" & StrDay & "</Address_GrdXml></SAM_tUsrTimeRstrctGrd>" &
-                     "<TBLCONTROL><HdnOprBrId/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID/></TBLCONTROLDEF>", "evUsrId", StrUser, "evMnuId", "M_UTREST", "evScrId", "M_UTREST", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evOprtnTag", StrTag)
-        Assert.Equal("V031", FnMsgCodes(New SAM.OM.OMUTRestriction().FnSetToDB(FnUtReq("NC", "MAKER", "NO" & StrUsr), "false")(1)))
-        Assert.Equal("P006", FnMsgCodes(New SAM.OM.OMUTRestriction().FnSetToDB(FnUtReq("NC", "MAKER", StrUsr), "false")(1)))
-        Assert.Equal("P003", FnMsgCodes(New SAM.OM.OMUTRestriction().FnSetToDB(FnUtReq("A", "CHECKER", StrUsr), "false")(1)))
+        Assert.Equal("V031", FnUtSet("NC", "MAKER", "NO" & StrUsr))
+        Assert.Equal("P006", FnUtSet("NC", "MAKER", StrUsr))
+        Assert.Equal("P003", FnUtSet("A", "CHECKER", StrUsr))
         Assert.Equal("YY", CStr(FnSql("SELECT ""Approve"" || ""AllowHolidayAccess"" FROM ""SAM_tUsrTimeRstrct_h"" WHERE ""UsrId"" = $1", StrUsr)))
         Assert.Contains("<DUsrId>Test user</DUsrId>", New SAM.OM.OMUTRestriction().FnFetchFrmDB(FnUtReq("M", "CHECKER", StrUsr))(1))
+    End Sub
+
+    <Fact>
+    Public Sub AUserRestrictionChangeWaitsOnceForApproval()
+        FnUtSet("NC", "MAKER", StrUsr & "m")
+        FnUtSet("A", "CHECKER", StrUsr & "m")
+        Assert.Equal("P001", FnUtSet("MC", "MAKER", StrUsr & "m"))
+        FnUtSet("MC", "MAKER", StrUsr & "m")
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_UTREST' AND ""TblVal"" = $1", StrUsr & "m")))
+        Assert.Equal("P003", FnUtSet("A", "CHECKER", StrUsr & "m"))
     End Sub
 End Class

@@ -113,7 +113,7 @@ Public Class OMUTRestriction
                 ' The approval check runs before the transaction begins. With "0" the row is saved
                 ' without queuing; any other code also queues the change in the unauthorized store
                 ' for a second user.
-                StrLclRet = objuna.FnChkApprv(struniqueid, strScreen)
+                StrLclRet = objuna.FnChkApprv(struniqueid, strmnuid)
                 ' The transaction runs at ReadCommitted, keyed by the same struniqueid as the
                 ' connection.
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
@@ -195,7 +195,7 @@ Public Class OMUTRestriction
                     Return StrLclRet
                 End If
                 strtxnflag = "Y"
-                StrLclRet = objuna.FnChkApprv(struniqueid, strScreen)
+                StrLclRet = objuna.FnChkApprv(struniqueid, strmnuid)
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                 If StrLclRet(0) = "0" Then
                     dsby = ds.Copy()
@@ -210,7 +210,7 @@ Public Class OMUTRestriction
                     ' A "0" from this lookup means no change is pending. In that case the
                     ' restriction row is updated and a new pending entry is queued; otherwise the
                     ' existing pending entry is updated in place.
-                    StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, StrOprBrID)
+                    StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strmnuid, strScrMnVal, StrOprBrID)
                     If StrRet(0) = "0" Then
                         dsby = ds.Copy()
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)

@@ -312,7 +312,7 @@ Public Class OM_STRestriction
                     End If
                 Else
                     strscreenxml = objTDll.FnDSToXML(ds)
-                    StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, StrOprBrID)
+                    StrRet = objuna.FnFetchFrmUnAuth(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
                     If StrRet(0) = "0" Then
                         dsby = ds.Copy
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
