@@ -864,7 +864,7 @@ Partial Public Class OM_ChrgBOLnk
     ''' <param name="CtrlSpecValue">Control Spec Value</param>
     ''' <returns></returns>
     Public Function FnCallFrmUIEvent(ByVal strXmlMsg As String, ByVal ctrlName As String, ByVal EventName As String, Optional ByVal CtrlSpecValue As String = "") As String()
-        Dim StrTempvalue As String
+        Dim StrTempvalue As String = CtrlSpecValue
         Dim dsHead As New DataSet
         Dim StrMenuId As String
         Dim StrUsrId As String

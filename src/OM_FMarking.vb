@@ -670,7 +670,7 @@ Partial Public Class OM_FMarking
         Dim StrArrRetUIData(2), ReccurExist, strchk, StrArrfetDlnk(2) As String
         Dim retDS As DataSet
         Dim dsHead As New DataSet
-        Dim SCValue As String
+        Dim SCValue As String = CtrlSpecValue
         Dim strListItm As String
         Dim StrMnuIds, GLCode, strMORTCtrlId, strGBCDtl, LnCurID, AcctNo, StrSubPrdRet, StrSubPrdId, StrMOI As String
         Dim dvFilter As DataView

@@ -760,7 +760,7 @@ Partial Public Class OM_ReceiptNoModification
 
 
         Dim DataS As New DataSet
-        Dim CtrlVal As String
+        Dim CtrlVal As String = CtrlSpecValue
         Dim struniid2 As String
         Try
             Dim StrValRet(2), strUnqID2 As String

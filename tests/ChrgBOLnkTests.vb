@@ -11,7 +11,7 @@ Public Class ChrgBOLnkTests
     Private Function FnChReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrVrsn As String, Optional ByVal StrGrid As String = StrTwo, Optional ByVal StrPKID As String = "", Optional ByVal StrOprtn As String = "") As String
         Return FnReq("<SAM_tChrgBOLnk><BrId>BR01</BrId><OprtnId>" & If(StrOprtn = "", StrOp, StrOprtn) & "</OprtnId><OprtnName/><VrsnNo>" & StrVrsn & "</VrsnNo></SAM_tChrgBOLnk><TBLCONTROL><OprBrID/><ChrgDetls_GrdXml>" & StrGrid & "</ChrgDetls_GrdXml><DataGrid_GrdXml/></TBLCONTROL>" &
                      "<TBLCONTROLDEF><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID></TBLCONTROLDEF><TBLOMTASK><CTLID/></TBLOMTASK><SAM_tChargeEntity><ChrgID/></SAM_tChargeEntity>",
-                     "evUsrId", StrUsr, "evMnuId", "M_CHRGBO", "evScrId", "M_CHRGBO", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
+                     "evUsrId", StrUsr, "evMnuId", "M_CHRGBO", "evScrId", "S_CHRGBO", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
     End Function
 
     Private Function FnSet(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrVrsn As String, Optional ByVal StrGrid As String = StrTwo, Optional ByVal StrPKID As String = "", Optional ByVal StrOprtn As String = "") As String
@@ -28,6 +28,7 @@ Public Class ChrgBOLnkTests
         Assert.Equal("V031", FnSet("NC", "MAKER", "1", "&lt;ITEMDET&gt;&lt;Row ChrgID=""CH99"" ChrgAmt=""1""/&gt;&lt;/ITEMDET&gt;"))
         Assert.Equal("V023", FnSet("NC", "MAKER", "1", "&lt;ITEMDET&gt;&lt;Row ChrgID=""CH01"" ChrgAmt=""1""/&gt;&lt;Row ChrgID=""CH01"" ChrgAmt=""2""/&gt;&lt;/ITEMDET&gt;"))
         Assert.Equal("P006", FnSet("NC", "MAKER", "1"))
+        Assert.Equal("N", FnLnk("Approve", "1"))
         Assert.Equal(2L, CLng(FnSql("SELECT count(*) FROM ""SAM_tChrgBOLnkDtl"" WHERE ""OprtnId"" = $1 AND ""VrsnNo"" = '1'", StrOp)))
         Assert.Equal("V027", FnSet("NC", "MAKER", "1"))
     End Sub
@@ -63,5 +64,12 @@ Public Class ChrgBOLnkTests
         Assert.Equal("P002", FnMsgCodes(New OM_ChrgBOLnk().FnDeleteFrmDB(FnChReq("D", "MAKER", "3"), False)(1)))
         Assert.Null(FnSql("SELECT 1 FROM ""SAM_tChrgBOLnk"" WHERE ""OprtnId"" = $1 AND ""VrsnNo"" = '3'", StrOp))
         Assert.Null(FnSql("SELECT 1 FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrOp & "|3"))
+    End Sub
+
+    <Fact>
+    Public Sub TheGLHeadEventChecksTheHeadTyped()
+        Dim StrRet() As String = New OM_ChrgBOLnk().FnCallFrmUIEvent(FnChReq("", "MAKER", "4"), "TXTGLHeadId", "TextChanged", "GL999")
+        Assert.Equal({"0", "V031"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal("-1", New OM_ChrgBOLnk().FnCallFrmUIEvent(FnChReq("", "MAKER", "4"), "TXTGLHeadId", "TextChanged", "GL100")(0))
     End Sub
 End Class

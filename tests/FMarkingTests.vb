@@ -77,4 +77,14 @@ Public Class FMarkingTests
         Assert.Contains("<RcptNo>R1</RcptNo>", New OM_ReceiptNoModification().FnFetchFrmDB(FnRcptReq("H", "MAKER", "", StrHist), False)(1))
         Assert.Equal("P002", FnMsgCodes(New OM_ReceiptNoModification().FnDeleteFrmDB(FnRcptReq("D", "MAKER", ""), False)(1)))
     End Sub
+
+    <Fact>
+    Public Sub TheGLHeadEventChecksTheHeadTyped()
+        Dim StrRet() As String = New OM_FMarking().FnCallFrmUIEvent(FnMarkReq("", "MAKER", StrAcct & "a"), "TXTGLHeadId", "TextChanged", "GL999")
+        Assert.Equal({"0", "V031"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal("-1", New OM_FMarking().FnCallFrmUIEvent(FnMarkReq("", "MAKER", StrAcct & "a"), "TXTGLHeadId", "TextChanged", "GL100")(0))
+        StrRet = New OM_ReceiptNoModification().FnCallFrmUIEvent(FnRcptReq("", "MAKER", ""), "TXTGLHeadId", "TextChanged", "GL999")
+        Assert.Equal({"0", "V031"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal("-1", New OM_ReceiptNoModification().FnCallFrmUIEvent(FnRcptReq("", "MAKER", ""), "TXTGLHeadId", "TextChanged", "GL100")(0))
+    End Sub
 End Class

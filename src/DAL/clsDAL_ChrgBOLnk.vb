@@ -11,7 +11,6 @@ Namespace SAM.DAL
         Private objtxn As New DAComCon
         Private objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-        Private objuna As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
         Private Const StrKey As String = " WHERE ""OprtnId"" = $1 AND ""VrsnNo"" = $2"
 
         Public Property ScrXmlSchema As String
@@ -19,13 +18,13 @@ Namespace SAM.DAL
 
         ''' <summary>
         ''' Adds the link of the screen DataSet XML with its charges: "-1", or "0" when it exists. It is
-        ''' approved at once when the screen's menu (the screen id) needs no approval.
+        ''' approved at once when the screen's menu (SAM_tMenu.ScrId) needs no approval.
         ''' </summary>
         Public Function FnInsert(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrScrId As String, ByVal StrHistory As String, ByVal StrUsrId As String, ByVal StrDt As String) As String()
             Dim ds As DataSet = objTDll.FnXMLToDS(StrXml)
             Dim dr As DataRow = ds.Tables(0).Rows(0)
             If objtxn.FuncExecuteDS(StrUnqId, "SELECT 1 FROM ""SAM_tChrgBOLnk""" & StrKey, dr(1), dr(3)).Tables(0).Rows.Count > 0 Then Return {"0", ""}
-            Dim StrApprove As String = If(objuna.FnChkApprv(StrUnqId, StrScrId)(0) = "0", "Y", "N")
+            Dim StrApprove As String = If(objtxn.FuncExecuteDS(StrUnqId, "SELECT 1 FROM ""SAM_tMenu"" WHERE ""ScrId"" = $1 AND ""ApprvLvls"" > 0", StrScrId).Tables(0).Rows.Count = 0, "Y", "N")
             objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tChrgBOLnk"" (""BrId"", ""OprtnId"", ""OprtnName"", ""VrsnNo"", ""Approve"", ""SendToEdit"", ""CrtdBy"", ""CrtdDt"") VALUES ($1, $2, $3, $4, $5, 'N', $6, $7)",
                                        dr(0), dr(1), dr(2), dr(3), StrApprove, StrUsrId, StrDt)
             FnInsCharges(StrUnqId, ds)

@@ -59,7 +59,7 @@ INSERT INTO "SAM_tGLHeadMst" VALUES ('GL100', 'Cash in hand', 'INR'), ('GL200', 
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_STREST', 'Menu time restriction', 1, 'Y'), ('M_UTREST', 'User time restriction', 1, 'Y');
 INSERT INTO "SAM_tUsr" ("UsrId", "UsrName") VALUES ('U8A', 'Teller one'), ('U8B', 'Teller two') ON CONFLICT DO NOTHING;
 
-INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_CHRGBO', 'Charges of business operations', 1, 'Y');
+INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory", "ScrId") VALUES ('M_CHRGBO', 'Charges of business operations', 1, 'Y', 'S_CHRGBO');
 INSERT INTO "SAM_tChargeEntity" VALUES ('CH01', 'Cheque book charge'), ('CH02', 'SMS alert charge');
 INSERT INTO "SAM_tMenu" ("MnuId", "MnuName", "ApprvLvls", "IsHistory") VALUES ('M_BODET', 'Business operation details', 1, 'N');
 INSERT INTO "SAM_tBusnsOprtnMst" VALUES ('OP81', 'Cheque deposit', 'M_BODET');
