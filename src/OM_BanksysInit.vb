@@ -246,7 +246,7 @@ Public Class OM_BanksysInit
                             End If
                         End If
                     Else
-                        StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strScreen, strScrMnVal, strBrchId, "", strCrtdBy, strCrtdDt, strScrChangXML)
+                        StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strScreen, strScrMnVal, strBrchId, "", strScrChangXML, strCrtdBy, strCrtdDt)
                         If StrLclRet(0) = "0" Then
                             strTxnFlg = "Y"
                         End If

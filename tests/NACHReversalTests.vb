@@ -40,7 +40,8 @@ Public Class NACHReversalTests
         Assert.Equal({"-1", "P006"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal({"R", "P"}, {FnStatus(StrClaim1), FnStatus(StrClaim2)})
         Assert.Contains("ClaimID=""" & StrClaim1 & """", New OM_LOANS.OM_NACHReversal().FnCallFrmUIEvent(FnNachReq("", "2026-12-01"), "BTNClaimProcess_new", "ServerClick")(2))
-        Assert.Equal("P004", FnMsgCodes(New OM_LOANS.OM_NACHReversal().FnDeleteFrmDB(FnNachReq("D", "2026-12-01"))(1)))
+        StrRet = New OM_LOANS.OM_NACHReversal().FnDeleteFrmDB(FnNachReq("D", "2026-12-01"))
+        Assert.Equal({"-1", "P004"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("P", FnStatus(StrClaim1))
     End Sub
 End Class

@@ -64,7 +64,8 @@ Public Class UIMappingTests
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"")::text FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrScr & "d"))
         Assert.Contains("<ScrID>" & StrScr & "d</ScrID>", New OM_UIMapping().FnFetchFrmDB(FnMapReq("G", "MAKER", StrScr & "d", "", StrPKID))(1))
         FnSet("NC", "MAKER", StrScr & "b")
-        Assert.Equal("P002", FnMsgCodes(New OM_UIMapping().FnDeleteFrmDB(FnMapReq("D", "MAKER", StrScr & "b"))(1)))
+        Dim StrRet() As String = New OM_UIMapping().FnDeleteFrmDB(FnMapReq("D", "MAKER", StrScr & "b"))
+        Assert.Equal({"-1", "P002"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Null(FnSql("SELECT ""ScrID"" FROM ""SAM_tBusnsOprtnUIMapng"" WHERE ""ScrID"" = $1", StrScr & "b"))
     End Sub
 End Class

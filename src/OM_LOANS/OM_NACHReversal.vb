@@ -322,6 +322,7 @@ Public Class OM_NACHReversal
             End If
             StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
             StrRetArr(1) = StrLclRet(1)
+            StrRetArr(0) = StrLclRet(0)
             Return StrRetArr
 
         Catch ex As Exception

@@ -784,7 +784,7 @@ Public Class OM_UIMapping
 
             strReturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
             StrRet(1) = strReturn(1)
-            Return StrRet
+            Return strReturn
         Catch
             objtxn.FuncRollbackTransaction(struniqueid)
             Throw
