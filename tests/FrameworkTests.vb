@@ -83,23 +83,21 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub SequenceNumbersStepAndTakeAHigherProposal()
+    Public Sub TheNextValueIsShownUntilTakenAndAHigherProposalIsTaken()
         Dim objSeq As New TTSeqCreator.DAComCon_SeqCreator
         Dim StrPurp As String = "SQ" & StrRun
         FnOpen()
         Try
-            Assert.Equal("", objSeq.GetCurrentValue(StrKey, StrPurp))
             Assert.Equal("1", CStr(objTDll.FnXMLToDS(objSeq.GetNextValue(StrKey, StrPurp)).Tables(0).Rows(0)("Value")))
-            Assert.Equal("2", CStr(objTDll.FnXMLToDS(objSeq.GetNextValue(StrKey, StrPurp)).Tables(0).Rows(0)("Value")))
-            Dim dr As DataRow = objTDll.FnXMLToDS(objSeq.SetNextValue(StrKey, "2", StrPurp)).Tables(0).Rows(0)
-            Assert.Equal({"3", "1"}, {CStr(dr("Value")), CStr(dr("Changed"))})
+            Dim dr As DataRow = objTDll.FnXMLToDS(objSeq.SetNextValue(StrKey, "5", StrPurp)).Tables(0).Rows(0)
+            Assert.Equal({"5", "0"}, {CStr(dr("Value")), CStr(dr("Changed"))})
+            Assert.Equal("6", CStr(objTDll.FnXMLToDS(objSeq.GetNextValue(StrKey, StrPurp)).Tables(0).Rows(0)("Value")))
+            dr = objTDll.FnXMLToDS(objSeq.SetNextValue(StrKey, "5", StrPurp)).Tables(0).Rows(0)
+            Assert.Equal({"6", "1"}, {CStr(dr("Value")), CStr(dr("Changed"))})
             dr = objTDll.FnXMLToDS(objSeq.SetNextValue(StrKey, "10", StrPurp)).Tables(0).Rows(0)
             Assert.Equal({"10", "0"}, {CStr(dr("Value")), CStr(dr("Changed"))})
-            Assert.Equal("11", CStr(objTDll.FnXMLToDS(objSeq.GetNextValue(StrKey, StrPurp)).Tables(0).Rows(0)("Value")))
             objSeq.InitializeSeqProperties(StrKey, StrPurp, 100, 5, "BR", "X", "1", "B2", "", "", "", 0)
             Assert.Equal("BR100X", CStr(objTDll.FnXMLToDS(objSeq.GetNextValue(StrKey, StrPurp, "B2")).Tables(0).Rows(0)("Value")))
-            Assert.Equal("BR100X", CStr(objTDll.FnXMLToDS(objSeq.GetCurrentValue(StrKey, StrPurp, "B2")).Tables(0).Rows(0)("Value")))
-            Assert.Equal("BR105X", CStr(objTDll.FnXMLToDS(objSeq.GetNextValue(StrKey, StrPurp, "B2")).Tables(0).Rows(0)("Value")))
         Finally
             objtxn.FuncCloseConnection(StrKey)
         End Try

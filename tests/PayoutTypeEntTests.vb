@@ -22,6 +22,17 @@ Public Class PayoutTypeEntTests
     End Function
 
     <Fact>
+    Public Sub NewShowsTheIdTheSaveKeepsAndASecondSaveOfItGetsAnother()
+        Dim objId As New Text.RegularExpressions.Regex("<PayOutTypeID>(\w+)</PayOutTypeID>")
+        Dim StrId As String = objId.Match(New OM_PayoutTypeEnt().FnFetchFrmDB(FnPayReq("N", "MAKER", ""), False)(1)).Groups(1).Value
+        Dim StrRet() As String = FnSet("NC", "MAKER", StrId)
+        Assert.Equal({"-1", "P006", StrId}, {StrRet(0), FnMsgCodes(StrRet(1)), objId.Match(StrRet(1)).Groups(1).Value})
+        StrRet = FnSet("NC", "MAKER", StrId, "Second")
+        Assert.Equal({"-1", "P010,P006"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal({"Monthly", "Second"}, {FnMain("PayOutTypeName", StrId), FnMain("PayOutTypeName", objId.Match(StrRet(1)).Groups(1).Value)})
+    End Sub
+
+    <Fact>
     Public Sub ANewTypeAwaitsApprovalAndAnUnknownProductIsRefused()
         Dim StrId As String = FnNew()
         Assert.Equal("N", FnMain("Approve", StrId))

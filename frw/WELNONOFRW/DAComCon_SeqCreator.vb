@@ -22,28 +22,27 @@ Namespace FRW.TTSeqCreator
         End Function
 
         ''' <summary>
-        ''' Takes the next value. A sequence not yet created starts at 1, step 1; StrSuffix, where
-        ''' given, is put after the sequence's own suffix.
+        ''' The next value, without taking it. A sequence not yet created starts at 1, step 1; StrSuffix,
+        ''' where given, is put after the sequence's own suffix.
         ''' </summary>
         Public Function GetNextValue(ByVal StrUnqId As String, ByVal StrPurpose As String, Optional ByVal StrBrId As String = "", Optional ByVal StrSuffix As String = "", Optional ByVal StrRsvd As String = "") As String
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tSeqInitial"" (""Purpose"", ""BrId"") VALUES ($1, $2) ON CONFLICT (""Purpose"", ""BrId"") DO UPDATE SET ""CurrVal"" = ""SAM_tSeqInitial"".""CurrVal"" + ""SAM_tSeqInitial"".""IncrBy"" RETURNING ""Prefix"" || ""CurrVal"" || ""Suffix"" || $3 AS ""Value""", StrPurpose, StrBrId & "", StrSuffix & "")
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT coalesce((SELECT ""Prefix"" || (""CurrVal"" + ""IncrBy"") || ""Suffix"" FROM ""SAM_tSeqInitial"" WHERE ""Purpose"" = $1 AND ""BrId"" = $2), '1') || $3 AS ""Value""", StrPurpose, StrBrId & "", StrSuffix & "")
             Return objTDll.FnDSToXML(ds)
         End Function
 
         ''' <summary>
-        ''' Takes the value the caller proposes when it is a number above the last one given
-        ''' (Changed "0"); otherwise takes the next value (Changed "1"). Answers Value and Changed.
+        ''' Takes the value the caller proposes when it is a number above the last one given, making
+        ''' the sequence at that value when there is none (Changed "0"); otherwise takes the next
+        ''' value (Changed "1"). Answers Value and Changed.
         ''' </summary>
         Public Function SetNextValue(ByVal StrUnqId As String, ByVal StrCurVal As String, ByVal StrPurpose As String, Optional ByVal StrRsvd As String = "", Optional ByVal StrBrId As String = "") As String
             Dim IntProposed As Long
             Dim ds As DataSet
             If Long.TryParse(StrCurVal, IntProposed) Then
-                ds = objtxn.FuncExecuteDS(StrUnqId, "UPDATE ""SAM_tSeqInitial"" SET ""CurrVal"" = $3 WHERE ""Purpose"" = $1 AND ""BrId"" = $2 AND ""CurrVal"" < $3 RETURNING $4 AS ""Value"", '0' AS ""Changed""", StrPurpose, StrBrId & "", IntProposed, StrCurVal)
+                ds = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tSeqInitial"" (""Purpose"", ""BrId"", ""CurrVal"") VALUES ($1, $2, $3) ON CONFLICT (""Purpose"", ""BrId"") DO UPDATE SET ""CurrVal"" = $3 WHERE ""SAM_tSeqInitial"".""CurrVal"" < $3 RETURNING $4 AS ""Value"", '0' AS ""Changed""", StrPurpose, StrBrId & "", IntProposed, StrCurVal)
                 If ds.Tables(0).Rows.Count > 0 Then Return objTDll.FnDSToXML(ds)
             End If
-            ds = objTDll.FnXMLToDS(GetNextValue(StrUnqId, StrPurpose, StrBrId & ""))
-            ds.Tables(0).Columns.Add("Changed").DefaultValue = "1"
-            ds.Tables(0).Rows(0)("Changed") = "1"
+            ds = objtxn.FuncExecuteDS(StrUnqId, "INSERT INTO ""SAM_tSeqInitial"" (""Purpose"", ""BrId"") VALUES ($1, $2) ON CONFLICT (""Purpose"", ""BrId"") DO UPDATE SET ""CurrVal"" = ""SAM_tSeqInitial"".""CurrVal"" + ""SAM_tSeqInitial"".""IncrBy"" RETURNING ""Prefix"" || ""CurrVal"" || ""Suffix"" AS ""Value"", '1' AS ""Changed""", StrPurpose, StrBrId & "")
             Return objTDll.FnDSToXML(ds)
         End Function
     End Class

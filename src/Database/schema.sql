@@ -61,7 +61,7 @@ CREATE TABLE "SAM_tSeqInitial" (
     "IncrBy" bigint NOT NULL DEFAULT 1,
     "CurrVal" bigint NOT NULL DEFAULT 1,
     -- The sequence creator: the first value and the record status of a defined
-    -- sequence; a sequence that GetNextValue creates by itself counts as approved.
+    -- sequence; a sequence that SetNextValue creates by itself counts as approved.
     "StartVal" bigint,
     "Approve" varchar(1) NOT NULL DEFAULT 'Y',
     "Reject" varchar(1) NOT NULL DEFAULT 'N',

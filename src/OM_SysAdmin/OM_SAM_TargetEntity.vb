@@ -200,7 +200,7 @@ Public Class OM_SAM_TargetEntity
             objtxn.FuncCreateConnection(strUnqID, strconn)
             strTxnFlg = "Y"
 
-            ' N reserves a new TargetID after key validation. The other listed codes load an
+            ' N proposes a new TargetID after key validation. The other listed codes load an
             ' existing record through FnView.
             Select Case strOPRTN
                 Case "N"

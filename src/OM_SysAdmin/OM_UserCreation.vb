@@ -1043,7 +1043,7 @@ Public Class OM_UserCreation
             With objseq
                 strNewSeq = .GetCurrentValue(strUnqID, Purpose, "")
                 ' An empty current value means the sequence for Purpose has no state yet, so it is
-                ' initialised before the next value is taken.
+                ' initialised before the next value is read.
                 If strNewSeq = "" Then
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", CStr(1), "", "", "", "", 0)
 
