@@ -1,8 +1,8 @@
 ''' <summary>The business rule screen, each call as the start makes it.</summary>
 Public Class FRWBusnsRulesEntTests
-    Private Function FnBrReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrRule As String, Optional ByVal StrDesc As String = "Balance floor", Optional ByVal StrPKID As String = "") As String
+    Private Function FnBrReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrRule As String, Optional ByVal StrDesc As String = "Balance floor", Optional ByVal StrPKID As String = "", Optional ByVal StrNewRows As String = "") As String
         Return FnReq("<FRW_tBusnsRulesEnt><BRuleId>" & StrRule & "</BRuleId><BRuleDesc>" & StrDesc & "</BRuleDesc><PrdId>SB</PrdId></FRW_tBusnsRulesEnt><FRW_tBusnssubRules><SubRuleID/><SubRuleDesc/></FRW_tBusnssubRules>" &
-                     "<TBLCONTROL><OprBrID>BR01</OprBrID><GRDSubRules_GrdXml><NewDataSet><ITEMDET SubRuleID=""S1"" SubRuleDesc=""" & StrDesc & """ FldName=""Bal"" Oprtr=""="" FldVal=""1000"" GrdRecStatus=""""/></NewDataSet></GRDSubRules_GrdXml><GRDItems_GrdXml/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID></TBLCONTROLDEF>",
+                     "<TBLCONTROL><OprBrID>BR01</OprBrID><GRDSubRules_GrdXml><NewDataSet><ITEMDET SubRuleID=""S1"" SubRuleDesc=""" & StrDesc & """ FldName=""Bal"" Oprtr=""="" FldVal=""1000"" GrdRecStatus=""""/>" & StrNewRows & "</NewDataSet></GRDSubRules_GrdXml><GRDItems_GrdXml/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID></TBLCONTROLDEF>",
                      "evUsrId", StrUsr, "evMnuId", "M_BRULE", "evScrId", "SCR_BR", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
     End Function
 
@@ -46,6 +46,17 @@ Public Class FRWBusnsRulesEntTests
         Assert.Equal("P004", FnSet("R", "CHECKER", StrRule & "r"))
         Assert.Equal("Balance floor:NY:Balance floor", FnRule(StrRule & "r"))
         Assert.Equal("P019", FnMsgCodes(FnFetch("V", StrRule & "r")(1)))
+    End Sub
+
+    <Fact>
+    Public Sub NewSubRulesOfAModificationGetIdsOfTheirOwn()
+        Dim StrRule As String = "EN" & StrRun
+        Dim StrNew As String = "<ITEMDET SubRuleID="""" SubRuleDesc=""New"" FldName=""Bal"" Oprtr=""&gt;"" FldVal=""5"" GrdRecStatus=""NI""/>"
+        FnSet("NC", "MAKER", StrRule)
+        FnSet("A", "CHECKER", StrRule)
+        Assert.Equal("P001", FnMsgCodes(New WELNONO.SAM.OM.OM_FRWBusnsRulesEnt().FnSetToDB(FnBrReq("MC", "MAKER", StrRule, StrNewRows:=StrNew & StrNew), "false")(1)))
+        FnSet("A", "CHECKER", StrRule)
+        Assert.Equal(3L, CLng(FnSql("SELECT count(*) FROM ""FRW_tBusnssubRules"" WHERE ""BRuleId"" = $1", StrRule)))
     End Sub
 
     <Fact>

@@ -258,8 +258,8 @@ Partial Public Class OM_FRWBusnsRulesEnt
                         For intj = 0 To dsGrdTp.Tables(0).Rows.Count - 1
                             If dsGrdTp.Tables(0).Rows(intj)("GrdRecStatus") = "NI" Then
                                 dsGrdTp.Tables(0).Rows(intj)("SubRuleID") = strsbrid
-                                strsbrid = FnGenSBRuleID(UniqueId, "SBR", StrBrId)
                                 strsbrid = FnSetSBRID(UniqueId, item, "SBR", StrBrId)
+                                strsbrid = FnGenSBRuleID(UniqueId, "SBR", StrBrId)
                             End If
                         Next
                         Detailds.Tables("TBLCONTROL").Rows(0)("GRDSubRules_GrdXml") = objthedll.FnDSToXML(dsGrdTp)
