@@ -332,7 +332,7 @@ Public Class OM_UserLeaveUnBlock
                     Next
                     strApprv = "N"
                     strReject = "Y"
-                    StrLclRet = objdal.FuncModifyLeaveBlock(objTDll.FnDSToXML(ds), struniqueid, ds, ds.Tables(0).Rows(0)("CrtdBy"), CDate(ds.Tables(0).Rows(0)("CrtdDt")))
+                    StrLclRet = objdal.FuncModifyLeaveBlock(objTDll.FnDSToXML(ds), struniqueid, ds, strCrtdBy, CDate(strCrtdDtTime))
                     objuna.FnDeleteUnAuth(struniqueid, strScreen, strScrMnVal, strKeyVal)
                     If StrLclRet(0) = "-1" Then
                         strMsgID = "P003"
