@@ -232,10 +232,12 @@ Public Class OM_AppAdmin_UL_BODetails_Add
 						StrLclRet(0) = "0"
 						strerrmsg = StrLclRet(1)
 						StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
+						objtxn.FuncCloseConnection(strUnqID)
 						Return StrLclRet
 					ElseIf StrLclRet(0) = "0" Then
 						StrLclRet(0) = "-1"
 						StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
+						objtxn.FuncCloseConnection(strUnqID)
 						Return StrLclRet
 					End If
 				Case "V", "U", "M", "H", "G"
@@ -322,6 +324,7 @@ Public Class OM_AppAdmin_UL_BODetails_Add
 					End If
 				ElseIf strOPRTN = "H" Then
 					Dim dth As New DataTable
+					StrRet(0) = "-1"
 					If StrRet(0) = "-1" Then
 						ObjWELNONO.FnReturnRecStatusEnt(strUnqID, strlang, _
 																 strMnuID, _
@@ -478,9 +481,8 @@ Public Class OM_AppAdmin_UL_BODetails_Add
 				Dim dscity As New DataSet
 				Dim dsstate As New DataSet
 				Dim dtstate As New DataTable
-				' Any code other than "1" lands here, including "6", and loads ITEMDET into
-				' the grid XML.
-				If StrRet(0) <> "1" Then
+				' Only a "-1" lands here and loads ITEMDET into the grid XML.
+				If StrRet(0) = "-1" Then
 					DSdetail = objTTDepr.FnXMLToDS(StrRet(1), "")
 					dtstate = DSdetail.Tables("ITEMDET").Copy
 					dsstate.Tables.Add(dtstate)
@@ -497,7 +499,8 @@ Public Class OM_AppAdmin_UL_BODetails_Add
 					StrLclRet(0) = "0"
 					strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P009", "VALIDATION", objTTDepr.FNReadResource("P009", strlang, "MSG"), "")
 					StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
-				ElseIf StrRet(0) = "1" Then
+					Return StrLclRet
+				Else
 					StrLclRet(0) = "0"
 					strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P019", "VALIDATION", objTTDepr.FNReadResource("P019", strlang, "MSG"), "")
 					Return StrRet
@@ -577,6 +580,13 @@ Public Class OM_AppAdmin_UL_BODetails_Add
 			StrRet = objuna.FnDelUnAuthRecs(strUnqID, strMnuID, strScrMVal, strlang)
 			If StrRet(0) = "-1" Then
 				StrRet = objdal.FnDelete(strUnqID, stroperid, strOprBrnch)
+				If StrRet(0) <> "-1" Then
+					StrRet(0) = "0"
+					strerrmsg = StrRet(1)
+					StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
+					objtxn.FuncRollbackTransaction(strUnqID)
+					Return StrRet
+				End If
 				StrRet(0) = "-1"
 				strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
 				StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
@@ -585,7 +595,7 @@ Public Class OM_AppAdmin_UL_BODetails_Add
 				strerrmsg = StrRet(1)
 				StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
 			End If
-			' The commit runs on both branches; only an exception reaches the rollback.
+			' The commit runs on both branches; a failed main delete or an exception reaches the rollback.
 			objtxn.FuncCommitTransaction(strUnqID)
 
 			Return StrRet

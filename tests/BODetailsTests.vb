@@ -47,6 +47,12 @@ Public Class BODetailsTests
     End Sub
 
     <Fact>
+    Public Sub ADeleteOfAMissingProfileIsNotToldDone()
+        Dim StrRet() As String = New OM_AppAdmin_UL_BODetails_Add().FnDeleteFrmDB(FnBoReq("D", "MAKER", "z"))
+        Assert.Equal({"0", ""}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
+
+    <Fact>
     Public Sub TheOperationListTakesTheMenuAndBranch()
         Assert.Contains("<OprtnId>OP81</OprtnId>", New OM_AppAdmin_UL_BODetails_Add().FnRtnListItem("BOOPRTN", FnBoReq("", "MAKER", "")))
     End Sub
