@@ -172,7 +172,7 @@ Public Class OM_AutoPostDetails
                     ' user's language for the message.
                     StrLclRet = ObjDAl.FnApprove(strUniqId, strMenuId, strMainval, StrBrId, strCrtdBy,
                                                  strCrtdDt, strMode)
-                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, strMsgID, "PROCESS",
+                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, StrLclRet(1), "PROCESS",
                                                             objTDll.FNReadResource(StrLclRet(1), strlang, "MSG"), "")
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
                     ' Any status other than "-1" is reduced to "0", so the caller sees only these
@@ -187,7 +187,7 @@ Public Class OM_AutoPostDetails
                 Case "R"
                     StrLclRet = ObjDAl.FnReject(strUniqId, strMenuId, strMainval, StrBrId, strMode, strScreenXml,
                                                 strCrtdBy, strCrtdDt)
-                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, strMsgID, "PROCESS",
+                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, StrLclRet(1), "PROCESS",
                                                             objTDll.FNReadResource(StrLclRet(1), strlang, "MSG"), "")
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
                     If StrLclRet(0) = "-1" Then
@@ -227,6 +227,7 @@ Public Class OM_AutoPostDetails
         Catch ex As Exception
             ' Any exception undoes the transaction before it is rethrown.
             objtxn.FuncRollbackTransaction(strUniqId)
+            objtxn.FuncCloseConnection(strUniqId)
             Throw ex
         End Try
     End Function
@@ -309,6 +310,11 @@ Public Class OM_AutoPostDetails
                             Exit Select
                         Else
                             StrLclRet = ObjDAl.FnSelect(strUniqId, strMainval, ds)
+                            If StrLclRet(0) <> "-1" Then
+                                strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, StrLclRet(1), "Validation", objTDll.FNReadResource(StrLclRet(1), strlang, "MSG"), "")
+                                StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
+                                Exit Select
+                            End If
                             Dim dsStatus As New DataSet
                             StrLclRet = ObjDAl.FnFetchRecStatus(strUniqId, strMainval)
                             If StrLclRet(0) = "1" Then
@@ -372,6 +378,7 @@ Public Class OM_AutoPostDetails
             objtxn.FuncCloseConnection(strUniqId)
             Return StrLclRet
         Catch ex As Exception
+            objtxn.FuncCloseConnection(strUniqId)
             Throw ex
         End Try
     End Function
@@ -402,9 +409,10 @@ Public Class OM_AutoPostDetails
             ' live record deleted.
             StrLclRet = objuna.FnDelUnAuthRecs(strUniqId, strMenuId, strMainval, strlang)
             If StrLclRet(0) = "-1" Then
-                ObjDAl.FnDelete(strUniqId, strMainval)
-                StrLclRet(0) = "-1"
-                strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                StrLclRet = ObjDAl.FnDelete(strUniqId, strMainval)
+                If StrLclRet(0) = "-1" Then
+                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                End If
                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
             Else
                 StrLclRet(0) = "0"

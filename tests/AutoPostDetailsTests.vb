@@ -57,6 +57,12 @@ Public Class AutoPostDetailsTests
     End Sub
 
     <Fact>
+    Public Sub ADeleteOfAMissingPurposeIsNotToldDone()
+        Dim StrRet() As String = New OM_AutoPostDetails().FnDeleteFrmDB(FnApReq("D", "MAKER", "none" & StrRun), False)
+        Assert.Equal({"0", ""}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
+
+    <Fact>
     Public Sub AGLPostingNeedsItsGLHeadByTheBusinessRuleAndAwaitsApproval()
         Dim StrRet() As String = New OM_SysAdmin.OM_GLAutoPostDetails().FnSetToDB(FnGlReq("NC", "MAKER", "O" & StrRun, ""), False)
         Assert.Equal({"0", "V561,V561"}, {StrRet(0), FnMsgCodes(StrRet(1))})
