@@ -135,6 +135,8 @@ Public Class OM_BankSetting
         Catch
 
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
@@ -161,9 +163,11 @@ Public Class OM_BankSetting
                     ' element.
                     XMLStr = "<MAINTAG>" & XMLStr & "</MAINTAG>"
                     LclRet = objins.FnsUpdateBankSetting(XMLStr, strUnqID)
-                    ' P006 is appended only once the update call returns without throwing.
+                    ' P006 is appended only when the update returns the "-1" success status.
                     ' LclRet(0) keeps the status the update set.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTTDepr.FNReadResource("P006", "en-US", "MSG"), "")
+                    If LclRet(0) = "-1" Then
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTTDepr.FNReadResource("P006", "en-US", "MSG"), "")
+                    End If
                     LclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
                     Return LclRet
 

@@ -37,6 +37,12 @@ Public Class BankSettingTests
     End Sub
 
     <Fact>
+    Public Sub ModifyOfAnUnknownBankIsNotToldSaved()
+        Dim StrRet() As String = New OM_BankSetting().FnSetToDB(FnBankReq("MC", "NO_" & StrBank, "USD"), "false")
+        Assert.Equal({"0", ""}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
+
+    <Fact>
     Public Sub ListItemsListTheBanks()
         Assert.Contains("<BnkName>" & StrBank & "</BnkName>", New OM_BankSetting().FnRtnListItem("BANKNAME", FnBankReq("", StrBank)))
     End Sub
