@@ -150,7 +150,9 @@ Public Class OM_BanksysInit
                     strunauth = "N"
                     StrLclRet = objdal.FuncSAM_sBranchInsert(objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), strunauth, struniqueid, Mode, allowoverride)
                     strScrChangXML = objTDll.FnDSToXML(ds)
-                    StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strBrchId, "", strCrtdBy, strCrtdDt, strScrChangXML)
+                    If StrLclRet(0) = "-1" Then
+                        StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strBrchId, "", strCrtdBy, strCrtdDt, strScrChangXML)
+                    End If
                     If StrLclRet(0) = "-1" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                         StrLclRet(1) = strerrmsg
@@ -173,8 +175,8 @@ Public Class OM_BanksysInit
                 End If
 
                 ' Commit depends only on the last status in StrLclRet. On the auto-approve path
-                ' that is the insert's status. On the other path the insert's status has already
-                ' been overwritten by FnInsertUnAuth's.
+                ' that is the insert's status. On the other path it is FnInsertUnAuth's status, or
+                ' the insert's status when the insert fails and no pending copy is written.
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
                     objtxn.FuncCloseConnection(struniqueid)
@@ -193,6 +195,7 @@ Public Class OM_BanksysInit
 
                 Return StrLclRet
             ElseIf Mode = "MC" Then
+                strTxnFlg = ""
                 strBnkName = strCrtdBy
                 Dim strsuth As String
 
@@ -201,6 +204,19 @@ Public Class OM_BanksysInit
 
                 If StrLclRet(0) = "0" Then
                     strTxnFlg = "Y"
+                    ' No approval is needed, so the change is applied at once as the data layer's
+                    ' "A" applies an approved one ("MC" there only marks the bank as changed).
+                    StrLclRet = objdal.FuncSAM_sBranchInsert(objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), strsuth, struniqueid, "A", allowoverride)
+                    If StrLclRet(0) = "-1" Then
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
+                        StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                        objtxn.FuncCommitTransaction(struniqueid)
+                    Else
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                        StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                        objtxn.FuncRollbackTransaction(struniqueid)
+                    End If
+                    Return StrLclRet
                 Else
 
                     ' The XML is captured before the insert below, so the pending copy holds the
@@ -224,12 +240,6 @@ Public Class OM_BanksysInit
                                 StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strBrchId, "", strCrtdBy, strCrtdDt, strScrChangXML)
                                 If StrLclRet(0) = "0" Then
                                     strTxnFlg = "Y"
-                                End If
-                                If StrLclRet(0) = "-1" Then
-                                    StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strBrchId, "", strCrtdBy, strCrtdDt, strScrChangXML)
-                                    If StrLclRet(0) = "0" Then
-                                        strTxnFlg = "Y"
-                                    End If
                                 End If
                             Else
 
@@ -436,6 +446,7 @@ Public Class OM_BanksysInit
                 If StrRet(0) = "6" Then 'error while fetching
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P010", "PROCESS", objTDll.FNReadResource("P010", "en-US", "MSG"), "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    Return StrRet
                 ElseIf StrRet(0) = "-1" Then
                     Dim dsmod As New DataSet
                     dsmod = objTDll.FnXMLToDS(StrRet(1))
@@ -449,6 +460,7 @@ Public Class OM_BanksysInit
                     Else
                         StrRet(0) = "0"
                         StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                        Return StrRet
                     End If
                 Else
 
@@ -486,6 +498,9 @@ Public Class OM_BanksysInit
                         Return StrRet
                     Else
                         'if no record found then the control will come to here.
+                        StrRet(0) = "0"
+                        StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                        Return StrRet
                     End If
 
                 End If
@@ -501,7 +516,7 @@ Public Class OM_BanksysInit
             ElseIf Mode = "G" Then
                 StrLclRet = objdraft.FnGetDraft(struniqueid, strPKID)
                 dsdraft = objTDll.FnXMLToDS(StrLclRet(1))
-                If dsdraft.Tables(0).Rows.Count > 0 Then
+                If dsdraft.Tables.Count > 0 AndAlso dsdraft.Tables(0).Rows.Count > 0 Then
                     dsdraft = objTDll.FnXMLToDS(dsdraft.Tables(0).Rows(0).Item(0))
                     ' The draft's own XML may carry a different key. Writing strPKID back makes a
                     ' later draft update (GF) target this same draft.

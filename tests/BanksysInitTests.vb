@@ -44,6 +44,14 @@ Public Class BanksysInitTests
     End Sub
 
     <Fact>
+    Public Sub AChangeNeedingNoApprovalIsAppliedAtOnce()
+        FnSet("NC", "MAKER", StrBnk & "f", StrMnu:="M_BANKINIT_AUTO")
+        Dim StrRet() As String = FnSet("MC", "MAKER", StrBnk & "f", "Changed Bank", StrMnu:="M_BANKINIT_AUTO")
+        Assert.Equal({"-1", "P001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal("Changed Bank", CStr(FnSql("SELECT ""CmpName"" FROM ""SAM_tBanksysInit"" WHERE ""BnkName"" = $1", StrBnk & "f")))
+    End Sub
+
+    <Fact>
     Public Sub ABankOrFirstBranchAlreadyStoredIsRefused()
         FnSet("NC", "MAKER", StrBnk & "d", StrMnu:="M_BANKINIT_AUTO")
         Assert.Contains("V023", FnMsgCodes(FnSet("NC", "MAKER", StrBnk & "d", StrMnu:="M_BANKINIT_AUTO")(1)))
