@@ -235,18 +235,21 @@ Partial Public Class OM_FMarking
                         StrErrMsg = StrArrRetData(1)
                         StrArrRetData(0) = "0"
                         StrArrRetData(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, StrErrMsg)
+                        Return StrArrRetData
                     End If
                     StrArrRetData = ObjBL.FnChk_BrdPrdAcct(UniqueId, P_BrID, P_PrdID, P_PrdID, StrErrMsg, StrLang, 2)
                     If StrArrRetData(0) = "0" Then
                         StrErrMsg = StrArrRetData(1)
                         StrArrRetData(0) = "0"
                         StrArrRetData(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, StrErrMsg)
+                        Return StrArrRetData
                     End If
                     StrArrRetData = ObjBL.FnChk_BrdPrdAcct(UniqueId, P_BrID, P_PrdID, P_AcctID, StrErrMsg, StrLang, 3)
                     If StrArrRetData(0) = "0" Then
                         StrErrMsg = StrArrRetData(1)
                         StrArrRetData(0) = "0"
                         StrArrRetData(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, StrErrMsg)
+                        Return StrArrRetData
                     End If
                     StrArrRetData = ObjBL.FnChkARCAcctID(UniqueId, P_BrID, P_PrdID, P_AcctID, StrErrMsg, StrLang, strOPRTN)
                     If StrArrRetData(0) = "0" Then
@@ -346,16 +349,19 @@ Partial Public Class OM_FMarking
             strArr = objAuth.FnDelUnAuthRecs(UniqueId, strMenuId, strUnqFlg, StrBrId)
 
             If strArr(0) = "-1" Then
-                objDAL.FnDelete(UniqueId, P_BrID, P_PrdID, P_AcctID)
-                strArr(0) = "-1"
-                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", objthedll.FNReadResource("P002", StrLang, "MSG"))
+                strArr = objDAL.FnDelete(UniqueId, P_BrID, P_PrdID, P_AcctID)
+                If strArr(0) = "-1" Then
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", objthedll.FNReadResource("P002", StrLang, "MSG"))
+                End If
                 strArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             Else
                 strArr(0) = "0"
                 StrErrMsg = strArr(1)
                 strArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             End If
-            objDbCon.FuncCommitTransaction(UniqueId)
+            If strArr(0) = "-1" Then
+                objDbCon.FuncCommitTransaction(UniqueId)
+            End If
             Return strArr
 
         Catch ex As Exception
@@ -413,8 +419,12 @@ Partial Public Class OM_FMarking
             Select Case Operation
                 Case "NC"
                     FnInsert()
-                    ReturnString(0) = "-1"
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"))
+                    If ErrorFlag = 0 Then
+                        ReturnString(0) = "-1"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"))
+                    Else
+                        ReturnString(0) = "0"
+                    End If
                 Case "MC"
                     strArKRetVal = FnUpdate()
                     If strArKRetVal(0) = -2 Then
@@ -425,9 +435,12 @@ Partial Public Class OM_FMarking
                         'added on 25-Jun-2015
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V274", "VALIDATION", strArKRetVal(1))
                         ReturnString(0) = "-1"
-                    Else
+                    ElseIf strArKRetVal(0) = "-1" Then
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"))
                         ReturnString(0) = "-1"
+                    Else
+                        ReturnString(0) = "0"
+                        ErrorFlag = 1
                     End If
 
 
@@ -461,6 +474,7 @@ Partial Public Class OM_FMarking
             Return ReturnString
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -524,8 +538,8 @@ Partial Public Class OM_FMarking
 
     Public Function FnAppenMsgSet(ByRef StrXML As String, ByVal StrBtnType As String, ByVal StrDefFocus As String, ByVal StrDefEvent As String)
         Try
-            StrXML = Replace(StrXML, "</ERRMSG>", "")
             If StrBtnType <> "" Then
+                StrXML = Replace(StrXML, "</ERRMSG>", "")
                 StrXML = StrXML & "<MSGBOXSET><BTNTYPE>" & StrBtnType & "</BTNTYPE>" & "<DEFFOCUS>" & StrDefFocus & "</DEFFOCUS>" & "<DEFEVENT>" & StrDefEvent & "</DEFEVENT></MSGBOXSET></ERRMSG>"
             End If
         Catch ex As Exception
@@ -745,13 +759,11 @@ Partial Public Class OM_FMarking
             If StrArrEtry(0) = "0" Then
                 ErrorFlag = 1
             Else
-                objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId, "", StrCtdBy, StrCtdDt, StrArrCtrlXml)
                 If Not _ParentMnuId = "" Then
                     StrArrAutUnAuth = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId)
                     If StrArrAutUnAuth(0) = "0" Then
                         StrArrAutUnAuth = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId, "", StrCtdBy, StrCtdDt, StrArrCtrlXml)
                         If StrArrAutUnAuth(0) = "-1" Then
-                            StrArrAutUnAuth = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId, "", StrCtdBy, StrCtdDt, StrArrCtrlXml)
                             If StrArrAutUnAuth(0) <> "-1" Then
                                 retRes = "0"
                             End If
@@ -765,6 +777,7 @@ Partial Public Class OM_FMarking
                         End If
                     End If
                 Else
+                    StrArrAutUnAuth = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrUnqFlg, StrBrId, "", StrCtdBy, StrCtdDt, StrArrCtrlXml)
                     If StrArrAutUnAuth(0) <> "-1" Then
                         retRes = "0"
                     End If
@@ -858,6 +871,8 @@ Partial Public Class OM_FMarking
             StrMsgId = "P004"
         Else
             StrMsgId = "E001"
+            ErrorFlag = 1
+            ReturnString(0) = "0"
         End If
 
         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objthedll.FNReadResource(StrMsgId, "en-US", "MSG"))

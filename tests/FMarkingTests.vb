@@ -43,6 +43,15 @@ Public Class FMarkingTests
     End Sub
 
     <Fact>
+    Public Sub AMarkingIsQueuedOnceAndASecondOneOfTheAccountIsRefused()
+        Dim objMark As New OM_FMarking With {.ParentMnuId = "M_PARENT"}
+        Assert.Equal("P006", FnMsgCodes(objMark.FnSetToDB(FnMarkReq("NC", "MAKER", StrAcct & "d"), False)(1)))
+        Assert.Equal(1L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", "BR01|FD01|" & StrAcct & "d"))
+        Dim StrRet() As String = FnMark("NC", "MAKER", StrAcct & "d")
+        Assert.Equal({"0", ""}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
+
+    <Fact>
     Public Sub AChangeIsShownPendingUntilRejectedAndViewShowsTheApprovedRecord()
         FnMark("NC", "MAKER", StrAcct & "b")
         Assert.Equal("P019", FnMsgCodes(New OM_FMarking().FnFetchFrmDB(FnMarkReq("V", "MAKER", StrAcct & "b"), False)(1)))
