@@ -297,7 +297,7 @@ Public Class OM_NACHReversal
             If strmode = "D" Then
                 objDATxn.FuncCreateConnection(strunqid, strconn)
                 objDATxn.FuncBeginTransaction(strunqid, DAComCon.UdtTransactionLevel.ReadCommitted)
-                ' The Finally rolls back whenever this flag is False, so it is set as soon as the
+                ' The Finally rolls back whenever this flag is True, so it is set as soon as the
                 ' transaction begins.
                 TxnFlag = True
                 ds = objthedll.FnXMLToDS(strscreenxml, "")
@@ -326,12 +326,13 @@ Public Class OM_NACHReversal
             Return StrRetArr
 
         Catch ex As Exception
-            ' Any exception jumps past the Return, so the caller gets Nothing. The Finally still
+            ' Any exception is passed on to the caller. The Finally still
             ' runs first.
-            GoTo rslt1
+            Throw
         Finally
-            If TxnFlag = False Then
+            If TxnFlag = True Then
                 objDATxn.FuncRollbackTransaction(strunqid)
+                TxnFlag = False
             End If
             objDATxn.FuncCloseConnection(strunqid)
         End Try
