@@ -243,6 +243,7 @@ Public Class OM_PayoutTypeEnt
             Return StrLclRet
         Catch ex As Exception
             objtxn.FuncRollbackTransaction(strUniqId)
+            objtxn.FuncCloseConnection(strUniqId)
             Throw ex
         End Try
     End Function
@@ -371,7 +372,7 @@ Public Class OM_PayoutTypeEnt
                     'fetch history details.
                     dsh = ObjDAL.FnSelectHistory(strUniqId, strPKID)
 
-                    ' When the history has no rows, nothing is assigned in this branch.
+                    ' When the history has no rows, the request is answered with "0".
                     If dsh.Tables(0).Rows.Count <> 0 Then
                         ' A DataTable can belong to only one DataSet, so the history table is
                         ' copied before it is added here.
@@ -388,6 +389,9 @@ Public Class OM_PayoutTypeEnt
                         ObjWELNONO.FnReturnRecStatusEnt(strUniqId, strlang, strMenuId, strMainval, ColnEntVar, strMode, StrBrId, "N", "N")
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
                         StrLclRet(0) = "-1"
+                    Else
+                        StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
+                        StrLclRet(0) = "0"
                     End If
             End Select
             'Don't change this position
@@ -395,6 +399,7 @@ Public Class OM_PayoutTypeEnt
             objtxn.FuncCloseConnection(strUniqId)
             Return StrLclRet
         Catch ex As Exception
+            objtxn.FuncCloseConnection(strUniqId)
             Throw ex
         End Try
     End Function
@@ -413,9 +418,10 @@ Public Class OM_PayoutTypeEnt
                 ' deleted only if that step returns "-1".
                 StrLclRet = objuna.FnDelUnAuthRecs(strUniqId, strMenuId, strMainval, strlang)
                 If StrLclRet(0) = "-1" Then
-                    ObjDAL.FnDelete(strUniqId, strMainval)
-                    StrLclRet(0) = "-1"
-                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "P002", "Process", objTDll.FNReadResource("P002", strlang), "")
+                    StrLclRet = ObjDAL.FnDelete(strUniqId, strMainval)
+                    If StrLclRet(0) = "-1" Then
+                        strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "P002", "Process", objTDll.FNReadResource("P002", strlang), "")
+                    End If
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
                 Else
                     StrLclRet(0) = "0"
@@ -485,13 +491,16 @@ Public Class OM_PayoutTypeEnt
 
             ObjWELNONO.FuncInitComp()
 
-            ' strUniqId and strconn are not assigned in this method; they hold whatever an earlier
-            ' call on this instance left in them.
+            ' strUniqId and strconn are assigned here from this request's values.
+            strUniqId = strMenuId & strCrtdBy & strLoginTime
+            strconn = objBbkConfig.GetCnStr
             objtxn.FuncCreateConnection(strUniqId, strconn)
             dsSearchData = ObjWELNONO.FnRtnListItem(strUniqId, strPurpose, Nothing, Nothing)
+            objtxn.FuncCloseConnection(strUniqId)
             Return objTDll.FnDSToXML(dsSearchData)
 
         Catch ex As Exception
+            objtxn.FuncCloseConnection(strUniqId)
             Throw ex
         End Try
     End Function

@@ -68,6 +68,13 @@ Public Class PayoutTypeEntTests
     End Sub
 
     <Fact>
+    Public Sub AHistoryFetchWithNoHistoryIsRefused()
+        Dim objPay As New OM_PayoutTypeEnt()
+        Assert.Equal("-1", objPay.FnFetchFrmDB(FnPayReq("N", "MAKER", ""), False)(0))
+        Assert.Equal("0", objPay.FnFetchFrmDB(FnPayReq("H", "MAKER", "none", "", "0"), False)(0))
+    End Sub
+
+    <Fact>
     Public Sub ADraftComesBackAndDeleteRemovesTheType()
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", "D" & StrRun, "Draft")(1)))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", "D" & StrRun))
@@ -75,6 +82,7 @@ Public Class PayoutTypeEntTests
         Dim StrId As String = FnNew()
         Assert.Equal("P002", FnMsgCodes(New OM_PayoutTypeEnt().FnDeleteFrmDB(FnPayReq("D", "MAKER", StrId), False)(1)))
         Assert.Null(FnSql("SELECT 1 FROM ""SAM_tAcctPayOutTypeEnt"" WHERE ""PayOutTypeID"" = $1", StrId))
+        Assert.Equal("0", CStr(New OM_PayoutTypeEnt().FnDeleteFrmDB(FnPayReq("D", "MAKER", StrId), False)(0)))
         Assert.Contains("<PrdID>FD01</PrdID>", New OM_PayoutTypeEnt().FnRtnListItem("PAYOUTPRD", FnPayReq("", "MAKER", "")))
     End Sub
 End Class
