@@ -107,6 +107,7 @@ Public Class OM_SAMDataSrc
                     End If
                 Else
                     If strMode = "A" Then
+                        dataSet_Temp = ds
                         StrLclRet = objuna.FnApprove(strUniqId, strMenuId, strMainval, StrBrId, strCrtdBy, strCrtdDt)
                         If StrLclRet(0) = "1" Then
                             dataSet_Temp = New DataSet
@@ -120,11 +121,10 @@ Public Class OM_SAMDataSrc
                             ' This step applies the pending copy held in the unauthorised store,
                             ' not the screen data sent with this request.
                             StrLclRet = objDALOpr.fnUpdApprDatascr(strUniqId, objTDll.FnDSToXML(dataSet_Temp), strCrtdBy, strCrtdDt, strMode, strMenuId, strScrID)
-                            ' The pending entry is removed whether or not the update succeeded. It
-                            ' is inside the same transaction, so it stays removed because this
-                            ' path always commits.
-                            objuna.FnDeleteUnAuth(strUniqId, strMenuId, strMainval, StrBrId)
+                            ' The pending entry is removed only when the update succeeded. It is
+                            ' inside the same transaction, so a failed update rolls back and keeps it.
                             If StrLclRet(0) = "-1" Then
+                                objuna.FnDeleteUnAuth(strUniqId, strMenuId, strMainval, StrBrId)
                                 strMsgID = "P003"
                             Else
                                 strMsgID = "E014"
@@ -141,10 +141,10 @@ Public Class OM_SAMDataSrc
                         End If
                         strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, strMsgID, "PROCESS", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dataSet_Temp, strErrMsg)
-                        ' Approve forces "-1" whatever FnApprove returned, so this path always
-                        ' commits and never gets E001 at the end. The result is reported only
-                        ' through strMsgID.
-                        StrLclRet(0) = "-1"
+                        ' Approve forces "-1" whatever FnApprove returned, except when applying the
+                        ' pending copy failed, which gets E001 at the end and rolls back. Otherwise
+                        ' the result is reported only through strMsgID.
+                        If strMsgID <> "E014" Then StrLclRet(0) = "-1"
                     Else
                         If strMode = "R" Then
                             ' The main table and the unauthorised store are touched only when the
@@ -203,6 +203,7 @@ Public Class OM_SAMDataSrc
             Return StrLclRet
         Catch ex As Exception
             objtxn.FuncRollbackTransaction(strUniqId)
+            objtxn.FuncCloseConnection(strUniqId)
             Throw ex
         End Try
     End Function
@@ -519,13 +520,17 @@ Public Class OM_SAMDataSrc
                         ObjWELNONO.FnReturnRecStatusEnt(strUniqId, strlang, strMenuId, strMainval, ColnEntVar, strMode, StrBrId, "N", "N")
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
                         StrLclRet(0) = "-1"
+                    Else
+                        StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
+                        StrLclRet(0) = "0"
                     End If
                 End If
             End If
-            objtxn.FuncCloseConnection(strUniqId)
             Return StrLclRet
         Catch ex As Exception
             Throw ex
+        Finally
+            objtxn.FuncCloseConnection(strUniqId)
         End Try
     End Function
     ''' <summary>

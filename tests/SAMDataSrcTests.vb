@@ -51,6 +51,16 @@ Public Class SAMDataSrcTests
     End Sub
 
     <Fact>
+    Public Sub AnApprovalThatCannotBeAppliedKeepsThePendingEntryAndTheMakerSeesTheScreen()
+        FnSet("NC", "MAKER", StrOp & "f")
+        Assert.Contains("<OprtnID>" & StrOp & "f</OprtnID>", FnSet("A", "MAKER", StrOp & "f")(1))
+        FnSql("DELETE FROM ""SAM_tBOGrdDetls"" WHERE ""OprtnID"" = $1", StrOp & "f")
+        Dim StrRet() As String = FnSet("A", "CHECKER", StrOp & "f")
+        Assert.Equal({"0", "E014,E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal(1, FnPending(StrOp & "f"))
+    End Sub
+
+    <Fact>
     Public Sub AModificationAwaitsApprovalAndARejectDropsIt()
         FnSet("NC", "MAKER", StrOp & "c")
         FnSet("A", "CHECKER", StrOp & "c")
