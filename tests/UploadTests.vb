@@ -19,8 +19,8 @@ Public Class UploadTests
     End Function
 
     ''' <summary>
-    ''' A refused approval leaves its transaction open on the user's key (the handlers commit or roll
-    ''' back only after a posting), holding the pending row's lock; the start's process ends there.
+    ''' Ends the user's key: a handler that leaves a refused approval's transaction open on it holds
+    ''' the pending row's lock until then; the start's process ends there.
     ''' </summary>
     Friend Shared Sub FnEndKey(ByVal StrUsr As String)
         Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection(StrUsr & "S_UP" & StrRun)
@@ -140,5 +140,41 @@ Public Class UploadTests
         Next
         FnUi(New OM_BranchPosting, FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "f", FnBrRow("C2"), "U", "MAKER"), "BTNBtnUpload")
         Assert.Contains("Excel Already Exists", FnUi(New OM_BranchPosting, FnUpReq("M_BRPOST", "P" & StrRun & "M_BRPOST", "f", FnBrRow("C3"), "U", "MAKER"), "BTNBtnView")(1))
+    End Sub
+
+    ''' <summary>The screens of this class but the cess upload, by menu.</summary>
+    Private Shared ReadOnly ColnScreens As New Dictionary(Of String, Func(Of Object)) From {{"M_BRSUPLD", Function() New OM_BRSUpload}, {"M_BRPOST", Function() New OM_BranchPosting},
+        {"M_CLOSEUP", Function() New OM_CloseacctUp}, {"M_COROUP", Function() New OM_CoroacctUp}, {"M_DIFFINT", Function() New OM_DiffintereUp}, {"M_ECSUPLD", Function() New OM_ECSUpload}}
+
+    ''' <summary>
+    ''' The maker's own approval is refused and leaves nothing open on the maker's key (its lock would
+    ''' hold the checker back); a rejection drops the batch, and one that finds nothing pending fails.
+    ''' </summary>
+    <Fact>
+    Public Sub UploadRefusalReleasesTheKeyAndARejectOfNothingFails()
+        For Each objScr As KeyValuePair(Of String, Func(Of Object)) In ColnScreens
+            Dim StrPur As String = "Q" & StrRun & objScr.Key
+            FnUi(objScr.Value.Invoke(), FnUpReq(objScr.Key, StrPur, "k", FnRows("Acctid", "", "A1" & StrRun), "U", "MAKER"), "BTNBtnUpload")
+            Assert.Equal("P010", FnMsgCodes(CType(objScr.Value.Invoke().FnSetToDB(FnUpReq(objScr.Key, StrPur, "k", "", "A", "MAKER"), False), String())(1)))
+            Assert.False(New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection("MAKERS_UP" & StrRun), objScr.Key)
+            Assert.Equal("-1", CType(objScr.Value.Invoke().FnSetToDB(FnUpReq(objScr.Key, StrPur, "k", "", "R", "CHECKER"), False), String())(0))
+            Assert.Equal({objScr.Key, "0"}, {objScr.Key, CType(objScr.Value.Invoke().FnSetToDB(FnUpReq(objScr.Key, StrPur, "k", "", "R", "CHECKER"), False), String())(0)})
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The checker's fetch of a pending batch tells it pending (by Purpose|DPurpose, whatever the
+    ''' file's path), and a fetch of a batch no longer pending fails instead of answering nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub UploadFetchTellsThePendingBatchAndFailsOnAGoneOne()
+        For Each objScr As KeyValuePair(Of String, Func(Of Object)) In ColnScreens
+            Dim StrPur As String = "Q" & StrRun & objScr.Key
+            FnUi(objScr.Value.Invoke(), FnUpReq(objScr.Key, StrPur, "u", FnRows("Acctid", "", "A1" & StrRun), "U", "MAKER"), "BTNBtnUpload")
+            Dim StrPKID As String = CStr(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrPur & "|u" & StrRun))
+            Dim StrRet() As String = CType(objScr.Value.Invoke().FnFetchFrmDB(Replace(FnUpReq(objScr.Key, StrPur, "u", "", "U", "CHECKER", StrPKID), "<FilePath>", "<FilePath>C:/up/")), String())
+            Assert.Equal({objScr.Key, "-1", "U"}, {objScr.Key, StrRet(0), Xml.Linq.XElement.Parse(StrRet(1)).Element("ENTVAR").Element("evRecStatus").Value})
+            Assert.ThrowsAny(Of Exception)(Function() objScr.Value.Invoke().FnFetchFrmDB(FnUpReq(objScr.Key, StrPur, "u", "", "U", "CHECKER", "0")))
+        Next
     End Sub
 End Class

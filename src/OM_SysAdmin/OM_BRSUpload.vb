@@ -69,7 +69,7 @@ Public Class OM_BRSUpload
             strscreenxml = objTheDll.FnDSToXML(ds)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -80,11 +80,14 @@ Public Class OM_BRSUpload
                     objsys.FnReturnRecStatusEnt(strUnqID, strLang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, StrOprBrId)
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsun, StrErrMsg)
                     StrRet(0) = "-1"
+                    objDATxn.FuncCloseConnection(strUnqID)
                     Return StrRet
 
             End Select
+            objDATxn.FuncCloseConnection(strUnqID)
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         End Try
     End Function
 
@@ -140,6 +143,7 @@ Public Class OM_BRSUpload
                             strMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strRetMsg, objTheDll.FNReadResource("P023", strLang))
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P023", "PROCESS", strMsg)
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg) ' Return the Error Messages
+                            objDATxn.FuncCloseConnection(strUnqID)
                             Return StrRet
                         Else
                             StrMsgId = "V082"
@@ -154,25 +158,32 @@ Public Class OM_BRSUpload
                     ElseIf str(0) = "5" Then
                         StrMsgId = "P007" 'REC_STATUS_A
                     End If
+                    If str(0) <> "1" Then objDATxn.FuncCommitTransaction(strUnqID)
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objTheDll.FNReadResource(StrMsgId, strLang))
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, Valuedt, FilePath, Totrows, Totamt, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, Valuedt, FilePath, Totrows, Totamt, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
 
                     If StrRet(0) = "-1" Then
                         objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang))
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang))
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang))
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg) ' Return the Error Messages
+            objDATxn.FuncCloseConnection(strUnqID)
             Return StrRet
         Catch Ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
             Exit Function
         End Try
 
@@ -215,6 +226,7 @@ Public Class OM_BRSUpload
                     StrLclRet(0) = "0"
                     StrLclRet(1) = StrErrMsg ' Return the Error Messages
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
+                    objDATxn.FuncCloseConnection(strUnqID)
                     Return StrLclRet
                 End If
 
@@ -296,11 +308,13 @@ Public Class OM_BRSUpload
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             End If
 
+            objDATxn.FuncCloseConnection(strUnqID)
             Return strreturn
 
 
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
             Exit Function
         End Try
 
