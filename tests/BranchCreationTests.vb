@@ -3,10 +3,10 @@ Imports WELNONO.OM_SysAdmin
 Public Class BranchCreationTests
     Private ReadOnly StrBr As String = "C" & StrRun
 
-    Private Function FnCrReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrBrId As String, Optional ByVal StrName As String = "Station road") As String
+    Private Function FnCrReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrBrId As String, Optional ByVal StrName As String = "Station road", Optional ByVal StrScr As String = "M_BRCREATE") As String
         Return FnReq("<TBLCONTROL><BranchID>" & StrBrId & "</BranchID><BranchName>" & StrName & "</BranchName><AlterBrID>HO01</AlterBrID><BusnsDt>2026-12-14</BusnsDt><CBSMigDate/><TBAType>D</TBAType><BrManager/><Designation/><ADDRESS/></TBLCONTROL>" &
                      "<TBLCONTROLDEF><HDU_PK_ID/></TBLCONTROLDEF><TBLOMTASK><CTLID/><ENABLE/><VISIBLE/><READONLY/><ROWHIDE/><CLEARCTL/><FOCUSTOCTRL/></TBLOMTASK>",
-                     "evUsrId", StrUsr, "evMnuId", "M_BRCREATE", "evScrId", "M_BRCREATE", "evLogDt", "2026-12-14", "evBrId", "HO01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
+                     "evUsrId", StrUsr, "evMnuId", "M_BRCREATE", "evScrId", StrScr, "evLogDt", "2026-12-14", "evBrId", "HO01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
     End Function
 
     Private Function FnBr(ByVal StrCol As String, ByVal StrBrId As String) As String
@@ -32,5 +32,12 @@ Public Class BranchCreationTests
         Assert.Equal(0L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_BRCREATE' AND ""TblVal"" = $1", StrBr & "b"))
         Assert.Contains("<BranchName>Lake view</BranchName>", New OM_BranchCreation().FnFetchFrmDB(FnCrReq("M", "MAKER", StrBr & "b", ""), False)(1))
         Assert.Equal("P031", FnMsgCodes(New OM_BranchCreation().FnFetchFrmDB(FnCrReq("M", "MAKER", StrBr & "none", ""), False)(1)))
+    End Sub
+
+    <Fact>
+    Public Sub ApprovalClearsThePendingBranchOfAScreenNamedApartFromItsMenu()
+        Call New OM_BranchCreation().FnSetToDB(FnCrReq("NC", "MAKER", StrBr & "c", StrScr:="SCR_BR"), "false")
+        Assert.Equal("P003", FnMsgCodes(New OM_BranchCreation().FnSetToDB(FnCrReq("A", "CHECKER", StrBr & "c", StrScr:="SCR_BR"), "false")(1)))
+        Assert.Equal(0L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrBr & "c"))
     End Sub
 End Class

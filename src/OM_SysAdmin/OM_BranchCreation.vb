@@ -220,8 +220,9 @@ Public Class OM_BranchCreation
             strTblName = dsRtn.Tables(0).TableName
             StrDispFld = dsRtn.Tables(0).Rows(0).Item("BranchID")
             tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
+            objtxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.eReadCommitted)
 
-            _ParentMnuId = objBSyGen.FnRtnEntColValue(ColnEntVar, "evScrId")
+            _ParentMnuId = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strCrtdBy = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrId")
 
             If strOPRTN = "NC" Or strOPRTN = "GC" Then
@@ -245,7 +246,7 @@ Public Class OM_BranchCreation
 
                 ' The pending-approval record is inserted only when the lookup returns "0". This
                 ' keeps a second pending entry for the same menu and BranchID from being written
-                ' on a repeated save. No pending record is written when evScrId is empty.
+                ' on a repeated save. No pending record is written when evMnuId is empty.
                 If _ParentMnuId <> "" Then
                     Ret = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMnVal, StrOprBrId)
                     If Ret(0) = "0" Then
@@ -255,17 +256,17 @@ Public Class OM_BranchCreation
 
                 objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, dsdraft, strerrmsg, _ScrXmlSchema)
 
-                ' Both outcomes return status "-1". The outcome is told apart only by the message:
-                ' P020 text when the DAL returns "-1", otherwise P006 text under code P020, after
-                ' the rollback.
+                ' A successful create returns status "-1" with P020 text. Otherwise status "0" is
+                ' returned with P006 text under code P020, and the transaction is rolled back when
+                ' the method ends.
                 strLclRet = objDAL.FunBranchCreation(xmlstr, strUnqID, dsdraft)
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P020", strlang, "MSG"))
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P020", "Process", objTDll.FNReadResource("P006", strlang, "MSG"))
-                    objtxn.FuncRollbackTransaction(strUnqID)
+                    StrCommitFld = "0"
                 End If
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
@@ -286,7 +287,7 @@ Public Class OM_BranchCreation
                 strScrChangXML = objTDll.FnDSToXML(ds)
                 ' The pending record is written whatever FuncCRT_smodUser returned. StrRet is
                 ' replaced by FnInsertUnAuth's array here, and only element 1 is overwritten next.
-                StrRet = objuna.FnInsertUnAuth(strUnqID, strScrID, strScrMnVal, StrBrId, "", strCrtdBy, strLgDt, strScrChangXML)
+                StrRet = objuna.FnInsertUnAuth(strUnqID, StrMnuId, strScrMnVal, StrBrId, "", strCrtdBy, strLgDt, strScrChangXML)
 
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
@@ -317,11 +318,12 @@ Public Class OM_BranchCreation
             Return StRetLcl
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to "-1" at the start of this method and never changed in it. So
-            ' this Finally always takes the commit branch, including after the early Return
-            ' statements and after the rollback call in the create path.
+            ' StrCommitFld is set to "-1" at the start of this method and set to "0" when the
+            ' create fails or an exception is thrown. Otherwise this Finally takes the commit
+            ' branch, including after the early Return statements.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
@@ -454,19 +456,19 @@ Public Class OM_BranchCreation
 
                 strLclRet = objuna.FnGETUnAuth(strUnqID, strPKID)
 
-                dss = objTDll.FnXMLToDS(strLclRet(1))
-                ' The pending record comes back as XML whose first row's first column is itself
-                ' the XML of the saved screen dataset, so it is decoded twice. This parse runs
-                ' before the status check, so a failed lookup still has to return parseable XML.
-                dsnew = objTDll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
-
                 If strLclRet(0) = "-1" Then
+                    dss = objTDll.FnXMLToDS(strLclRet(1))
+                    ' The pending record comes back as XML whose first row's first column is itself
+                    ' the XML of the saved screen dataset, so it is decoded twice. This parse runs
+                    ' only after the lookup reports success.
+                    dsnew = objTDll.FnXMLToDS(dss.Tables(0).Rows(0).Item(0))
                     dsRtn = objTheDll.FnXMLToDS(strLclRet(1))
                     dsRtn = objTheDll.FnXMLToDS(dsRtn.Tables(0).Rows(0).Item(0))
+                Else
+                    dsnew = dsRtn
                 End If
-                ' The reply is built from the pending copy in dsnew with status forced to -1. The
-                ' values decoded into dsRtn above are not what is returned.
-                strLclRet(0) = -1
+                ' The reply is built from the pending copy in dsnew, or from the incoming screen
+                ' when the lookup fails, and keeps the lookup status.
                 strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsnew, strerrmsg)
                 Return strLclRet
             ElseIf strOPRTN = "V" Then  'For Authorise
@@ -483,10 +485,10 @@ Public Class OM_BranchCreation
                     dsRtn.Tables("TBLCONTROL").Rows(0).Item("TBAType") = dsAdd.Tables("Table").Rows(0).Item("TBAType")
                     dsRtn.Tables("TBLCONTROL").Rows(0).Item("BrManager") = dsAdd.Tables("Table").Rows(0).Item("BrManager")
                     dsRtn.Tables("TBLCONTROL").Rows(0).Item("Designation") = dsAdd.Tables("Table").Rows(0).Item("Designation")
-                    ' Task rows for the date fields are written with IsNewDataRow True, so ds must
+                    ' Task rows for the date fields are written with IsNewDataRow True, so dsRtn must
                     ' already contain a TBLOMTASK table.
-                    FnTaskGroup(ds, "TTDBusnsDt", "n", "y", "y", "n", "n", Nothing, True)
-                    FnTaskGroup(ds, "TTDCBSMigDate", "n", "y", "y", "n", "n", Nothing, True)
+                    FnTaskGroup(dsRtn, "TTDBusnsDt", "n", "y", "y", "n", "n", Nothing, True)
+                    FnTaskGroup(dsRtn, "TTDCBSMigDate", "n", "y", "y", "n", "n", Nothing, True)
                     StrAddRet = objadd.FuncFetchAddDetail(strUnqID, svBrId, "Bran")
                     If StrAddRet(0) = "-1" Then
                         dsAdd = New DataSet
@@ -536,10 +538,9 @@ Public Class OM_BranchCreation
             'OutPut Dataset
             StrBrId = ds.Tables(0).Rows(0).Item("BrId")
             strPKID = ds.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
-            ' The pending-record key is BrId and CusID joined with a pipe. For example, BrId 101
-            ' and CusID 5 give "101|5". It must match the key format used when the record was
-            ' stored.
-            strScrMnVal = ds.Tables(0).Rows(0).Item("BrId") & "|" & ds.Tables(0).Rows(0).Item("CusID")
+            ' The pending-record key is the BranchID value. It must match the key format used
+            ' when the record was stored.
+            strScrMnVal = ds.Tables(0).Rows(0).Item("BranchID")
             strTblName = ds.Tables(0).TableName
 
             ds.Tables("TBLCONTROL").Rows(0).Item("ScrMVal") = strScrMnVal
@@ -1117,7 +1118,7 @@ Public Class OM_BranchCreation
                     t = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx)
                     ' Both branches return the Value column from the first row of the parsed XML,
                     ' which must contain that table and row.
-                    Return objTDll.FnXMLToDS(strRestartOn).Tables(0).Rows(0).Item("Value")
+                    Return objTDll.FnXMLToDS(t).Tables(0).Rows(0).Item("Value")
                 Else
                     t = .GetNextValue(strUnqID, Purpose, strlocation)
                     Return objTDll.FnXMLToDS(t).Tables(0).Rows(0).Item("Value")
