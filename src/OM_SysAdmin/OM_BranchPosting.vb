@@ -115,7 +115,7 @@ Public Class OM_BranchPosting
 
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = dsScr.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + dsScr.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = dsScr.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + dsScr.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -129,6 +129,8 @@ Public Class OM_BranchPosting
                     Return StrRet
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -211,24 +213,33 @@ Public Class OM_BranchPosting
                     ElseIf Ret(0) = "5" Then
                         strMsgId = "P007"
                     End If
+                    If Ret(0) <> "1" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgId, "PROCESS", objTheDll.FNReadResource(strMsgId, strLang, "MSG"), "")
 
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.dalIsoLatest)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strPurpose, strPurposeDt, strBrName, strTotRows, strTotAmount, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strPurpose, strPurposeDt, strBrName, strTotRows, strTotAmount, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
                     If StrRet(0) = "-1" Then
                         objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Dscr, StrErrMsg)
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -402,6 +413,8 @@ Public Class OM_BranchPosting
             End If
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
