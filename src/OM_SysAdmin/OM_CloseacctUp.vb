@@ -93,7 +93,7 @@ Public Class OM_CloseacctUp
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -110,14 +110,17 @@ Public Class OM_CloseacctUp
 
                     StrRet(0) = "-1"
 
+                    objDATxn.FuncCloseConnection(strUnqID)
 
                     Return StrRet
 
 
             End Select
+            objDATxn.FuncCloseConnection(strUnqID)
 
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         End Try
     End Function
 
@@ -178,12 +181,14 @@ Public Class OM_CloseacctUp
                             ro = StrRet(1)
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P023", "PROCESS", "Apporved", "")
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
+                            objDATxn.FuncCloseConnection(strUnqID)
                             Return StrRet
                         Else
                             [Error] = "V082"
                         End If
 
                     Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
                         If str(0) = "2" Then
                             [Error] = "P003"
                         ElseIf str(0) = "3" Then
@@ -204,7 +209,11 @@ Public Class OM_CloseacctUp
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
 
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Pur, value, filepath, totrows, dupval, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Pur, value, filepath, totrows, dupval, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
 
                     If StrRet(0) = "-1" Then
 
@@ -219,13 +228,14 @@ Public Class OM_CloseacctUp
                         objDATxn.FuncRollbackTransaction(strUnqID)
 
 
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
 
                     End If
             End Select
 
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
 
+            objDATxn.FuncCloseConnection(strUnqID)
             Return StrRet
 
 
@@ -233,7 +243,7 @@ Public Class OM_CloseacctUp
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
             objDATxn.FuncCloseConnection(strUnqID)
-            Exit Function
+            Throw
         End Try
     End Function
 
@@ -279,6 +289,7 @@ Public Class OM_CloseacctUp
                     StrLclRet(0) = "0"
                     StrLclRet(1) = StrErrMsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
+                    objDATxn.FuncCloseConnection(strUnqID)
                     Return StrLclRet
                 Else
                     strreturn = objdal.FnValidationchk(strscreenxml, strUnqID)
@@ -384,11 +395,12 @@ Public Class OM_CloseacctUp
 
             End If
 
+            objDATxn.FuncCloseConnection(strUnqID)
             Return strreturn
 
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
-            Exit Function
+            Throw
         End Try
 
 
