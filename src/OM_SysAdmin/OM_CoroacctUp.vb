@@ -95,7 +95,7 @@ Namespace OM_SysAdmin
                 strscreenxml = objTheDll.FnDSToXML(ds)
                 strscreenxml = Replace(strscreenxml, "&gt;", ">")
                 strscreenxml = Replace(strscreenxml, "&lt;", "<")
-                strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0)("FilePath")
+                strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
                 Select Case strOPRTN
                     Case "U"
@@ -114,6 +114,8 @@ Namespace OM_SysAdmin
                 End Select
 
             Catch Ex As Exception
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
@@ -173,6 +175,8 @@ Namespace OM_SysAdmin
                             End If
                             strErrCode = "V082"
                         Else
+                            objDATxn.FuncCommitTransaction(strUnqID)
+                            TxnFlag = False
                             If Str2(0) = "2" Then
                                 strErrCode = "P003"
                             Else
@@ -195,7 +199,11 @@ Namespace OM_SysAdmin
                         objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.udtSerializable)
                         StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
 
-                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, date1, Id, totaldays, strFilPath, strOPRTN)
+                        If StrLclRet(0) = "-1" Then
+                            StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, date1, Id, totaldays, strFilPath, strOPRTN)
+                        Else
+                            StrRet = StrLclRet
+                        End If
 
                         If StrRet(0) = "-1" Then
                             objDATxn.FuncCommitTransaction(strUnqID)
@@ -204,7 +212,7 @@ Namespace OM_SysAdmin
 
                             objDATxn.FuncRollbackTransaction(strUnqID)
 
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                         End If
                 End Select
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
@@ -212,6 +220,8 @@ Namespace OM_SysAdmin
 
             Catch Ex As Exception
                 objDATxn.FuncRollbackTransaction(strUnqID)
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
 
@@ -355,6 +365,8 @@ Namespace OM_SysAdmin
                 FnCallFrmUIEvent = strreturn
 
             Catch Ex As Exception
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
