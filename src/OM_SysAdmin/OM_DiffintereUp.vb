@@ -106,7 +106,7 @@ Public Class OM_DiffintereUp
 
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = ScrData.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ScrData.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = ScrData.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ScrData.Tables("SAM_tPurpose").Rows(0)("DPurpose")
             Select Case strOPRTN
                 Case "U"
                     strPkid = ScrData.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
@@ -123,6 +123,8 @@ Public Class OM_DiffintereUp
 
 
         Catch ex As Exception
+            Throw
+        Finally
             Call objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -203,6 +205,7 @@ Public Class OM_DiffintereUp
                         Case "5"
                             strscrmval = "P007"
                     End Select
+                    If StrDisp(0) <> "1" Then Call objDATxn.FuncCommitTransaction(strUnqID)
 
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strscrmval, "PROCESS", objTheDll.FNReadResource(strscrmval, strLang, "MSG"), "")
 
@@ -211,7 +214,11 @@ Public Class OM_DiffintereUp
 
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
 
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, StrPurpose, strIntroDt, Strrefnum1, Strintro, AutoNum, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, StrPurpose, strIntroDt, Strrefnum1, Strintro, AutoNum, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
 
 
                     If StrRet(0) = "-1" Then
@@ -221,7 +228,7 @@ Public Class OM_DiffintereUp
                     Else
                         Call objDATxn.FuncRollbackTransaction(strUnqID)
 
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
             End Select
 
@@ -231,9 +238,9 @@ Public Class OM_DiffintereUp
             Return StrRet
         Catch ex As Exception
             Call objDATxn.FuncRollbackTransaction(strUnqID)
-
+            Throw
+        Finally
             Call objDATxn.FuncCloseConnection(strUnqID)
-
         End Try
     End Function
     ''' <summary>
@@ -372,8 +379,9 @@ Public Class OM_DiffintereUp
             Return strreturn
 
         Catch ex As Exception
+            Throw
+        Finally
             Call objDATxn.FuncCloseConnection(strUnqID)
-
         End Try
     End Function
 
