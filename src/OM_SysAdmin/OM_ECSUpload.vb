@@ -91,7 +91,7 @@ Public Class OM_ECSUpload
             strscreenxml = objTheDll.FnDSToXML(dsObj1)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = dsObj1.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + dsObj1.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = dsObj1.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + dsObj1.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -105,6 +105,8 @@ Public Class OM_ECSUpload
                     Return StrRet
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -157,6 +159,8 @@ Public Class OM_ECSUpload
                             StrMsg = "V082"
                         End If
                     Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                        TxnFlag = False
                         If Str_temp(0) = "2" Then
                             StrMsg = "P003"
                         ElseIf Str_temp(0) = "3" Then
@@ -173,13 +177,17 @@ Public Class OM_ECSUpload
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, Valuedt, DPurpose, Totrows, Totamt, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, Valuedt, DPurpose, Totrows, Totamt, strOPRTN)
+                    Else
+                        StrRet(0) = StrLclRet(0)
+                    End If
                     If StrRet(0) = ("-1") Then
                         objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
 
             End Select
@@ -187,6 +195,8 @@ Public Class OM_ECSUpload
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -251,7 +261,7 @@ Public Class OM_ECSUpload
                             If dsobj2.Tables(0).Rows(i)("Consumercode") = "0" Then
                                 temp = "Upload Transaction is not approved"
                                 s = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(temp, objTheDll.FNReadResource("V002", strLang, "MSG"))
-                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "Pending", temp, "")
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "Pending", s, "")
                                 StrLclRet(0) = "-2"
                             End If
                             s2.Close()
@@ -292,6 +302,8 @@ Public Class OM_ECSUpload
             End If
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
