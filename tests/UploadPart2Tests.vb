@@ -131,4 +131,40 @@ Public Class UploadPart2Tests
         Assert.Equal("P020", FnUploadApprove(Function() New OM_FutureMarkingUpld(), "M_FUTMRK", "FUTMRK", "fm", FnRows("Acctid", "MarkAmt", "S1", "S2")))
         Assert.Equal(2L, FnPosted("SAM_tFutMrkUpldDtl", "fm"))
     End Sub
+
+    <Fact>
+    Public Sub TwoApprovalsKeepTheFirstAndTheSecondPostsTheBatch()
+        Dim StrMnu As String = "M_TWO" & StrRun
+        Dim LstPosted As New List(Of Long)
+        FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"", ""MnuName"", ""ApprvLvls"", ""IsHistory"") VALUES ($1, 'Two approvals', 2, 'N') ON CONFLICT DO NOTHING", StrMnu)
+        For Each objCase In {(FnOM:=CType(Function() New OM_NachUpload(), Func(Of Object)), StrPur:="NACH", StrRows:=FnRows("Umrn", "Amount", "T1" & StrRun), StrTbl:="SAM_tNachUpldDtl"),
+                             (Function() New OM_FAUpload(), "FA", FnRows("AssetId", "Amount", "T1"), "SAM_tFAUpldDtl"), (Function() New OM_NHBClaim(), "NHB", FnRows("Acctid", "ClaimAmt", "T1"), "SAM_tNHBClaimUpldDtl"),
+                             (Function() New OM_LSWant(), "LSWANT", FnRows("Acctid", "Amount", "T1"), "SAM_tLSWantUpldDtl"), (Function() New OM_HighEdu(), "HIGHEDU", FnRows("GLHeadId", "Amount", "GL1"), "SAM_tHighEduUpldDtl"),
+                             (Function() New OM_Micrupload(), "MICR", FnRows("GLHeadId", "Amount", "GL5"), "SAM_tMicrUpldDtl"), (Function() New OM_EduCess(), "", FnRows("GLHeadId", "Amount", "GL100"), "SAM_tCessUpldDtl"),
+                             (Function() New OM_FutureMarkingUpld(), "FUTMRK", FnRows("Acctid", "MarkAmt", "S1"), "SAM_tFutMrkUpldDtl")}
+            Dim StrFile As String = "two" & objCase.StrTbl
+            FnUi(objCase.FnOM(), FnUpReq(StrMnu, objCase.StrPur, StrFile, objCase.StrRows, "U", "MAKER"), "BTNBtnUpload")
+            Assert.Equal("P003", FnMsgCodes(objCase.FnOM().FnSetToDB(FnUpReq(StrMnu, objCase.StrPur, StrFile, "", "A", "FIRST"), False)(1)))
+            Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection("FIRSTS_UP12" & StrRun)
+            objCase.FnOM().FnSetToDB(FnUpReq(StrMnu, objCase.StrPur, StrFile, "", "A", "CHECKER"), False)
+            LstPosted.Add(FnPosted(objCase.StrTbl, StrFile))
+        Next
+        Assert.Equal({1L, 1L, 1L, 1L, 1L, 1L, 1L, 1L}, LstPosted)
+    End Sub
+
+    <Fact>
+    Public Sub FutureMarkingApprovalOfABatchThatPostsNothingFailsAndKeepsItPending()
+        FnUi(New OM_FutureMarkingUpld(), FnUpReq("M_FUTMRK", "FUTMRK", "fe", "", "U", "MAKER"), "BTNBtnUpload")
+        Dim StrRet() As String = New OM_FutureMarkingUpld().FnSetToDB(FnUpReq("M_FUTMRK", "FUTMRK", "fe", "", "A", "CHECKER"), False)
+        Assert.Equal({"0", "V082"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal(1L, FnPending("FUTMRK|fe"))
+    End Sub
+
+    <Fact>
+    Public Sub MicrFetchFindsThePendingBatchByItsFileNameNotThePath()
+        FnUi(New OM_Micrupload(), FnUpReq("M_MICR", "MICR", "mf", FnRows("GLHeadId", "Amount", "GL5"), "U", "MAKER"), "BTNBtnUpload")
+        Dim StrPKID As String = CStr(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", "mf" & StrRun))
+        Dim StrReq As String = FnUpReq("M_MICR", "MICR", "mf", "", "U", "CHECKER", StrPKID).Replace("<FilePath>mf" & StrRun, "<FilePath>C:\upload\mf" & StrRun & ".txt")
+        Assert.Contains("<evRecStatus>U</evRecStatus>", New OM_Micrupload().FnFetchFrmDB(StrReq)(1))
+    End Sub
 End Class

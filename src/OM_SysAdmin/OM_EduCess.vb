@@ -93,7 +93,7 @@ Namespace OM_SysAdmin
                 strscreenxml = Replace(strscreenxml, "&gt;", ">")
                 strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-                strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("FilePath")
+                strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
                 Select Case strOPRTN
                     Case "U"
@@ -107,6 +107,8 @@ Namespace OM_SysAdmin
                         Return StrRet
                 End Select
             Catch ex As Exception
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
@@ -169,6 +171,9 @@ Namespace OM_SysAdmin
                         ElseIf strtmpoutxml(0) = "5" Then
                             strtmpMsgId = "P007"
                         End If
+                        If strtmpoutxml(0) <> "1" Then
+                            objDATxn.FuncCommitTransaction(strUnqID)
+                        End If
 
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strtmpMsgId, "PROCESS", objTheDll.FNReadResource(strtmpMsgId, strLang, "MSG"))
 
@@ -190,6 +195,8 @@ Namespace OM_SysAdmin
                 Return StrRet
             Catch ex As Exception
                 objDATxn.FuncRollbackTransaction(strUnqID)
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
@@ -287,6 +294,8 @@ Namespace OM_SysAdmin
                 End If
                 Return strreturn
             Catch ex As Exception
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
