@@ -65,7 +65,7 @@ Public Class OM_FAUpload
             strscreenxml = objTheDll.FnDSToXML(dsScrData)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = dsScrData.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + dsScrData.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = dsScrData.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + dsScrData.Tables("SAM_tPurpose").Rows(0)("DPurpose")
             Select Case strOPRTN
                 Case "U"
                     strPkid = dsScrData.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
@@ -79,6 +79,8 @@ Public Class OM_FAUpload
                 Case Else
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -139,6 +141,7 @@ Public Class OM_FAUpload
                     ElseIf retarry(0) = "5" Then
                         StrMsgId = "P007"
                     End If
+                    If retarry(0) <> "1" Then objDATxn.FuncCommitTransaction(strUnqID)
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objTheDll.FNReadResource(StrMsgId, strLang, "MSG"))
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID)
@@ -149,15 +152,16 @@ Public Class OM_FAUpload
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"))
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"))
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"))
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsScrData, StrErrMsg)
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
-            Exit Function
         End Try
     End Function
     '-------------------------------------------------------------------
@@ -256,6 +260,8 @@ Public Class OM_FAUpload
             End If
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -455,6 +461,7 @@ Public Class OM_FAUpload
     Public Function FnValidationFilepath(ByVal filepath As String)
         objDATxn.FuncCreateConnection(strUnqID, strConn)
         StrRet = objdal.FnFilepathValidation(strUnqID, filepath)
+        objDATxn.FuncCloseConnection(strUnqID)
         Return StrRet(0)
     End Function
 
