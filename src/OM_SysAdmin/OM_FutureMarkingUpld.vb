@@ -72,7 +72,7 @@ Public Class OM_FutureMarkingUpld
             strscreenxml = objTheDll.FnDSToXML(dsScrVal)  'Getting the Screen xml
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = dsScrVal.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + dsScrVal.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = dsScrVal.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + dsScrVal.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -93,6 +93,8 @@ Public Class OM_FutureMarkingUpld
 
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -156,7 +158,6 @@ Public Class OM_FutureMarkingUpld
 
                     If str(0) = "1" Then ''Returned by FnApprove 
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, purpose, ValueDate, dpurpose, totrows, totamt, strOPRTN)
-                        StrRet(0) = "-1"
                         If StrRet(0) = "-1" Then
 
                             StrRetLcl = objuna.FnDeleteUnAuth(strUnqID, strMnuID, strScrMVal, StrOprBrId)
@@ -173,7 +174,7 @@ Public Class OM_FutureMarkingUpld
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, strscrval, StrErrMsg)
                             Return StrRet
                         Else
-                            strmsgid = "P020"
+                            strmsgid = "V082"
                         End If
 
                     ElseIf str(0) = "2" Then
@@ -188,6 +189,7 @@ Public Class OM_FutureMarkingUpld
                     ElseIf str(0) = "5" Then
                         strmsgid = "P007"
                     End If
+                    If str(0) <> "1" Then objDATxn.FuncCommitTransaction(strUnqID)
 
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strmsgid, "PROCESS", objTheDll.FNReadResource(strmsgid, strLang))
 
@@ -210,6 +212,8 @@ Public Class OM_FutureMarkingUpld
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -376,6 +380,8 @@ Public Class OM_FutureMarkingUpld
             Return strreturn
 
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
