@@ -67,7 +67,7 @@ Public Class OM_HighEdu
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
 
             Select Case strOPRTN
 
@@ -85,6 +85,8 @@ Public Class OM_HighEdu
 
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -144,6 +146,9 @@ Public Class OM_HighEdu
                     ElseIf str(0) = "5" Then
                         StrMsgId = "P007"
                     End If
+                    If str(0) <> "1" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objTheDll.FNReadResource(StrMsgId, strLang, "MSG"), "")
                 Case Is = "R"
                     objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
@@ -154,7 +159,7 @@ Public Class OM_HighEdu
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
             End Select
 
@@ -162,6 +167,8 @@ Public Class OM_HighEdu
             FnSetToDB = StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -262,6 +269,8 @@ Public Class OM_HighEdu
             End Select
             FnCallFrmUIEvent = strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
 
         End Try
