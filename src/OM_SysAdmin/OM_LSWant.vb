@@ -72,7 +72,7 @@ Public Class OM_LSWant
             strscreenxml = objTheDll.FnDSToXML(dsScrData)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = (dsScrData.Tables("SAM_tPurpose").Rows(0)("Purpose") & "|" & dsScrData.Tables("SAM_tPurpose").Rows(0)("FilePath"))
+            strScrMVal = (dsScrData.Tables("SAM_tPurpose").Rows(0)("Purpose") & "|" & dsScrData.Tables("SAM_tPurpose").Rows(0)("DPurpose"))
             Select Case strOPRTN
                 Case "U"
                     strPkid = dsScrData.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
@@ -86,6 +86,8 @@ Public Class OM_LSWant
                     Return StrRet
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -139,6 +141,9 @@ Public Class OM_LSWant
                     ElseIf StrRetUnAuth(0) = "5" Then
                         StrMsgId = "P007"
                     End If
+                    If StrRetUnAuth(0) <> "1" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objTheDll.FNReadResource(StrMsgId, strLang, "MSG"), "")
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.RepeatableRead)
@@ -149,13 +154,15 @@ Public Class OM_LSWant
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsScrData, StrErrMsg)
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -259,6 +266,8 @@ Public Class OM_LSWant
             End If
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -280,7 +289,7 @@ Public Class OM_LSWant
             strChkRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsScrData, StrErrMsg)
             Return strChkRet
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Private Function FnGetAutoNum(ByVal strUnqID As String, ByVal strPurpose As String, ByVal strBrID As String)
@@ -424,6 +433,7 @@ Public Class OM_LSWant
 
         objDATxn.FuncCreateConnection(strUnqID, strConn)
         StrRet = objdal.FnFilepathValidation(strUnqID, filepath, BrId)
+        objDATxn.FuncCloseConnection(strUnqID)
 
         Return StrRet(0)
     End Function
