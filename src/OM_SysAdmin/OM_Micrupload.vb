@@ -72,7 +72,7 @@ Public Class OM_Micrupload
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-            strScrMVal = dsXML.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = dsXML.Tables("SAM_tPurpose").Rows(0)("DPurpose")
             Select Case strOPRTN
                 Case Is = "U"
                     strPkid = dsXML.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
@@ -82,13 +82,16 @@ Public Class OM_Micrupload
                     objsys.FnReturnRecStatusEnt(strUnqID, strLang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, StrOprBrId, "N", "N")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsun, StrErrMsg)
                     StrRet(0) = "-1"
+                    objDATxn.FuncCloseConnection(strUnqID)
                     Return StrRet
 
             End Select
+            objDATxn.FuncCloseConnection(strUnqID)
 
         Catch ex As Exception
             'CLOSE CONNECTION
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
 
         End Try
     End Function
@@ -133,6 +136,7 @@ Public Class OM_Micrupload
                             MsgId = "V082"
                         End If
                     ElseIf StrList_2(0) = "2" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
                         MsgId = "P003"
                     ElseIf StrList_2(0) = "3" Then
                         MsgId = "P009"
@@ -141,6 +145,7 @@ Public Class OM_Micrupload
                     ElseIf StrList_2(0) = "5" Then
                         MsgId = "P007"
                     End If
+                    If StrList_2(0) <> "1" AndAlso StrList_2(0) <> "2" Then objDATxn.FuncRollbackTransaction(strUnqID)
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, MsgId, "PROCESS", objTheDll.FNReadResource(MsgId, strLang, "MSG"))
                 Case Is = "R"
                     objDATxn.FuncBeginTransaction(strUnqID, IsolationLevel.ReadCommitted)
@@ -151,14 +156,16 @@ Public Class OM_Micrupload
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"))
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"))
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"))
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsXML, StrErrMsg)
+            objDATxn.FuncCloseConnection(strUnqID)
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         End Try
     End Function
 
@@ -250,10 +257,12 @@ Public Class OM_Micrupload
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsXML, StrErrMsg)
             End If
 
+            objDATxn.FuncCloseConnection(strUnqID)
             Return strreturn
 
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         End Try
     End Function
     Public Function FnDeleteFrmDB(ByVal strXML As String, Optional ByVal AllowOverride As Boolean = False)
