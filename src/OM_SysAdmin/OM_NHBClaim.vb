@@ -109,7 +109,7 @@ Namespace OM_SysAdmin
                 strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
                 'Concating the Values to check in unauthorization table
-                strScrMVal = DsSp.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + DsSp.Tables("SAM_tPurpose").Rows(0)("FilePath")
+                strScrMVal = DsSp.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + DsSp.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
                 Select Case strOPRTN
                     Case "U"
@@ -126,10 +126,13 @@ Namespace OM_SysAdmin
                         'Setting the Updating Detials value in Xml format
                         StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsun, StrErrMsg)
                         StrRet(0) = "-1"
+                        objDATxn.FuncCloseConnection(strUnqID)
                         Return StrRet
                 End Select
+                objDATxn.FuncCloseConnection(strUnqID)
             Catch ex As Exception
                 objDATxn.FuncCloseConnection(strUnqID)
+                Throw
             End Try
         End Function
         Public Function FnSetToDB(ByVal XMLStr As String, ByVal AllowOverride As String) As String()
@@ -189,6 +192,7 @@ Namespace OM_SysAdmin
                                 strl = StrRet(1)
                                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P023", "PROCESS", "Approved", "")
                                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
+                                objDATxn.FuncCloseConnection(strUnqID)
                                 Return StrRet
                             Else
                                 StrMsgCode = "V082"
@@ -202,6 +206,7 @@ Namespace OM_SysAdmin
                         ElseIf StrApprRet(0) = "5" Then
                             StrMsgCode = "P007"
                         End If
+                        If StrApprRet(0) <> "1" Then objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgCode, "PROCESS", objTheDll.FNReadResource(StrMsgCode, strLang, "MSG"), "")
 
                     Case "R"
@@ -214,15 +219,17 @@ Namespace OM_SysAdmin
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                         Else
                             objDATxn.FuncRollbackTransaction(strUnqID)
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                         End If
                 End Select
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
                 'End
+                objDATxn.FuncCloseConnection(strUnqID)
                 Return StrRet
             Catch ex As Exception
                 objDATxn.FuncRollbackTransaction(strUnqID)
                 objDATxn.FuncCloseConnection(strUnqID)
+                Throw
             End Try
         End Function
         Public Function FnCallFrmUIEvent(ByVal xmlstr As String, ByVal ctrlname As String, ByVal Eventname As String, ByVal filnm As String, Optional ByVal AllowOverride As Boolean = False)
@@ -261,6 +268,7 @@ Namespace OM_SysAdmin
                             'setting the error message to dataset
                             StrLclRet(1) = StrErrMsg
                             StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
+                            objDATxn.FuncCloseConnection(strUnqID)
                             Return (StrLclRet)
                         End If
 
@@ -330,9 +338,11 @@ Namespace OM_SysAdmin
                         strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsSp, StrErrMsg)
 
                 End Select
+                objDATxn.FuncCloseConnection(strUnqID)
                 Return strreturn
             Catch ex As Exception
                 objDATxn.FuncCloseConnection(strUnqID)
+                Throw
             End Try
         End Function
         Public Function FnDeleteFrmDB(ByVal strXML As String, Optional ByVal AllowOverride As Boolean = False)
@@ -500,6 +510,7 @@ Namespace OM_SysAdmin
             objDATxn.FuncCreateConnection(strUnqID, strConn)
             StrRet = objdal.FnFilepathValidation(strUnqID, filepath)
             strRecCount = StrRet(0)
+            objDATxn.FuncCloseConnection(strUnqID)
             Return strRecCount
         End Function
 
