@@ -94,7 +94,7 @@ Public Class OM_NachUpload
             strscreenxml = objTheDll.FnDSToXML(ds)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + ds.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
             Select Case strOPRTN
                 Case Is = "U"
@@ -105,12 +105,15 @@ Public Class OM_NachUpload
                     objsys.FnReturnRecStatusEnt(strUnqID, strLang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, StrOprBrId, "N", "N")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsun, StrErrMsg)
                     StrRet(0) = "-1"
+                    objDATxn.FuncCloseConnection(strUnqID)
                     Return StrRet
 
             End Select
+            objDATxn.FuncCloseConnection(strUnqID)
 
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
 
         End Try
     End Function
@@ -160,6 +163,7 @@ Public Class OM_NachUpload
                             strtblname = StrRet(1)
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P023", "PROCESS", StrMsgId, "")
                             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
+                            objDATxn.FuncCloseConnection(strUnqID)
                             Return StrRet
                         Else
                             StrCode = "V082"
@@ -173,6 +177,7 @@ Public Class OM_NachUpload
                     ElseIf GetData(0) = "5" Then
                         StrCode = "P007"
                     End If
+                    If GetData(0) <> "1" Then objDATxn.FuncCommitTransaction(strUnqID)
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrCode, "PROCESS", objTheDll.FNReadResource(StrCode, strLang, "MSG"), "")
 
                 Case Is = "R"
@@ -184,16 +189,18 @@ Public Class OM_NachUpload
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
 
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
+            objDATxn.FuncCloseConnection(strUnqID)
             Return StrRet
 
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         End Try
     End Function
     Public Function FnCallFrmUIEvent(ByVal xmlstr As String, ByVal ctrlname As String, ByVal Eventname As String, ByVal filnm As String, Optional ByVal AllowOverride As Boolean = False)
@@ -230,6 +237,7 @@ Public Class OM_NachUpload
                     StrLclRet(0) = "0"
                     StrLclRet(1) = StrErrMsg
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
+                    objDATxn.FuncCloseConnection(strUnqID)
                     Return StrLclRet
                 End If
                 strreturn = objdal.FnValidationchk(strscreenxml, strUnqID)
@@ -287,9 +295,11 @@ Public Class OM_NachUpload
                 End If
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             End If
+            objDATxn.FuncCloseConnection(strUnqID)
             Return strreturn
         Catch ex As Exception
             objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         End Try
     End Function
     Public Function FnDeleteFrmDB(ByVal strXML As String, Optional ByVal AllowOverride As Boolean = False)
