@@ -89,7 +89,7 @@ Namespace OM_SysAdmin
                 strscreenxml = Replace(strscreenxml, "&gt;", ">")
                 strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-                strScrMVal = DSet.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + DSet.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+                strScrMVal = DSet.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + DSet.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
 
                 Select Case strOPRTN
                     Case "U"
@@ -104,6 +104,8 @@ Namespace OM_SysAdmin
                         Return StrRet
                 End Select
             Catch Ex As Exception
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
@@ -142,6 +144,7 @@ Namespace OM_SysAdmin
                         objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.RepeatableRead)
 
                         Ret = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                        StrRet(0) = Ret(0)
 
                         If Ret(0) = "1" Then
                             StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, strEffDate, strshtdes, strTotRows, strTotAmt, strOPRTN)
@@ -155,7 +158,7 @@ Namespace OM_SysAdmin
                             End If
                             If StrRet(0) = "-1" Then
                                 RetStr = StrRet(1)
-                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P023", "PROCESS", StrMsg)
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P023", "PROCESS", clsXMLMessage.FnAssgnMsgParam(RetStr, objTheDll.FNReadResource("P023", strLang)))
                                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSet, StrErrMsg)
                                 Return StrRet
                             Else
@@ -171,6 +174,7 @@ Namespace OM_SysAdmin
                         ElseIf Ret(0) = "5" Then
                             strValdet = "P007"
                         End If
+                        If Ret(0) <> "1" Then objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strValdet, "PROCESS", objTheDll.FNReadResource(strValdet, strLang))
 
                     Case "R"
@@ -184,7 +188,7 @@ Namespace OM_SysAdmin
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang))
                         Else
                             objDATxn.FuncRollbackTransaction(strUnqID)
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang))
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang))
                         End If
                 End Select
 
@@ -195,6 +199,8 @@ Namespace OM_SysAdmin
             Catch Ex As Exception
 
                 objDATxn.FuncRollbackTransaction(strUnqID)
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
@@ -279,6 +285,7 @@ Namespace OM_SysAdmin
 
                 If ctrlname = "BTNBtnUpload" Then
                     StrDispFld = ""
+                    objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.RepeatableRead)
 
                     If _ParentMnuId <> "" Then
                         strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
@@ -298,11 +305,18 @@ Namespace OM_SysAdmin
                         strreturn = objuna.FnInsertUnAuth(strUnqID, strMnuID, strScrMVal, StrOprBrId, StrDispFld, strUsrID, strDtTime, strscreenxml)
                         If strreturn(0) <> "-1" Then StrCommitFld = "0"
                     End If
+                    If StrCommitFld = "0" Then
+                        objDATxn.FuncRollbackTransaction(strUnqID)
+                    Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSet, StrErrMsg)
 
                 End If
                 Return strreturn
             Catch ex As Exception
+                Throw
+            Finally
                 objDATxn.FuncCloseConnection(strUnqID)
             End Try
         End Function
