@@ -114,7 +114,7 @@ Namespace OM_SysAdmin
                 ' markup and not entities.
                 strscreenxml = Replace(strscreenxml, "&gt;", ">")
                 strscreenxml = Replace(strscreenxml, "&lt;", "<")
-                strScrMVal = CStr(DsetValues.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + DsetValues.Tables("SAM_tPurpose").Rows(0).Item("FilePath"))
+                strScrMVal = CStr(DsetValues.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + DsetValues.Tables("SAM_tPurpose").Rows(0).Item("DPurpose"))
                 ' Only operation "U" is handled. Any other tag falls through, and the function
                 ' returns Nothing.
                 Select Case strOPRTN
@@ -132,11 +132,14 @@ Namespace OM_SysAdmin
                         ' "-1" is the success code across this class. Element 1 carries the screen
                         ' XML back.
                         StrRet(0) = "-1"
+                        objDATxn.FuncCloseConnection(strUnqID)
                         Return StrRet
                 End Select
-            Catch ex As Exception
-                ' The exception is not rethrown, so callers get Nothing and no error.
                 objDATxn.FuncCloseConnection(strUnqID)
+            Catch ex As Exception
+                ' The connection is closed and the exception is passed on to the caller.
+                objDATxn.FuncCloseConnection(strUnqID)
+                Throw
             End Try
         End Function
 
@@ -178,6 +181,7 @@ Namespace OM_SysAdmin
                         ' back together.
                         objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.Quamelix_xSerializable)
                         ReturnAUth = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, (strDtTime))
+                        StrRet(0) = ReturnAUth(0)
 
 
                         ' Only code "1" writes the header row. Codes 2 to 5 only choose which
@@ -215,6 +219,9 @@ Namespace OM_SysAdmin
                             StrMsgId = "P007"
 
                         End If
+                        If ReturnAUth(0) <> "1" Then
+                            objDATxn.FuncCommitTransaction(strUnqID)
+                        End If
 
                         ' Runs for every approval outcome. StrMsgId is a field, so a code outside
                         ' 1 to 5 reuses the ID it last held.
@@ -236,20 +243,22 @@ Namespace OM_SysAdmin
                         Else
 
                             objDATxn.FuncRollbackTransaction(strUnqID)
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                         End If
 
 
                 End Select
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsetValues, StrErrMsg)
 
+                objDATxn.FuncCloseConnection(strUnqID)
                 Return StrRet
             Catch ex As Exception
 
-                ' The exception is not rethrown. The caller receives Nothing after the rollback
+                ' The exception is passed on to the caller after the rollback
                 ' and close.
                 objDATxn.FuncRollbackTransaction(strUnqID)
                 objDATxn.FuncCloseConnection(strUnqID)
+                Throw
 
             End Try
         End Function
@@ -291,6 +300,7 @@ Namespace OM_SysAdmin
                         StrLclRet(0) = "0"
                         StrLclRet(1) = StrErrMsg
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSetvalues, StrErrMsg)
+                        objDATxn.FuncCloseConnection(strUnqID)
                         Return StrLclRet
 
                     End If
@@ -353,6 +363,7 @@ Namespace OM_SysAdmin
                 ' This XML has not had the angle-bracket replacement done in the View branch.
                 If ctrlname = "BTNBtnUpload" Then
                     StrDispFld = ""
+                    objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.RepeatableRead)
 
                     ' An empty parent menu ID means this screen is sent on its own. The caller
                     ' sets it through ParentMnuId.
@@ -396,13 +407,20 @@ Namespace OM_SysAdmin
                         End If
 
                     End If
+                    If StrMsg = "0" Then
+                        objDATxn.FuncRollbackTransaction(strUnqID)
+                    Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSetvalues, StrErrMsg)
 
                 End If
+                objDATxn.FuncCloseConnection(strUnqID)
                 Return (strreturn)
 
             Catch ex As Exception
                 objDATxn.FuncCloseConnection(strUnqID)
+                Throw
             End Try
 
 
