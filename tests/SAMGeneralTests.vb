@@ -38,6 +38,13 @@ Public Class SAMGeneralTests
     End Sub
 
     <Fact>
+    Public Sub AChangeOnAMenuWithoutApprovalIsStoredApprovedAndNotAwaitingApproval()
+        FnSet("NC", "MAKER", StrCode & "e", StrMnu:="M_GENERAL_AUTO")
+        Assert.Equal("P001", FnMsgCodes(FnSet("MC", "MAKER", StrCode & "e", "Name titles", "M_GENERAL_AUTO")(1)))
+        Assert.Equal({"Y", "N", "Name titles"}, {FnGen("Approve", StrCode & "e"), FnGen("SendToEdit", StrCode & "e"), FnGen("DCode", StrCode & "e")})
+    End Sub
+
+    <Fact>
     Public Sub ATakenCodeARejectAndDeletesFollowTheApprovalState()
         FnSet("NC", "MAKER", StrCode & "b")
         Assert.Equal("V023", FnMsgCodes(New OM_SAM_General().FnFetchFrmDB(FnGenReq("N", "MAKER", StrCode & "b"), False)(1)))

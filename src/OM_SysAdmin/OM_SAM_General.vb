@@ -560,11 +560,11 @@ Public Class OM_SAM_General
 
                 strRetvalues = objUnAuth.FnChkApprv(strUnqID, strMnuID)
 
-                ' Both paths set SENDTOEDIT to "Y" and record the modifier; only APPROVE differs.
+                ' Both paths record the modifier; APPROVE and SENDTOEDIT differ.
                 If strRetvalues(0) = "0" Then
                     'No approval process
                     FnAssignToDS(dsTemp, "APPROVE", "Y")
-                    FnAssignToDS(dsTemp, "SENDTOEDIT", "Y")
+                    FnAssignToDS(dsTemp, "SENDTOEDIT", "N")
                     FnAssignToDS(dsTemp, "REJECT", "N")
                     FnAssignToDS(dsTemp, "LSTMODDT", strLogDt)
                     FnAssignToDS(dsTemp, "LSTMODBY", strUsrID)
@@ -710,6 +710,8 @@ Public Class OM_SAM_General
                         Else
                             strErrCode = "Err014"
                         End If
+                    Else
+                        strErrCode = "Err014"
                     End If
                 ElseIf strRetval(0) = "2" Then
                     strErrCode = "P014"
@@ -837,12 +839,14 @@ Public Class OM_SAM_General
 
             If strReturnval(0) = "-1" Then
                 objTxn.FuncCommitTransaction(strUnqID)
+                strTxnFlg = "N"
                 'Upload Successfull. Draft Updated successfully.
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P005", "PROCESS", objTTDepr.FNReadResource("P005", strLang, "MSG"), "")
 
                 strReturnval(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
             Else
                 objTxn.FuncRollbackTransaction(strUnqID)
+                strTxnFlg = "N"
                 'Error occurred while saving Draft to Database. Please consult administrator"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P026", "Error", objTTDepr.FNReadResource("P026", strLang, "MSG"), "")
                 strReturnval(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
@@ -1206,7 +1210,7 @@ Public Class OM_SAM_General
                         If strReturnVal(0) = "-1" Then
                             dsHiedStatus = New DataSet
 
-                            strReturnDs = objdal.Func_SAM_sGeneralStat(strUnqID, dsOM.Tables("SAM_tGeneral").Rows(0).Item("BrID"))
+                            strReturnDs = objdal.Func_SAM_sGeneralStat(strUnqID, dsOM.Tables("SAM_tGeneral").Rows(0).Item("Code"))
                             If strReturnDs(0) <> "0" Then
                                 dsHiedStatus = objTTDepr.FnXMLToDS(strReturnDs(1), "")
                                 If dsHiedStatus.Tables.Count > 0 Then
