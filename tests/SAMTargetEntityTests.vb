@@ -41,6 +41,16 @@ Public Class SAMTargetEntityTests
     End Sub
 
     <Fact>
+    Public Sub ADraftAndAStoredTargetAreAnsweredWithTheLoginBranch()
+        FnSet("NF", "MAKER", StrTgt & "e")
+        Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrTgt & "e"))
+        Assert.Contains("<OprBrID>HO01</OprBrID>", New OM_SAM_TargetEntity().FnFetchFrmDB(FnTgtReq("G", "MAKER", "", StrPKID:=StrPKID), "false")(1))
+        FnSet("NC", "MAKER", StrTgt & "f")
+        FnSet("A", "CHECKER", StrTgt & "f")
+        Assert.Contains("<OprBrID>HO01</OprBrID>", New OM_SAM_TargetEntity().FnFetchFrmDB(FnTgtReq("V", "MAKER", StrTgt & "f"), "false")(1))
+    End Sub
+
+    <Fact>
     Public Sub ADraftIsSavedAndFetchedBack()
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", StrTgt & "d")(1)))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrTgt & "d"))

@@ -772,6 +772,8 @@ Public Class OM_SAM_TargetEntity
                 ElseIf strRetVal_ApprvTargetEnt(0) = "5" Then
                     varv_source_code_desc = "P008"
                     strRetVal_ApprvTargetEnt(0) = "-1"
+                Else
+                    varv_source_code_desc = "Err014"
                 End If
 
             End If
@@ -986,6 +988,7 @@ Public Class OM_SAM_TargetEntity
                         dtReturnEntityDtl.TableName = "SAM_tTargetEnt"
                         dsOM.Tables.Add(dtReturnEntityDtl)
                         objDALBSy.FnReturnRecStatusEnt(strUnqID, strlang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, stroprbrid, "Y", "N")
+                        dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrID") = stroprbrid
                         StrRetValFetchHDU(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
 
                     Else
@@ -996,12 +999,13 @@ Public Class OM_SAM_TargetEntity
                 End If
             End If
 
+            dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrID") = stroprbrid
+
             If StrRetValFetchHDU(0) <> "-1" Then
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "Validation", objTTDepr.FNReadResource("V017", strlang, "MSG"), "")
                 StrRetValFetchHDU(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
             End If
 
-            dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrID") = stroprbrid
             Return StrRetValFetchHDU
 
         Catch
@@ -1067,6 +1071,7 @@ Public Class OM_SAM_TargetEntity
                             ' The request's HDU_PK_ID is put back, so a later save updates the
                             ' same draft or unauthorised entry instead of creating a new one.
                             dsOM.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID") = strKeyID
+                            dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrID") = stroprbrid
                             StrRetVal_ChkRtnDS(0) = "-1"
 
                             objDALBSy.FnReturnRecStatusEnt(strUnqID, strlang, strMnuID, strScrMVal, ColnEntVar, strOPRTN, stroprbrid, "N", "N")
@@ -1137,13 +1142,13 @@ Public Class OM_SAM_TargetEntity
 
                 ' Copies of the control tables are taken because dsOM is rebuilt from the database
                 ' row below and would lose them.
-                dtReturnEntityDtl = dsOM.Tables("SAM_tTargetEnt").Copy()
-                dtControl = dsOM.Tables("TBLCONTROL").Copy()
-                dtControlDef = dsOM.Tables("TBLCONTROLDEF").Copy()
-
                 stroprbrid = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBrId")
 
                 dsOM.Tables("TBLCONTROL").Rows(0).Item("OprBrID") = stroprbrid
+
+                dtReturnEntityDtl = dsOM.Tables("SAM_tTargetEnt").Copy()
+                dtControl = dsOM.Tables("TBLCONTROL").Copy()
+                dtControlDef = dsOM.Tables("TBLCONTROLDEF").Copy()
 
 
                 strBrID = dsOM.Tables("SAM_tTargetEnt").Rows(0).Item("BrId")
