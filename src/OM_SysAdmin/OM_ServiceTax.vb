@@ -103,7 +103,7 @@ Public Class OM_ServiceTax
             strscreenxml = objTheDll.FnDSToXML(StrScrData)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = StrScrData.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = StrScrData.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -118,6 +118,8 @@ Public Class OM_ServiceTax
             End Select
 
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -165,6 +167,7 @@ Public Class OM_ServiceTax
                     Call objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)
 
                     strApprRet = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                    StrRet(0) = strApprRet(0)
 
                     If strApprRet(0) = "1" Then
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strbusnsdt, Purpose, TotRows, Totamt, TotDrAmt, strOPRTN)
@@ -194,6 +197,10 @@ Public Class OM_ServiceTax
                         strMsgCd = "P007"
                     End If
 
+                    If strApprRet(0) <> "1" Then
+                        Call objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
+
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strMsgCd, "PROCESS", objTheDll.FNReadResource(strMsgCd, strLang, "MSG"), "")
 
                 Case "R"
@@ -212,7 +219,7 @@ Public Class OM_ServiceTax
 
                         Call objDATxn.FuncRollbackTransaction(strUnqID)
 
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
 
                     End If
 
@@ -223,6 +230,8 @@ Public Class OM_ServiceTax
 
         Catch ex As Exception
             Call objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -306,6 +315,7 @@ Public Class OM_ServiceTax
 
             If ctrlname = "BTNBtnUpload" Then
                 StrDispFld = ""
+                Call objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)
                 If Not _ParentMnuId = "" Then
                     strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
                     If strreturn(0) = "0" Then
@@ -330,12 +340,19 @@ Public Class OM_ServiceTax
                         strUpldStat = "0"
                     End If
                 End If
+                If strUpldStat = "0" Then
+                    Call objDATxn.FuncRollbackTransaction(strUnqID)
+                Else
+                    Call objDATxn.FuncCommitTransaction(strUnqID)
+                End If
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, StrScrData, StrErrMsg)
             End If
 
             Return strreturn
 
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
