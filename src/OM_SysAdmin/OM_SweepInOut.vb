@@ -104,7 +104,7 @@ Public Class OM_SweepInOut
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-            strScrMVal = Ds.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = Ds.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
             Select Case strOPRTN
                 Case "U"
                     strPkid = Ds.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
@@ -118,6 +118,8 @@ Public Class OM_SweepInOut
                     Return StrRet
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -154,6 +156,7 @@ Public Class OM_SweepInOut
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
 
                     strReturn = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                    StrRet(0) = strReturn(0)
                     If strReturn(0) = "1" Then
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strbusnsdt, strEntPurpose, strfinalSelRetValue, strDetlSelRetValue, strHdrSelRetValue, strOPRTN)
                         If StrRet(0) = "-1" Then
@@ -179,6 +182,9 @@ Public Class OM_SweepInOut
                     ElseIf strReturn(0) = "5" Then
                         strErrCode = "P007"
                     End If
+                    If strReturn(0) <> "1" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strErrCode, "PROCESS", objTheDll.FNReadResource(strErrCode, strLang, "MSG"), "")
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
@@ -190,7 +196,7 @@ Public Class OM_SweepInOut
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
 
             End Select
@@ -198,6 +204,8 @@ Public Class OM_SweepInOut
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -264,6 +272,7 @@ Public Class OM_SweepInOut
                 Case "BTNBtnUpload"
 
                     StrDispFld = ""
+                    objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     If Not (_ParentMnuId = "") Then
                         strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
                         If strreturn(0) = "0" Then
@@ -288,11 +297,17 @@ Public Class OM_SweepInOut
                             strret = "0"
                         End If
                     End If
+                    If strret = "0" Then
+                        objDATxn.FuncRollbackTransaction(strUnqID)
+                    Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, Ds, StrErrMsg)
             End Select
             Return strreturn
         Catch ex As Exception
-
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
