@@ -82,7 +82,7 @@ Public Class OM_TDSDeposit
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = ds.Tables("SAM_tPurpose").Rows(0)("DPurpose")
 
             Select Case strOPRTN
                 Case "U"
@@ -96,6 +96,8 @@ Public Class OM_TDSDeposit
                     Return StrRet
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -124,6 +126,7 @@ Public Class OM_TDSDeposit
                 Case "A"
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)
                     struna = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                    StrRet(0) = struna(0)
                     If struna(0) = "1" Then
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strbusnsdt, strEffDt, strAppDt, strNumparties, strSnglPartyAmt, strOPRTN)
                         If StrRet(0) = "-1" Then
@@ -140,6 +143,7 @@ Public Class OM_TDSDeposit
                             msgid = "V082"
                         End If
                     Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
                         If struna(0) = "2" Then
                             msgid = "P003"
                         ElseIf struna(0) = "3" Then
@@ -160,13 +164,15 @@ Public Class OM_TDSDeposit
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -240,6 +246,7 @@ Public Class OM_TDSDeposit
             End If
             If ctrlname = "BTNBtnUpload" Then
                 StrDispFld = ""
+                objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)
                 If Not _ParentMnuId = "" Then
                     strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
                     If strreturn(0) = "0" Then
@@ -264,11 +271,18 @@ Public Class OM_TDSDeposit
                         strchk = "0"
                     End If
                 End If
+                If strchk = "0" Then
+                    objDATxn.FuncRollbackTransaction(strUnqID)
+                Else
+                    objDATxn.FuncCommitTransaction(strUnqID)
+                End If
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
                 
             End If
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
