@@ -110,7 +110,7 @@ Public Class OM_TDSOthers
             strscreenxml = objTheDll.FnDSToXML(DSSetDB)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = DSSetDB.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = DSSetDB.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
             Select Case strOPRTN
                 Case "U"
                     strPkid = DSSetDB.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
@@ -125,6 +125,8 @@ Public Class OM_TDSOthers
 
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -162,6 +164,7 @@ Public Class OM_TDSOthers
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     Dim UnAuth() As String
                     UnAuth = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                    StrRet(0) = UnAuth(0)
                     If UnAuth(0) = "1" Then
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strbusnsdt, Purpose, Totrows, Totamt, TotDrAmt, strOPRTN)
                         If StrRet(0) = "-1" Then
@@ -187,6 +190,9 @@ Public Class OM_TDSOthers
                     ElseIf UnAuth(0) = "5" Then
                         strLclMsgId = "P007"
                     End If
+                    If UnAuth(0) <> "1" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strLclMsgId, "PROCESS", objTheDll.FNReadResource(strLclMsgId, strLang, "MSG"), "")
 
                 Case "R"
@@ -199,7 +205,7 @@ Public Class OM_TDSOthers
 
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
 
             End Select
@@ -207,6 +213,8 @@ Public Class OM_TDSOthers
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
 
@@ -267,6 +275,7 @@ Public Class OM_TDSOthers
             If ctrlname = "BTNBtnUpload" Then
                 'code added for adding unauthorization
                 StrDispFld = ""
+                objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                 If Not _ParentMnuId = "" Then
                     strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
                     If strreturn(0) = "0" Then
@@ -294,11 +303,18 @@ Public Class OM_TDSOthers
                     End If
                 End If
                 'code completed for adding unauthorization
+                If StrUnAuthFlg = "0" Then
+                    objDATxn.FuncRollbackTransaction(strUnqID)
+                Else
+                    objDATxn.FuncCommitTransaction(strUnqID)
+                End If
 
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSSetDB, StrErrMsg)
             End If
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
