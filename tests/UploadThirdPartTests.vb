@@ -86,6 +86,20 @@ Public Class UploadThirdPartTests
     End Sub
 
     <Theory>
+    <InlineData("ROI")> <InlineData("REFIN")> <InlineData("TKOVR")> <InlineData("STAX")> <InlineData("TDSDEP")> <InlineData("TDSOTH")> <InlineData("SWEEP")>
+    Public Sub OnAMenuOfTwoLevelsTheFirstApprovalIsKeptAndEndsItsTransaction(ByVal StrName As String)
+        Dim objScr() As Object = FnScreen(StrName)
+        objScr(1) = "M2L" & StrName & StrRun
+        FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"", ""ApprvLvls"") VALUES ($1, 2)", objScr(1))
+        FnUi(objScr, FnUpReq(objScr, "l", objScr(4), "", "MAKER"), "BTNBtnUpload")
+        Dim StrRet() As String = objScr(0).FnSetToDB(FnUpReq(objScr, "l", "", "A", "CHECKER"), False)
+        Assert.Equal({"2", "P003"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.False(New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection("CHECKERS13" & StrRun))
+        Assert.Equal("-1", CStr(objScr(0).FnSetToDB(FnUpReq(objScr, "l", "", "A", "CHECKER2"), False)(0)))
+        Assert.Equal(2L, CLng(FnSql("SELECT count(*) FROM """ & objScr(7) & """ JOIN ""SAM_tUpldHdr"" USING (""BatchNo"") WHERE ""FileName"" = $1 AND ""ApprvdBy"" = 'CHECKER2'", FnDPurpose(objScr, "l"))))
+    End Sub
+
+    <Theory>
     <InlineData("ROI")> <InlineData("REFIN")> <InlineData("TKOVR")> <InlineData("RECON")> <InlineData("STAX")> <InlineData("TDSDEP")> <InlineData("TDSOTH")> <InlineData("SWEEP")>
     Public Sub ViewWritesTheRowsItsChecksRefuse(ByVal StrName As String)
         Dim objScr() As Object = FnScreen(StrName)

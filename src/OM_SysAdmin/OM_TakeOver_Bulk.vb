@@ -140,7 +140,7 @@ Public Class OM_TakeOver_Bulk
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
 
-            strScrMVal = dsMst.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + dsMst.Tables("SAM_tPurpose").Rows(0).Item("FilePath")
+            strScrMVal = dsMst.Tables("SAM_tPurpose").Rows(0).Item("Purpose") + "|" + dsMst.Tables("SAM_tPurpose").Rows(0).Item("DPurpose")
             Select Case strOPRTN
                 Case "U"
                     strPkid = dsMst.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
@@ -161,6 +161,8 @@ Public Class OM_TakeOver_Bulk
                     Return StrRet
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -206,6 +208,7 @@ Public Class OM_TakeOver_Bulk
                     objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
                     Dim arr() As String
                     arr = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                    StrRet(0) = arr(0)
                     If arr(0) = "1" Then
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, strValueDt, strDesc, strTotRows, strAuth, strOPRTN)
                         If StrRet(0) = "-1" Then
@@ -238,6 +241,9 @@ Public Class OM_TakeOver_Bulk
                     ElseIf arr(0) = "5" Then
                         strVal = "P007" 'Row already Approved
                     End If
+                    If arr(0) <> "1" Then
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strVal, "PROCESS", objTheDll.FNReadResource(strVal, strLang, "MSG"), "")
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
@@ -248,7 +254,7 @@ Public Class OM_TakeOver_Bulk
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
 
             End Select
@@ -256,8 +262,9 @@ Public Class OM_TakeOver_Bulk
             Return StrRet
         Catch ex As Exception
             objDATxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
-            Exit Function
         End Try
     End Function
 #End Region
@@ -348,6 +355,7 @@ Public Class OM_TakeOver_Bulk
             If ctrlname = "BTNBtnUpload" Then
                 Dim BtnDetail As String
                 StrDispFld = ""
+                objDATxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
                 If _ParentMnuId <> "" Then
                     strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
                     If strreturn(0) = "0" Then
@@ -372,12 +380,19 @@ Public Class OM_TakeOver_Bulk
                         BtnDetail = "0"
                     End If
                 End If
+                If BtnDetail = "0" Then
+                    objDATxn.FuncRollbackTransaction(strUnqID)
+                Else
+                    objDATxn.FuncCommitTransaction(strUnqID)
+                End If
                 strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsMst, StrErrMsg)
 
             End If
 
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
