@@ -25,6 +25,16 @@ Public Class UserCreationTests
     End Sub
 
     <Fact>
+    Public Sub AUserIDAlreadyTakenOrAJoinBeforeEighteenIsRefusedAndNotQueued()
+        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Taken')", "U" & StrEmp & "d")
+        Dim StrRet() As String = FnSet("NC", "MAKER", StrEmp & "d")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal(0L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrEmp & "d"))
+        Assert.Contains("Date Of Birth Invalid", FnSet("NC", "MAKER", StrEmp & "e", StrDOB:="2002-12-15")(1))
+        Assert.Null(FnSql("SELECT ""EmpId"" FROM ""SAM_tUsrEmp"" WHERE ""EmpId"" = $1", StrEmp & "e"))
+    End Sub
+
+    <Fact>
     Public Sub AChangeIsMarkedAndItsApprovalAppliesItToTheUser()
         FnSet("NC", "MAKER", StrEmp & "c")
         Assert.Equal("P001", FnMsgCodes(FnSet("MC", "MAKER", StrEmp & "c", "Anita R Rao")(1)))

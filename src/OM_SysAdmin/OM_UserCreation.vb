@@ -199,6 +199,7 @@ Public Class OM_UserCreation
             strTblName = dsRtn.Tables(0).TableName
             StrDispFld = CStr(dsRtn.Tables(0).Rows(0).Item("EmpID"))
             tranmode1 = objtxn.FuncCreateConnection(strUnqID, strconn)
+            objtxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
 
             ' evOprtnTag picks the branch. "NC" and "GC" create a record and queue it, "MC"
             ' modifies and queues, and "A" approves and clears the queue entry.
@@ -208,9 +209,11 @@ Public Class OM_UserCreation
                 strXmlOld1 = objTDll.FnDSToXML(dsRtn)
 
                 ' A non-empty result means the employee ID is already on file. The early Return
-                ' still runs the Finally, which commits and closes the connection.
+                ' still runs the Finally, which rolls back and closes the connection.
                 strLocal = objDAL.FuncCRT_sCheckEmpId(strUnqID, strPK, AllowOverride)
                 If strLocal <> "" Then
+                    StrRet(0) = "0"
+                    StrCommitFld = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P031", "Error", "Employee ID Already Exist", "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     Return StrRet
@@ -224,12 +227,12 @@ Public Class OM_UserCreation
                 dteBirthDate = CDate(dsRtn.Tables(0).Rows(0).Item("EmpDOB"))
                 dteJoinDate = CDate(dsRtn.Tables(0).Rows(0).Item("EmpDOJ"))
 
-                ' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not
-                ' completed years. A person born in December of year 1 who joins in January of
-                ' year 19 scores 18 and passes, though only 17 years and one month old. Only a
-                ' result below 18 is rejected, so a join date before the birth date, which gives a
-                ' negative count, is rejected too.
-                If DateDiff(DateInterval.Year, CDate(dteBirthDate), CDate(dteJoinDate)) < 18 Then
+                ' DateAdd moves the birth date forward by eighteen calendar years, and a join date
+                ' before that is rejected, so only completed years count. A join date before the
+                ' birth date is rejected too.
+                If DateAdd(DateInterval.Year, 18, dteBirthDate) > dteJoinDate Then
+                    StrRet(0) = "0"
+                    StrCommitFld = "0"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P031", "Error", "Date Of Birth Invalid", "")
                     StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                     Return StrRet
@@ -241,9 +244,9 @@ Public Class OM_UserCreation
 
                 strLclRet = objDAL.FunCRT_sInterest_Concession(strXmlOld1, strUnqID, DsParam)
 
-                ' Both outcomes report status "-1" and the same P006 message. The only difference
-                ' is whether the create work is committed or rolled back before the change is
-                ' queued for approval.
+                ' A successful create is committed, reports the P006 message and is queued for
+                ' approval. A failed one is rolled back and returned with a failure status and
+                ' the E001 message, and nothing is queued.
                 If strLclRet(0) = "-1" Then
                     StrRet(0) = "-1"
 
@@ -251,10 +254,13 @@ Public Class OM_UserCreation
 
                     objtxn.FuncCommitTransaction(strUnqID)
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
 
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "validation", objTDll.FNReadResource("E001", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(strUnqID)
+                    StrCommitFld = "0"
+                    StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                    Return StrRet
                 End If
 
                 ' The queued XML is built from ds, which holds the request as FnAssgnEvToStr
@@ -263,7 +269,7 @@ Public Class OM_UserCreation
                 ' StrRet is replaced by the queue insert's result, so the status returned from
                 ' this branch is that of FnInsertUnAuth, not of the create call above. Element 1
                 ' is then overwritten with the screen XML.
-                StrRet = objuna.FnInsertUnAuth(strUnqID, strScrID, strScrMnVal, StrBrId, "", strCrtdBy, sToChkDt, strScrChangXML)
+                StrRet = objuna.FnInsertUnAuth(strUnqID, StrMnuId, strScrMnVal, StrBrId, "", strCrtdBy, sToChkDt, strScrChangXML)
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
 
@@ -283,7 +289,7 @@ Public Class OM_UserCreation
                 strScrChangXML = objTDll.FnDSToXML(ds)
                 ' As in the creation branch, the status returned is the queue insert's, so
                 ' strLclRet from the modify call is not what the caller sees.
-                StrRet = objuna.FnInsertUnAuth(strUnqID, strScrID, strScrMnVal, StrBrId, "", strCrtdBy, sToChkDt, strScrChangXML)
+                StrRet = objuna.FnInsertUnAuth(strUnqID, StrMnuId, strScrMnVal, StrBrId, "", strCrtdBy, sToChkDt, strScrChangXML)
 
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
                 Return StrRet
@@ -315,11 +321,12 @@ Public Class OM_UserCreation
             Return strLclRet
 
         Catch ex As Exception
+            StrCommitFld = "0"
             Throw
         Finally
-            ' StrCommitFld is set to "-1" at the top of FnSetToDB and nothing in this method
-            ' changes it. This Finally therefore always commits, after every Return and after a
-            ' rethrown exception, whatever the branch already committed or rolled back.
+            ' StrCommitFld is set to "-1" at the top of FnSetToDB and to "0" by a rejected or
+            ' failed request and by an exception. This Finally therefore commits successful work
+            ' and rolls back the rest.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
@@ -440,9 +447,13 @@ Public Class OM_UserCreation
                 ' The unauthorised record holds the saved screen XML as text in the first cell of
                 ' its first table, which is why it is parsed twice.
                 strLclRet = objuna.FnGETUnAuth(strUnqID, strPKID)
+                If strLclRet(0) <> "-1" Then
+                    strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                    Return strLclRet
+                End If
                 dss = objTDll.FnXMLToDS(strLclRet(1))
-                ' dsnew is parsed before the status in strLclRet(0) is checked, and the returned
-                ' XML is built from dsnew. The dsRtn reassigned below does not reach the caller.
+                ' The returned XML is built from dsnew. The dsRtn reassigned below does not
+                ' reach the caller.
                 dsnew = objTDll.FnXMLToDS((dss.Tables(0).Rows(0).Item(0)))
 
                 If strLclRet(0) = "-1" Then
@@ -1048,7 +1059,7 @@ Public Class OM_UserCreation
                     .InitializeSeqProperties(strUnqID, Purpose, 1, 1, "", "", CStr(1), "", "", "", "", 0)
 
                     strXmlOut = .GetNextValue(strUnqID, Purpose, strPrefx, strSuffx, "")
-                    Return ((objTDll.FnXMLToDS(strNewSeq)).Tables(0).Rows(0).Item("Value"))
+                    Return ((objTDll.FnXMLToDS(strXmlOut)).Tables(0).Rows(0).Item("Value"))
                 Else
                     ' For an existing sequence, strlocation is passed where the first branch
                     ' passes the prefix and suffix.
@@ -1242,10 +1253,10 @@ Public Class OM_UserCreation
                 Next
             Else
                 If Not ItmVal = "" Then
-                    ' An existing column is written only in row inti, the class-level loop
-                    ' counter, not in every row. The row that gets the value depends on the last
-                    ' loop that used inti on this instance.
-                    DSet.Tables(TblNumber).Rows(inti).Item(ItmName) = ItmVal.ToString
+                    ' An existing column is written in every row, as a new one is.
+                    For i = 0 To DSet.Tables(TblNumber).Rows.Count - 1
+                        DSet.Tables(TblNumber).Rows(i).Item(ItmName) = ItmVal.ToString
+                    Next
                 End If
             End If
 
