@@ -59,4 +59,12 @@ Public Class CTransferMappingTests
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_A_CTransferMapping_Add().FnDeleteFrmDB(FnCtReq("D", "MAKER", StrOp), "false")(1)))
         Assert.Equal("", FnMapping(StrOp))
     End Sub
+
+    <Fact>
+    Public Sub ANewMappingWaitsOnceAndAnUnknownOneIsNotDeleted()
+        Dim StrOp As String = "CP" & StrRun
+        Assert.Equal("P006", FnSet("NC", "MAKER", StrOp))
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrOp)))
+        Assert.Equal("0", New WELNONO.SAM.OM.OM_A_CTransferMapping_Add().FnDeleteFrmDB(FnCtReq("D", "MAKER", "CNO" & StrRun), "false")(0))
+    End Sub
 End Class

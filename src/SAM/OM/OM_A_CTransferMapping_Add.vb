@@ -322,8 +322,8 @@ Namespace SAM.OM
                 Dim StrOprId As String
                 Dim ObjSetBL As New BL_A_CTransferMapping_Add
                 ' ErrorFlag lives on the instance, so it is reset on every call. FnInsert sets it
-                ' to 1 when the DAL insert returns "0", and the check below then rolls back
-                ' instead of committing.
+                ' to 1 when the DAL or unauthorized insert fails, and the check below then rolls
+                ' back instead of committing.
                 ErrorFlag = 0
                 XMLString = strXml
                 ' This parses into the class fields Detailds and HeaderCol, not locals. FnInsert,
@@ -353,7 +353,8 @@ Namespace SAM.OM
                 ' Every branch below writes inside this read-committed transaction. The draft,
                 ' unauthorized-store and main-table changes are committed or rolled back together.
                 ObjDB.FuncBeginTransaction(UniqueId, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.IsolationLevel_ReadCommitted)
-                ' The default status is "-1". Only the early-return checks switch it to "0".
+                ' The default status is "-1". The early-return checks and a failed insert switch
+                ' it to "0".
                 ReturnString(0) = "-1"
 
                 ObjSetBL.ScrXmlCaption = _ScrXmlCaption
@@ -371,12 +372,17 @@ Namespace SAM.OM
                     If ReturnString(0) = "-1" Then
                         ReturnString(0) = "0"
                         strerrmsg = ReturnString(1)
-                        ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
+                        ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Detailds, strerrmsg)
                         Return ReturnString
                     End If
                     FnInsert(strXml)
-                    ReturnString(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                    If ErrorFlag = 0 Then
+                        ReturnString(0) = "-1"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                    Else
+                        ReturnString(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", StrLang, "MSG"), "")
+                    End If
                 ElseIf Operation = "MC" Then
                     '>> Check the Operation ID which is already Deleted or Not
                     ReturnString = ObjSetBL.FnChkOperationID(UniqueId, StrOprId, strerrmsg, StrLang)
@@ -394,14 +400,19 @@ Namespace SAM.OM
                     ReturnString(0) = "-1"
                 ElseIf Operation = "GC" Then
                     FnDraftConfirm(strXml)
-                    ReturnString(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                    If ErrorFlag = 0 Then
+                        ReturnString(0) = "-1"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                    Else
+                        ReturnString(0) = "0"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", StrLang, "MSG"), "")
+                    End If
                 ElseIf Operation = "NF" Then
                     FnInsertDraft()
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
                 ElseIf Operation = "GF" Then
                     FnUpdateDraft()
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
                 ElseIf Operation = "R" Then
                     FnReject()
                 ElseIf Operation = "A" Then
@@ -419,6 +430,7 @@ Namespace SAM.OM
             Catch ex As Exception
                 ' Any exception inside the branches rolls back the whole transaction.
                 ObjDB.FuncRollbackTransaction(UniqueId)
+                Throw
             Finally
                 ObjDB.FuncCloseConnection(UniqueId)
             End Try
@@ -464,7 +476,9 @@ Namespace SAM.OM
                 If strReturnVal(0) = "-1" Then 'Unauth record available and deleted
                     ' This runs after the unauthorized rows are removed and inside the same
                     ' transaction. A failure here rolls both back.
-                    ObjDal.FnDelete(UniqueId, StrTrfMapngIDId)
+                    strReturnVal = ObjDal.FnDelete(UniqueId, StrTrfMapngIDId)
+                End If
+                If strReturnVal(0) = "-1" Then
                     strReturnVal(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", StrLang, "MSG"), "")
                     strReturnVal(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
@@ -474,7 +488,11 @@ Namespace SAM.OM
                     strReturnVal(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
                 End If
 
-                ObjDB.FuncCommitTransaction(UniqueId)
+                If strReturnVal(0) = "-1" Then
+                    ObjDB.FuncCommitTransaction(UniqueId)
+                Else
+                    ObjDB.FuncRollbackTransaction(UniqueId)
+                End If
                 Return (strReturnVal)
             Catch ex As Exception
                 ObjDB.FuncRollbackTransaction(UniqueId)
@@ -577,9 +595,7 @@ Namespace SAM.OM
                     ErrorFlag = 1
                 Else
                     If PBXOpr_HDR_Array(0) <> "0" Then
-                        ' The first unauthorized entry is keyed by screen id. Those below are
-                        ' keyed by menu id.
-                        objAuth.FnInsertUnAuth(UniqueId, StrScrId, PkColvalue, StrBrId, "", StrCtdDt, StrCtdBy, StrCrValue)
+                        ' The unauthorized entries below are keyed by menu id.
                         ' With a parent menu set, the existing unauthorized record for this key is
                         ' looked up first.
                         If _ParentMnuId <> "" Then
@@ -587,23 +603,26 @@ Namespace SAM.OM
                             If strFetcedAry(0) = "0" Then
                                 strFetcedAry = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, PkColvalue, StrBrId, "", StrCtdBy, StrCtdDt, StrCrValue)
                                 If strFetcedAry(0) = "-1" Then
-                                    strFetcedAry = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, PkColvalue, StrBrId, "", StrCtdBy, StrCtdDt, StrCrValue)
                                     If strFetcedAry(0) <> "-1" Then
                                         ERetunVal = "0"
+                                        ErrorFlag = 1
                                     End If
                                 Else
                                     ERetunVal = "0"
+                                    ErrorFlag = 1
                                 End If
                             Else
                                 strFetcedAry = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, PkColvalue, StrBrId, "", StrCtdBy, StrCtdDt, StrCrValue)
                                 If strFetcedAry(0) <> "-1" Then
                                     ERetunVal = "0"
+                                    ErrorFlag = 1
                                 End If
                             End If
                         Else
                             strFetcedAry = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, PkColvalue, StrBrId, "", StrCtdBy, StrCtdDt, StrCrValue)
                             If strFetcedAry(0) <> "-1" Then
                                 ERetunVal = "0"
+                                ErrorFlag = 1
                             End If
                         End If
                     End If
