@@ -70,4 +70,14 @@ Public Class BusinessOperationsMasterTests
         Assert.Equal("P002", FnMsgCodes(New OM_BusinessOperationsMaster().FnDeleteFrmDB(FnOprReq("D", "MAKER", StrOp & "e"))(1)))
         Assert.Null(FnOprtn("OprtnId", StrOp & "e"))
     End Sub
+
+    <Fact>
+    Public Sub AnApprovalStoresThePendingChangeNotTheCheckersScreen()
+        FnSet("NC", "MAKER", StrOp & "f")
+        FnSet("A", "CHECKER", StrOp & "f")
+        FnSet("MC", "MAKER", StrOp & "f", "Loan repayments")
+        Assert.Equal("P003", FnSet("A", "CHECKER", StrOp & "f"))
+        Assert.Equal("Loan repayments", FnOprtn("OprtnName", StrOp & "f"))
+        Assert.Equal("0", New OM_BusinessOperationsMaster().FnDeleteFrmDB(FnOprReq("D", "MAKER", StrOp & "none"))(0))
+    End Sub
 End Class

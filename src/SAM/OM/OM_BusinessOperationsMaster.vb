@@ -273,7 +273,7 @@ Namespace SAM.OM
                     ''Perform validations
                     If StrLclRet(0) = "-1" Then
 
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objTDll.FNReadResource("P005", "en-US", "MSG"), "")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objTDll.FNReadResource("P005", strlang, "MSG"), "")
                         StrLclRet(1) = strerrmsg
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         StrLclRet(0) = "-1"
@@ -308,7 +308,9 @@ Namespace SAM.OM
                     StrLclRet = objuna.FnReject(struniqueid, strmenuid, strScrMnVal, strBranch)
                     stredit = "R"
                     strhist = "N"
-                    StrLclRet = objdal.FuncSAM_sBusMaster_Upd(struniqueid, strXml, allowoverride, stredit, strhist)
+                    If StrLclRet(0) = "-1" Then
+                        StrLclRet = objdal.FuncSAM_sBusMaster_Upd(struniqueid, strXml, allowoverride, stredit, strhist)
+                    End If
                     ''Perform validations
                     If StrLclRet(0) = "-1" Then
 
@@ -354,7 +356,7 @@ Namespace SAM.OM
                         objdal.ScrXmlSchema = _ScrXmlSchema
                         stredit = "N"
                         strhist = "Y"
-                        StrLclRet = objdal.FuncSAM_sBusMaster_Upd(struniqueid, strXml, allowoverride, stredit, strhist)
+                        StrLclRet = objdal.FuncSAM_sBusMaster_Upd(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, stredit, strhist)
 
                         objuna.FnDeleteUnAuth(struniqueid, strmenuid, strScrMnVal, strBranch)
 
@@ -547,7 +549,11 @@ Namespace SAM.OM
                         ds.DataSetName = "DETAIL"
                         objWELNONO.FnReturnRecStatusEnt(struniqueid, strlang, strmenuid, strScrMnVal, ColnEntVar, mode, strBranch, "N", "N")
                         StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                        StrRet(0) = "-1"
+                        If StrLclRet(0) = "0" Then
+                            StrRet(0) = "0"
+                        Else
+                            StrRet(0) = "-1"
+                        End If
 
                         Return StrRet
 
@@ -630,7 +636,7 @@ Namespace SAM.OM
                     StrRet(0) = "0"
 
                     ds.DataSetName = "DETAIL"
-                    objWELNONO.FnReturnRecStatusEnt(struniqueid, strlang, strmenuid, strScrMnVal, ColnEntVar, mode, "Y", "N", "N")
+                    objWELNONO.FnReturnRecStatusEnt(struniqueid, strlang, strmenuid, strScrMnVal, ColnEntVar, mode, strBranch, "N", "N")
                     StrRetVal = objdal.FuncGetOprStatus(struniqueid, strScrMnVal)
                     If StrRetVal(0) = "-1" Then
                         Dim DsUnAuth As New DataSet
@@ -676,7 +682,11 @@ Namespace SAM.OM
                             dsOption = objTDll.FnXMLToDS(ds.Tables(1).Rows(0).Item("OperationDetails_GrdXml"), "")
                             intCount = dsOption.Tables(0).Rows.Count - 1
 
-                            intTemp = CInt(dsOption.Tables(0).Rows(intCount).Item("OptnID")) + 1
+                            If intCount >= 0 Then
+                                intTemp = CInt(dsOption.Tables(0).Rows(intCount).Item("OptnID")) + 1
+                            Else
+                                intTemp = 1
+                            End If
                             ds.Tables(1).Rows(0).Item("OptnID") = intTemp
 
                             ds.Tables(2).Rows(0).Item("OptnID") = intTemp
@@ -726,8 +736,8 @@ Namespace SAM.OM
                     StrLclRet = objuna.FnGETUnAuth(struniqueid, strPKID)
                     dss = objTDll.FnXMLToDS(StrLclRet(1), "")
                     dssnew = objTDll.FnXMLToDS(dss.Tables(0).Rows(0)(0), "")
-                    objWELNONO.FnReturnRecStatusEnt(struniqueid, strlang, strmenuid, strScrMnVal, ColnEntVar, mode, strBranch, "N", "N")
                     strScrMnVal = dssnew.Tables("SAM_tBusnsOprtnMst").Rows(0).Item("OprtnId")
+                    objWELNONO.FnReturnRecStatusEnt(struniqueid, strlang, strmenuid, strScrMnVal, ColnEntVar, mode, strBranch, "N", "N")
 
                     StrRetVal = objdal.FuncGetOprStatus(struniqueid, strScrMnVal)
                     If StrRetVal(0) = "-1" Then
@@ -793,7 +803,9 @@ Namespace SAM.OM
                 StrLclRet = objUnauth.FnDelUnAuthRecs(struniqueid, strmenuid, strScrMnValueVal, strBranch)
 
                 If StrLclRet(0) = "-1" Then
-                    objdal.FnDelete(struniqueid, strScrMnValueVal)
+                    StrLclRet = objdal.FnDelete(struniqueid, strScrMnValueVal)
+                End If
+                If StrLclRet(0) = "-1" Then
                     StrLclRet(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
 
@@ -804,7 +816,11 @@ Namespace SAM.OM
                     strerrmsg = StrLclRet(1)
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(xmlvalues, ds, strerrmsg)
                 End If
-                objtxn.FuncCommitTransaction(struniqueid)
+                If StrLclRet(0) = "-1" Then
+                    objtxn.FuncCommitTransaction(struniqueid)
+                Else
+                    objtxn.FuncRollbackTransaction(struniqueid)
+                End If
                 Return StrLclRet
 
             Catch ex As Exception
@@ -882,7 +898,7 @@ Namespace SAM.OM
             Catch
                 Throw
             Finally
-
+                objtxn.FuncCloseConnection(struniqueid)
             End Try
 
         End Function
