@@ -59,4 +59,11 @@ Public Class FRWBusnsRuleLinkTests
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_FRWBusnsRuleLink_aspx().FnDeleteFrmDB(FnRlReq("D", "MAKER", StrCaller), "false")(1)))
         Assert.Equal("", FnLinks(StrCaller))
     End Sub
+
+    <Fact>
+    Public Sub AnUnknownLinkIsNotReportedDeleted()
+        Dim StrRet() As String = New WELNONO.SAM.OM.OM_FRWBusnsRuleLink_aspx().FnDeleteFrmDB(FnRlReq("D", "MAKER", "KNO" & StrRun), "false")
+        Assert.Equal("0", StrRet(0))
+        Assert.DoesNotContain("P002", FnMsgCodes(StrRet(1)))
+    End Sub
 End Class

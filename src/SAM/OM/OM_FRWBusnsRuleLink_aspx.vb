@@ -192,8 +192,12 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                         Else
                             'Modify
                             FnUpdate()
-                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", ObjtDll.FNReadResource("P001", StrLang, "MSG"), "")
-                            ReturnString(0) = "-1"
+                            If ErrorFlag = 0 Then
+                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", ObjtDll.FNReadResource("P001", StrLang, "MSG"), "")
+                                ReturnString(0) = "-1"
+                            Else
+                                ReturnString(0) = "0"
+                            End If
                         End If
                     End If
 
@@ -206,11 +210,11 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                 Case "NF"
                     'UnConfirmed Save As Draft
                     FnInsertDraft()
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
                 Case "GF"
                     'Update Draft
                     FnUpdateDraft()
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
                 Case "R"
                     'Reject
                     FnReject()
@@ -227,6 +231,7 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
             Return ReturnString
         Catch ex As Exception
             ObjConDB.FuncRollbackTransaction(UniqueId)
+            Throw
         Finally
             ObjConDB.FuncCloseConnection(UniqueId)
         End Try
@@ -451,9 +456,14 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
             Result = objAuth.FnDelUnAuthRecs(UniqueId, StrMnuId, CalTypId, StrBrId)
             If Result(0) = "-1" Then
                 'Delete Master Table Records
-                ObjDal.FnDelete(UniqueId, StrCallerType, StrCallerTypeId)
-                Result(0) = "-1"
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", StrLang, "MSG"), "")
+                Result = ObjDal.FnDelete(UniqueId, StrCallerType, StrCallerTypeId)
+                If Result(0) = "-1" Then
+                    Result(0) = "-1"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", StrLang, "MSG"), "")
+                Else
+                    Result(0) = "0"
+                    strerrmsg = Result(1)
+                End If
                 Result(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
             Else
                 Result(0) = "0"
@@ -461,7 +471,11 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                 Result(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
             End If
 
-            objDB.FuncCommitTransaction(UniqueId)
+            If Result(0) = "-1" Then
+                objDB.FuncCommitTransaction(UniqueId)
+            Else
+                objDB.FuncRollbackTransaction(UniqueId)
+            End If
 
             Return Result
         Catch ex As Exception
@@ -637,12 +651,7 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
                             ResultSet = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId)
                             If ResultSet(0) = "0" Then
                                 ResultSet = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId, "", StrCtdBy, StrCtdDt, Detail)
-                                If ResultSet(0) = "-1" Then
-                                    ResultSet = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId, "", StrCtdBy, StrCtdDt, Detail)
-                                    If Not (ResultSet(0) = "-1") Then
-                                        ObjResult(1) = "0"
-                                    End If
-                                Else
+                                If Not (ResultSet(0) = "-1") Then
                                     ObjResult(1) = "0"
                                 End If
                             Else
@@ -685,15 +694,17 @@ Partial Public Class OM_FRWBusnsRuleLink_aspx
             If Not objAth(0) = "0" Then
                 ResultSet = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId)
                 If ResultSet(0) = "0" Then
-                    objAuth.FnInsertUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId, "", StrCtdBy, StrCtdDt, Detail)
+                    ResultSet = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId, "", StrCtdBy, StrCtdDt, Detail)
+                    If ResultSet(0) <> "-1" Then ErrorFlag = 1
                 Else
                     objAuth.FnUpdateUnAuth(UniqueId, StrMnuId, CalTypeId, StrBrId, "", Detail, StrCtdBy, StrCtdDt)
                 End If
                 StrStatus = "N"
-                ObjDal.FnUpdate(UniqueId, Detail, StrScrId, StrStatus, StrCtdBy, StrCtdDt, Operation, "Y")
+                Result = ObjDal.FnUpdate(UniqueId, Detail, StrScrId, StrStatus, StrCtdBy, StrCtdDt, Operation, "Y")
             Else
-                ObjDal.FnUpdate(UniqueId, Detail, StrScrId, StrStatus, StrCtdBy, StrCtdDt, Operation, "N")
+                Result = ObjDal.FnUpdate(UniqueId, Detail, StrScrId, StrStatus, StrCtdBy, StrCtdDt, Operation, "N")
             End If
+            If Result(0) <> "-1" Then ErrorFlag = 1
         Catch ex As Exception 'Handle Exception
             Throw
 
