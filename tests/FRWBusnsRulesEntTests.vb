@@ -69,4 +69,17 @@ Public Class FRWBusnsRulesEntTests
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_FRWBusnsRulesEnt().FnDeleteFrmDB(FnBrReq("D", "MAKER", StrRule), "false")(1)))
         Assert.Equal("", FnRule(StrRule))
     End Sub
+
+    <Fact>
+    Public Sub ANewRuleWaitsOnceAndAnEmptyOrTakenIdIsNotSaved()
+        Dim StrRule As String = "EP" & StrRun
+        Assert.Equal("P006", FnSet("NC", "MAKER", StrRule))
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrRule)))
+        Dim StrRet() As String = New WELNONO.SAM.OM.OM_FRWBusnsRulesEnt().FnSetToDB(FnBrReq("NC", "MAKER", StrRule), "false")
+        Assert.Equal("0", StrRet(0))
+        Assert.Equal("E001", FnMsgCodes(StrRet(1)))
+        StrRet = New WELNONO.SAM.OM.OM_FRWBusnsRulesEnt().FnSetToDB(FnBrReq("NC", "MAKER", ""), "false")
+        Assert.Equal("0", StrRet(0))
+        Assert.Equal("V013", FnMsgCodes(StrRet(1)))
+    End Sub
 End Class

@@ -231,13 +231,19 @@ Partial Public Class OM_FRWBusnsRulesEnt
                         ReturnString(0) = "0"
                     End If
                     If ReturnString(0) = "-1" Then
-                        strerrmsg = ReturnString(1)
+                        ReturnString(0) = "0"
+                        strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "V013", "VALIDATION", ObjXmlmsg.FnGetMsg("V013", StrLang, "BRuleId", "", ""), "")
                         ReturnString(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, Detailds, strerrmsg)
                         Return ReturnString
                     End If
                     FnInsert()
-                    ReturnString(0) = "-1"
-                    strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")
+                    If ErrorFlag = 0 Then
+                        ReturnString(0) = "-1"
+                        strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")
+                    Else
+                        ReturnString(0) = "0"
+                        strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"), "")
+                    End If
                 Case "MC"
                     ReturnString = BL.FnChkPrd(UniqueId, strItmID, strerrmsg, StrLang)
                     If ReturnString(0) = "0" Then
@@ -266,8 +272,13 @@ Partial Public Class OM_FRWBusnsRulesEnt
                         strNewTxn = objthedll.FnDSToXML(Detailds)
                     End If
                     FnUpdate()
-                    strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"), "")
-                    ReturnString(0) = "-1"
+                    If ErrorFlag = 0 Then
+                        strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"), "")
+                        ReturnString(0) = "-1"
+                    Else
+                        strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"), "")
+                        ReturnString(0) = "0"
+                    End If
                 Case "GC"
                     ReturnString = BL.FnChkPrd(UniqueId, strItmID, strerrmsg, StrLang)
                     If ReturnString(0) = "-1" Then
@@ -282,10 +293,10 @@ Partial Public Class OM_FRWBusnsRulesEnt
                     End If
                 Case "NF"
                     FnInsertDraft()
-                    strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objthedll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objthedll.FNReadResource("P005", StrLang, "MSG"), "")
                 Case "GF"
                     FnUpdateDraft()
-                    strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objthedll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", objthedll.FNReadResource("P005", StrLang, "MSG"), "")
                 Case "R"
                     FnReject()
                 Case "A"
@@ -301,6 +312,7 @@ Partial Public Class OM_FRWBusnsRulesEnt
             Return ReturnString
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -565,12 +577,12 @@ Partial Public Class OM_FRWBusnsRulesEnt
                         strRetValue(1) = ObjXmlmsg.FuncSetXMLString(colnEntVar, resultset2, strerrmsg)
                         strRetValue(0) = "-1"
                         Return strRetValue
-                    ElseIf StrRetst(0) = "-1" Then
-                        ds.Tables("TBLCONTROL").Rows(0)("GRDItems_GrdXml") = StrRetst(1)
+                    ElseIf strRetValue(0) = "-1" Then
+                        ds.Tables("TBLCONTROL").Rows(0)("GRDItems_GrdXml") = strRetValue(1)
                         strRetValue(0) = "-1"
                         strRetValue(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
                     End If
-                    objBSysGen.FnReturnRecStatusEnt(strUniqueCon, StrLang, strOrg, StrEvBrKeyVal, HeaderCol, strDraft, StrBrId, "N", "N")
+                    objBSysGen.FnReturnRecStatusEnt(strUniqueCon, StrLang, strOrg, StrEvBrKeyVal, HeaderCol, StrOpRtTg, StrBrId, "N", "N")
                     strRetValue(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
                     strRetValue(0) = "-1"
                     Return strRetValue
@@ -627,7 +639,9 @@ Partial Public Class OM_FRWBusnsRulesEnt
             ObjDAL.ScrXmlSchema = ScrXmlSchema
             StrRetValue = objAuth.FnDelUnAuthRecs(strUniqueCon, strOrg, strFGetKeyFldVal, StrBrId)
             If StrRetValue(0) = "-1" Then
-                ObjDAL.FnDelete(strUniqueCon, strFGetKeyFldVal)
+                StrRetValue = ObjDAL.FnDelete(strUniqueCon, strFGetKeyFldVal)
+            End If
+            If StrRetValue(0) = "-1" Then
                 StrRetValue(0) = "-1"
                 strerrmsg = ObjXmlmsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjTDll.FNReadResource("P002", StrLang, "MSG"), "")
                 StrRetValue(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
@@ -636,7 +650,11 @@ Partial Public Class OM_FRWBusnsRulesEnt
                 strerrmsg = StrRetValue(1)
                 StrRetValue(1) = ObjXmlmsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
             End If
-            objDACon.FuncCommitTransaction(strUniqueCon)
+            If StrRetValue(0) = "-1" Then
+                objDACon.FuncCommitTransaction(strUniqueCon)
+            Else
+                objDACon.FuncRollbackTransaction(strUniqueCon)
+            End If
             Return StrRetValue
         Catch ex As Exception
             objDACon.FuncRollbackTransaction(strUniqueCon)
@@ -766,18 +784,12 @@ Partial Public Class OM_FRWBusnsRulesEnt
             ElseIf StrReturn(0) <> "0" Then
 
 
-                objAuth.FnInsertUnAuth(UniqueId, StrScrId, StrKeyValue, StrBrId, "", StrCtdDt, StrCtdBy, xml)
                 ''Store the record in authorization and unauthorization table
                 If Not _ParentMnuId = "" Then
                     StrRetValue = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrKeyValue, StrBrId)
                     If StrRetValue(0) = "0" Then
                         StrRetValue = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrKeyValue, StrBrId, "", StrCtdBy, StrCtdDt, xml)
-                        If StrRetValue(0) = "-1" Then
-                            StrRetValue = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrKeyValue, StrBrId, "", StrCtdBy, StrCtdDt, xml)
-                            If Not StrRetValue(0) = "-1" Then
-                                StrInsFlag = "0"
-                            End If
-                        Else
+                        If Not StrRetValue(0) = "-1" Then
                             StrInsFlag = "0"
                         End If
                     Else
@@ -827,18 +839,12 @@ Partial Public Class OM_FRWBusnsRulesEnt
 
 
                 If StrHistory = "N" Then
-                    objAuth.FnInsertUnAuth(UniqueId, StrScrId, StrKeyValue, StrBrId, "", StrCtdDt, StrCtdBy, xml)
                     ''Store the record in authorization and unauthorization table
                     If Not _ParentMnuId = "" Then
                         StrRetValue = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrKeyValue, StrBrId)
                         If StrRetValue(0) = "0" Then
                             StrRetValue = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrKeyValue, StrBrId, "", StrCtdBy, StrCtdDt, xml)
-                            If StrRetValue(0) = "-1" Then
-                                StrRetValue = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrKeyValue, StrBrId, "", StrCtdBy, StrCtdDt, xml)
-                                If Not StrRetValue(0) = "-1" Then
-                                    StrInsFlag = "0"
-                                End If
-                            Else
+                            If Not StrRetValue(0) = "-1" Then
                                 StrInsFlag = "0"
                             End If
                         Else
@@ -889,11 +895,17 @@ Partial Public Class OM_FRWBusnsRulesEnt
 
                 End If
                 strIsHistory = "N"
-                ObjDAL.FnUpdate(UniqueId, StrXml, StrScrId, strIsHistory, StrCtdBy, StrCtdDt, Operation, "Y")
+                StrReturn = ObjDAL.FnUpdate(UniqueId, StrXml, StrScrId, strIsHistory, StrCtdBy, StrCtdDt, Operation, "Y")
+                If Not StrReturn(0) = "-1" Then
+                    ErrorFlag = 1
+                End If
 
 
             Else
-                ObjDAL.FnUpdate(UniqueId, StrXml, StrScrId, strIsHistory, StrCtdBy, StrCtdDt, Operation, "N")
+                StrReturn = ObjDAL.FnUpdate(UniqueId, StrXml, StrScrId, strIsHistory, StrCtdBy, StrCtdDt, Operation, "N")
+                If Not StrReturn(0) = "-1" Then
+                    ErrorFlag = 1
+                End If
 
             End If
         Catch ex As Exception
