@@ -216,11 +216,12 @@ Namespace SAM.OM
 					strCallFrmDal = objBL.VerifyExistingUser(strXml, struniqueid)
 					If strCallFrmDal(0) = "0" Then
 						strerrmsg = strCallFrmDal(1)
+						StrLclRet(0) = "0"
 						StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 						Return StrLclRet
 					Else
-						If StrLclRet(0) = "0" Then
-							strerrmsg = StrLclRet(1)
+						If strCallFrmDal(0) = "0" Then
+							strerrmsg = strCallFrmDal(1)
 							StrLclRet(0) = "0"
 							StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 							Return StrLclRet
@@ -299,6 +300,7 @@ Namespace SAM.OM
 					strCallFrmDal = objBL.VerifyNewUser(strXml, struniqueid)
 					If strCallFrmDal(0) = "0" Then
 						strerrmsg = strCallFrmDal(1)
+						StrLclRet(0) = "0"
 						StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 						Return StrLclRet
 					End If
