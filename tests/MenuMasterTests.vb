@@ -31,6 +31,13 @@ Public Class MenuMasterTests
     End Sub
 
     <Fact>
+    Public Sub AMenuSavedWhereNoApprovalIsNeededIsStoredApprovedByAuto()
+        FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"") VALUES ($1)", "MA" & StrRun)
+        Assert.Equal("P006", FnMsgCodes(New OM_MenuMaster().FnSetToDB(FnMnuReq("NC", "MAKER", StrMnu & "z").Replace(">M_MENU<", ">MA" & StrRun & "<"), "false")(1)))
+        Assert.Equal("AUTO", FnMenu("LstApprvdBy", StrMnu & "z"))
+    End Sub
+
+    <Fact>
     Public Sub TheChecksStopAMenuWithoutNameOrParent()
         Assert.Equal("V013", FnSet("NC", "MAKER", StrMnu & "b", ""))
         Assert.Equal("V031", FnSet("NC", "MAKER", StrMnu & "b", "Loans", "N", "NOPARENT"))
@@ -71,5 +78,13 @@ Public Class MenuMasterTests
         FnSet("NC", "MAKER", StrMnu & "e")
         Assert.Equal("P002", FnMsgCodes(New OM_MenuMaster().FnDeleteFrmDB(FnMnuReq("D", "MAKER", StrMnu & "e"))(1)))
         Assert.Null(FnMenu("MnuId", StrMnu & "e"))
+    End Sub
+
+    <Fact>
+    Public Sub AModificationThatFailsItsChecksIsNotReportedSaved()
+        FnSet("NC", "MAKER", StrMnu & "v")
+        Dim StrRet() As String = New OM_MenuMaster().FnSetToDB(FnMnuReq("MC", "MAKER", StrMnu & "v", ""), "false")
+        Assert.Equal("0", StrRet(0))
+        Assert.Equal("V013", FnMsgCodes(StrRet(1)))
     End Sub
 End Class

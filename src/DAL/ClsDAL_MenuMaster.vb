@@ -31,8 +31,9 @@ Namespace SAM.DAL
             objXMLMsg.FuncGetXMLString(StrXml, ColnEntVar, ds, StrErrMsg)
             Dim dr As DataRow = ds.Tables(0).Rows(0)
             Dim StrApprv As String = If(objuna.FnChkApprv(StrUnqId, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId"))(0) = "0", "Y", "N")
-            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tMenu"" (" & StrCols & ", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"") VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10, $11::integer, $12, $13, $14, $15, $14, $15) ON CONFLICT DO NOTHING",
-                                                               FnMenuValues(dr).Concat({StrApprv, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId"), objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")}).ToArray)
+            Dim IntRows As Integer = objtxn.FuncExecuteNonQuery(StrUnqId, "INSERT INTO ""SAM_tMenu"" (" & StrCols & ", ""Approve"", ""CrtdBy"", ""CrtdDt"", ""LstModBy"", ""LstModDt"", ""LstApprvdBy"", ""LstApprvdDt"") VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10, $11::integer, $12, $13, $14, $15, $14, $15, NULLIF($16, ''), NULLIF($17, '')) ON CONFLICT DO NOTHING",
+                                                               FnMenuValues(dr).Concat({StrApprv, objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId"), objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt"),
+                                                               If(dr.Table.Columns.Contains("LstApprvdBy"), dr("LstApprvdBy") & "", ""), If(dr.Table.Columns.Contains("LstApprvdDt"), dr("LstApprvdDt") & "", "")}).ToArray)
             If IntRows > 0 Then FnSetOprtns(StrUnqId, dr)
             Return {If(IntRows > 0, "-1", "0"), objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)}
         End Function

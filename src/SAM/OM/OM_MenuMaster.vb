@@ -145,7 +145,7 @@ Partial Public Class OM_MenuMaster
                     FnAssignToDS(dsby, "LstApprvdBy", "AUTO")
 
                     Dim strislast As String = "Y"
-                    StrLclRet = objdal.FuncInsertMenu(struniqueid, strXml, strislast, allowoverride)
+                    StrLclRet = objdal.FuncInsertMenu(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, dsby, strerrmsg), strislast, allowoverride)
                     tempds = ds.Copy
                     objXMLMsg.FuncGetXMLString(StrLclRet(1), ColnEntVar, tempds, strerrmsg, _ScrXmlSchema)
                     ds.Tables(0).Rows(0).Item("MnuId") = tempds.Tables(0).Rows(0).Item("MnuId")
@@ -192,7 +192,7 @@ Partial Public Class OM_MenuMaster
 
                     strerrmsg = StrLclRet(1)
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
+                    StrLclRet(0) = "0"
                     objtxn.FuncRollbackTransaction(struniqueid)
                     Return StrLclRet
                 End If
@@ -335,9 +335,11 @@ Partial Public Class OM_MenuMaster
                         strMsgID = "Prc008"
                     ElseIf StrLclRet(0) = "5" Then
                         strMsgID = "P008"
+                    Else
+                        strMsgID = "Err014"
                     End If
 
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "PROCESS", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "PROCESS", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
                     ds.Tables(0).Rows(0).Item("TreeValue_TreeData") = ObjDalComm.FnGetXMlTreeData(struniqueid)
