@@ -55,4 +55,9 @@ Public Class ProductLinkTests
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_ProductLink().FnDeleteFrmDB(FnPlReq("D", "MAKER", StrPrd & "d"))(1)))
         Assert.Equal("", FnHeads(StrPrd & "d"))
     End Sub
+
+    <Fact>
+    Public Sub AnUnknownLinkIsNotReportedDeleted()
+        Assert.Equal("0", New WELNONO.SAM.OM.OM_ProductLink().FnDeleteFrmDB(FnPlReq("D", "MAKER", StrPrd & "none"))(0))
+    End Sub
 End Class

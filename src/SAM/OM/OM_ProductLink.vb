@@ -193,8 +193,12 @@ Partial Public Class OM_ProductLink
                         FnInsert()
 
 
-                        ReturnString(0) = "-1"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                        If ErrorFlag = 0 Then
+                            ReturnString(0) = "-1"
+                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                        Else
+                            ReturnString(0) = "0"
+                        End If
                     End If
                 End If
 
@@ -252,13 +256,12 @@ Partial Public Class OM_ProductLink
                 'Function for the Save
                 FnInsertDraft()
 
-                ' Draft save messages are always read in en-US, whatever StrLang holds.
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
 
             ElseIf Operation = "GF" Then
                 'Function for the Update Save
                 FnUpdateDraft()
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
 
             ElseIf Operation = "R" Then
                 'Function for the Reject
@@ -270,7 +273,7 @@ Partial Public Class OM_ProductLink
                 FnApprove()
             End If
 
-            ' ErrorFlag is set to 1 only by FnInsert when the detail insert fails. The update,
+            ' ErrorFlag is set to 1 only by FnInsert when the detail or unauthorised insert fails. The update,
             ' reject, approve and draft paths do not change it, so they commit unless an exception
             ' is raised.
             If ErrorFlag = 0 Then
@@ -287,6 +290,7 @@ Partial Public Class OM_ProductLink
             Exit Function
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -522,9 +526,13 @@ Partial Public Class OM_ProductLink
             ObjDal.ScrXmlSchema = ScrXmlSchema
             ' The main record is deleted only when removing the unauthorised entries returns "-1";
             ' otherwise the DAL message is returned with status "0".
+            Dim DelFailed As Boolean = False
             strReturn = ObjUnAuth.FnDelUnAuthRecs(UniqueId, Mnu, PrdId, BrId)
             If strReturn(0) = "-1" Then
-                ObjDal.FnDelete(UniqueId, PrdId)
+                strReturn = ObjDal.FnDelete(UniqueId, PrdId)
+                DelFailed = (strReturn(0) <> "-1")
+            End If
+            If strReturn(0) = "-1" Then
                 strReturn(0) = "-1"
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", StrLang, "MSG"), "")
                 strReturn(1) = objXMLMsg.FuncSetXMLString(Cols, Ds, strerrmsg)
@@ -534,9 +542,13 @@ Partial Public Class OM_ProductLink
                 strerrmsg = strReturn(1)
                 strReturn(1) = objXMLMsg.FuncSetXMLString(Cols, Ds, strerrmsg)
             End If
-            ' The commit runs on both branches. Only an exception rolls back, and that exception
-            ' is rethrown.
-            ObjDB.FuncCommitTransaction(UniqueId)
+            ' The commit runs on both branches unless the main-table delete fails. An exception
+            ' also rolls back, and that exception is rethrown.
+            If DelFailed Then
+                ObjDB.FuncRollbackTransaction(UniqueId)
+            Else
+                ObjDB.FuncCommitTransaction(UniqueId)
+            End If
             FnDeleteFrmDB = strReturn
 
         Catch ex As Exception
@@ -656,13 +668,7 @@ Partial Public Class OM_ProductLink
                         ReturnUnAuthstr = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrPrdId, StrBrId)
                         If ReturnUnAuthstr(0) = "0" Then
                             ReturnUnAuthstr = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrPrdId, StrBrId, "", StrCtdBy, StrCtdDt, StrDetails)
-                            If ReturnUnAuthstr(0) = "-1" Then
-                                ReturnUnAuthstr = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrPrdId, StrBrId, "", StrCtdBy, StrCtdDt, StrDetails)
-                                If ReturnUnAuthstr(0) <> "-1" Then
-                                    StrNewStatus = "0"
-                                End If
-                            Else
-
+                            If ReturnUnAuthstr(0) <> "-1" Then
                                 StrNewStatus = "0"
                             End If
                         Else
@@ -678,6 +684,9 @@ Partial Public Class OM_ProductLink
                         If ReturnUnAuthstr(0) <> "-1" Then
                             StrNewStatus = "0"
                         End If
+                    End If
+                    If StrNewStatus = "0" Then
+                        ErrorFlag = 1
                     End If
 
                 End If
