@@ -57,4 +57,12 @@ Public Class ReportGenerationTests
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_ReportGeneration_Add().FnDeleteFrmDB(FnRgReq("D", "MAKER", StrRt), "false")(1)))
         Assert.Equal("", FnRpt(StrRt))
     End Sub
+
+    <Fact>
+    Public Sub ANewReportWaitsOnceAndAnUnknownOneIsNotDeleted()
+        Dim StrRt As String = "GP" & StrRun
+        Assert.Equal("P006", FnSet("NC", "MAKER", StrRt))
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrRt & "|R1")))
+        Assert.Equal("0", New WELNONO.SAM.OM.OM_ReportGeneration_Add().FnDeleteFrmDB(FnRgReq("D", "MAKER", "GNO" & StrRun), "false")(0))
+    End Sub
 End Class

@@ -262,7 +262,7 @@ Namespace SAM.OM
                                 '------------------based upon CheckOut , it will set the Enable/Disable property to UI elements
 
                                 InitString = ObjDal.FuncGetRptStatus(IndxValue, strRoutineRptCode, strRptCode)
-                                If InitString(0) = "1" Then
+                                If InitString(0) = "-1" Then
 
                                     Dim DsUnAuth As New DataSet
                                     DsUnAuth = ObjtDll.FnXMLToDS(InitString(1), "")
@@ -486,12 +486,17 @@ Namespace SAM.OM
                     If ReturnString(0) = "-1" Then
                         strerrmsg = ReturnString(1)
                         ReturnString(0) = "0"
-                        ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
+                        ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Detailds, strerrmsg)
                         Return ReturnString
                     Else
                         Call FnInsert(strXml)
-                        ReturnString(0) = "-1"
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                        If ErrorFlag = 0 Then
+                            ReturnString(0) = "-1"
+                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", StrLang, "MSG"), "")
+                        Else
+                            ReturnString(0) = "0"
+                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", StrLang, "MSG"), "")
+                        End If
 
                     End If
 
@@ -510,8 +515,13 @@ Namespace SAM.OM
                             Return ReturnString
                         Else
                             FnUpdate()
-                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", ObjtDll.FNReadResource("P001", StrLang, "MSG"), "")
-                            ReturnString(0) = "-1"
+                            If ErrorFlag = 0 Then
+                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", ObjtDll.FNReadResource("P001", StrLang, "MSG"), "")
+                                ReturnString(0) = "-1"
+                            Else
+                                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", StrLang, "MSG"), "")
+                                ReturnString(0) = "0"
+                            End If
 
                         End If
 
@@ -524,11 +534,11 @@ Namespace SAM.OM
                 ElseIf Operation = "NF" Then
 
                     Call FnInsertDraft()
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
                 ElseIf Operation = "GF" Then
 
                     Call FnUpdateDraft()
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", StrLang, "MSG"), "")
 
                 ElseIf Operation = "R" Then
                     Call FnReject()
@@ -549,6 +559,7 @@ Namespace SAM.OM
 
             Catch ex As Exception
                 ObjDB.FuncRollbackTransaction(UniqueId)
+                Throw
             Finally
                 ObjDB.FuncCloseConnection(UniqueId)
             End Try
@@ -600,7 +611,9 @@ Namespace SAM.OM
                 ObjDal.ScrXmlSchema = ScrXmlSchema
                 DeleteString = objUnAuth.FnDelUnAuthRecs(UniqueId, StrMnuId, strrptParamCd, StrBrnCd)
                 If DeleteString(0) = "-1" Then
-                    ObjDal.FnDelete(UniqueId, strRoutineRptCode, strRptCode)
+                    DeleteString = ObjDal.FnDelete(UniqueId, strRoutineRptCode, strRptCode)
+                End If
+                If DeleteString(0) = "-1" Then
                     DeleteString(0) = "-1"
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", StrLang, "MSG"), "")
 
@@ -613,7 +626,11 @@ Namespace SAM.OM
 
                 End If
 
-                ObjDB.FuncCommitTransaction(UniqueId)
+                If DeleteString(0) = "-1" Then
+                    ObjDB.FuncCommitTransaction(UniqueId)
+                Else
+                    ObjDB.FuncRollbackTransaction(UniqueId)
+                End If
 
                 Return DeleteString
 
@@ -759,18 +776,12 @@ Namespace SAM.OM
                     ErrorFlag = 1
                 Else
                     If DeleteString(0) <> "0" Then
-                        objAuth.FnInsertUnAuth(UniqueId, StrScrId, strrptParamCd, StrBrId, "", StrCtdDt, StrCtdBy, AuthId)
                         If _ParentMnuId <> "" Then
                             ReturnStringAuth = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, strrptParamCd, StrBrId)
                             If ReturnStringAuth(0) = "0" Then
 
                                 ReturnStringAuth = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strrptParamCd, StrBrId, "", StrCtdBy, StrCtdDt, AuthId)
-                                If ReturnStringAuth(0) = "-1" Then
-                                    ReturnStringAuth = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strrptParamCd, StrBrId, "", StrCtdBy, StrCtdDt, AuthId)
-                                    If ReturnStringAuth(0) <> "-1" Then
-                                        strStatus = "0"
-                                    End If
-                                Else
+                                If ReturnStringAuth(0) <> "-1" Then
                                     strStatus = "0"
                                 End If
                             Else
@@ -823,10 +834,13 @@ Namespace SAM.OM
                         objAuth.FnUpdateUnAuth(UniqueId, StrMnuId, strrptParamCd, StrBrId, "", AuthId, StrCtdBy, StrCtdDt)
                     End If
                     StrIsHistory = "N"
-                    ObjDal.FnUpdate(UniqueId, AuthId, StrScrId, StrIsHistory, StrCtdBy, StrCtdDt, Operation, "Y")
+                    ReturnString = ObjDal.FnUpdate(UniqueId, AuthId, StrScrId, StrIsHistory, StrCtdBy, StrCtdDt, Operation, "Y")
                 Else
 
-                    ObjDal.FnUpdate(UniqueId, AuthId, StrScrId, StrIsHistory, StrCtdBy, StrCtdDt, Operation, "N")
+                    ReturnString = ObjDal.FnUpdate(UniqueId, AuthId, StrScrId, StrIsHistory, StrCtdBy, StrCtdDt, Operation, "N")
+                End If
+                If ReturnString(0) <> "-1" Then
+                    ErrorFlag = 1
                 End If
 
             Catch ex As Exception
