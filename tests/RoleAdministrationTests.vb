@@ -61,4 +61,10 @@ Public Class RoleAdministrationTests
         Assert.Equal("P002", FnMsgCodes(New OM_RoleAdministration().FnDeleteFrmDB(FnRoleReq("D", "MAKER", StrRole & "d"))(1)))
         Assert.Null(FnRole("UsrRoleID", StrRole & "d"))
     End Sub
+
+    <Fact>
+    Public Sub AConfirmedDraftThatIsGoneSavesNothing()
+        Assert.Equal("0", New OM_RoleAdministration().FnSetToDB(FnRoleReq("GC", "MAKER", StrRole & "e", "Tellers", "-1"), "false")(0))
+        Assert.Null(FnRole("UsrRoleID", StrRole & "e"))
+    End Sub
 End Class

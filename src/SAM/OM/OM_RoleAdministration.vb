@@ -192,7 +192,7 @@ Namespace SAM.OM
                         FnAssignToDS(dsby, "LstApprvdDt", strCrtdDt)
                         FnAssignToDS(dsby, "LstApprvdBy", "AUTO")
                         IsHist = FnIsHistory(UniqueID, StrScrId, strScreen)
-                        StrLclRet = objdal.FuncRoleInsert(UniqueID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), IsHist, allowoverride)
+                        StrLclRet = objdal.FuncRoleInsert(UniqueID, objXMLMsg.FuncSetXMLString(ColnEntVar, dsby, strerrmsg), IsHist, allowoverride)
                         If StrLclRet(0) = "0" Then
                             Statusval = True
                         End If
@@ -221,6 +221,9 @@ Namespace SAM.OM
 
                                     StrLclRet = objuna.FnInsertUnAuth(UniqueID, strScreen, strScrMnVal, strkeyfields, stDesc, strCrtdBy, strCrtdDt, strScrChangXML)
                                     'Update Unauthorised table with ScrMnVal and SCrId
+                                    If StrLclRet(0) = "0" Then
+                                        Statusval = True
+                                    End If
                                     If Not StrLclRet(0) = "-1" Then
                                         RetFrmModFunc = "0"
                                     End If
@@ -257,11 +260,12 @@ Namespace SAM.OM
                     End If
                     If Statusval = True Then
                         objtxn.FuncRollbackTransaction(UniqueID)
+                        StrLclRet(0) = "0"
                     Else
                         objtxn.FuncCommitTransaction(UniqueID)
+                        StrLclRet(0) = "-1"
                     End If
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
                     Return StrLclRet
 
                 ElseIf mode = "MC" Then
@@ -470,7 +474,7 @@ Namespace SAM.OM
                         strMsgID = "P008"
                     End If
 
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
 
                     If Statusval = True Then
                         objtxn.FuncRollbackTransaction(UniqueID)
@@ -769,12 +773,14 @@ Namespace SAM.OM
                 End If
 
                 If StrLocRet(0) = "-1" Then
-                    objdal.FnDeleteRole(struniqueID, struniq)
+                    StrLocRet = objdal.FnDeleteRole(struniqueID, struniq)
                     If StrLocRet(0) = "0" Then
                         tranflag = True
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    Else
+                        StrLocRet(0) = "-1"
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
                     End If
-                    StrLocRet(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
                     StrLocRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
                 Else
