@@ -108,7 +108,7 @@ Public Class OM_SAMAuditView
             strCrtdBy = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
             strCrtdDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
+            strBusnsDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             ' The connection key is screen, user and login date joined with no separator, e.g.
             ' "SCR1" + "USR9" + "X" gives "SCR1USR9X".
             struniqueid = strScreen + strCrtdBy + strCrtdDt
