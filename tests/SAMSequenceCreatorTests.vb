@@ -60,4 +60,14 @@ Public Class SAMSequenceCreatorTests
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnDeleteFrmDB(FnSqReq("D", "MAKER", StrPur), "false")(1)))
         Assert.Equal("", FnSeq(StrPur))
     End Sub
+
+    <Fact>
+    Public Sub ANewSequenceWaitsOnceAndAnEmptyPurposeIsNotSaved()
+        Dim StrPur As String = "SP" & StrRun
+        Assert.Equal("P006", FnSet("NC", "MAKER", StrPur))
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrPur)))
+        Dim StrRet() As String = New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnSetToDB(FnSqReq("NC", "MAKER", ""), "false")
+        Assert.Equal("0", StrRet(0))
+        Assert.Equal("V013", FnMsgCodes(StrRet(1)))
+    End Sub
 End Class

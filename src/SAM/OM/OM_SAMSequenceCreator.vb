@@ -317,18 +317,24 @@ Partial Public Class OM_SAMSequenceCreator
             objDAL.ScrXmlSchema = _ScrXmlSchema
             If Operation = "NC" Then
                 If UnActLst = "" Then
-                    ReturnString(0) = "-1"
-                Else
                     ReturnString(0) = "0"
+                    ReturnString(1) = objXMLMsg.FuncAppendMessage(strerrmsg, "V013", "VALIDATION", objXMLMsg.FnGetMsg("V013", Strlang, "Purpose", "", ""), "")
+                Else
+                    ReturnString(0) = "-1"
                 End If
-                If ReturnString(0) = "-1" Then
+                If ReturnString(0) = "0" Then
                     strerrmsg = ReturnString(1)
                     ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Detailds, strerrmsg)
                     Return ReturnString
                 End If
                 FnInsert(strXml)
-                ReturnString(0) = "-1"
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", Strlang, "MSG"), "")
+                If ErrorFlag = 0 Then
+                    ReturnString(0) = "-1"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", Strlang, "MSG"), "")
+                Else
+                    ReturnString(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", Strlang, "MSG"), "")
+                End If
             ElseIf Operation = "MC" Then
 
                 ReturnString = objDAL.FnChkOperationID(UniqueId, UnActLst, strerrmsg, Strlang)
@@ -350,14 +356,19 @@ Partial Public Class OM_SAMSequenceCreator
                 End If
             ElseIf Operation = "GC" Then
                 FnDraftConfirm(strXml)
-                ReturnString(0) = "-1"
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", Strlang, "MSG"), "")
+                If ErrorFlag = 0 Then
+                    ReturnString(0) = "-1"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", ObjtDll.FNReadResource("P006", Strlang, "MSG"), "")
+                Else
+                    ReturnString(0) = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", Strlang, "MSG"), "")
+                End If
             ElseIf Operation = "NF" Then
                 FnInsertDraft()
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", Strlang, "MSG"), "")
             ElseIf Operation = "GF" Then
                 FnUpdateDraft()
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", "en-US", "MSG"), "")
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P005", "PROCESS", ObjtDll.FNReadResource("P005", Strlang, "MSG"), "")
             ElseIf Operation = "R" Then
                 FnReject()
             ElseIf Operation = "A" Then
@@ -372,7 +383,7 @@ Partial Public Class OM_SAMSequenceCreator
             Return ReturnString
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
-
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -545,17 +556,11 @@ Partial Public Class OM_SAMSequenceCreator
                 ErrorFlag = 1
             Else
                 If StrApprovedStatus(0) <> "0" Then
-                    objAuth.FnInsertUnAuth(UniqueId, StrScrId, UnActValues, StrBrId, "", StrCtdDt, StrCtdBy, strXmlDoc)
                     If _ParentMnuId <> "" Then
                         success1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, UnActValues, StrBrId)
                         If success1(0) = "0" Then
                             success1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, UnActValues, StrBrId, "", StrCtdBy, StrCtdDt, strXmlDoc)
-                            If success1(0) = "-1" Then
-                                success1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, UnActValues, StrBrId, "", StrCtdBy, StrCtdDt, strXmlDoc)
-                                If success1(0) <> "-1" Then
-                                    StrSuccessMsg = "0"
-                                End If
-                            Else
+                            If success1(0) <> "-1" Then
                                 StrSuccessMsg = "0"
                             End If
                         Else
@@ -572,6 +577,7 @@ Partial Public Class OM_SAMSequenceCreator
                     End If
                 End If
             End If
+            If StrSuccessMsg = "0" Then ErrorFlag = 1
             StrSuccess(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
         Catch
             Throw
