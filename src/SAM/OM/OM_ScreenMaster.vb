@@ -434,7 +434,8 @@ Namespace SAM.OM
                                 ' has no pending entry ("0"), the parent XML is inserted first and
                                 ' the child is inserted only when that succeeds. If the parent is
                                 ' already pending, only the child is added.
-                                If _ParentMnuId <> "" Then
+                                If StrLclRet(0) <> "-1" Then
+                                ElseIf _ParentMnuId <> "" Then
                                     StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrId)
                                     If StrLclRet(0) = "0" Then
                                         StrLclRet = objuna.FnInsertUnAuth(struniqueid, _ParentMnuId, strScrMnVal, strBrId, "", strCrtdBy, strCrtdDt, _ParentXML)
@@ -513,17 +514,18 @@ Namespace SAM.OM
                             dsby = ds.Copy()
                             FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                             FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
-                            objdal.FuncSAM_sUpdScrMst(struniqueid, strXml, allowoverride, APPNDREP, HSTCNT)
-                            StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strBrId, "", strCrtdBy, strCrtdDt, strscreenxml)
+                            StrLclRet = objdal.FuncSAM_sUpdScrMst(struniqueid, strXml, allowoverride, APPNDREP, HSTCNT)
+                            If StrLclRet(0) = "-1" Then StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strBrId, "", strCrtdBy, strCrtdDt, strscreenxml)
                         Else
                             strAppNdRej = "Y"
                             strNewHstChkr = "N"
-                            objdal.FuncSAM_sUpdScrMst(struniqueid, strXml, allowoverride, strAppNdRej, strNewHstChkr)
-                            StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strScreen, strScrMnVal, strBrId, "", strscreenxml, strCrtdBy, strCrtdDt)
+                            StrLclRet = objdal.FuncSAM_sUpdScrMst(struniqueid, strXml, allowoverride, strAppNdRej, strNewHstChkr)
+                            If StrLclRet(0) = "-1" Then StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strScreen, strScrMnVal, strBrId, "", strscreenxml, strCrtdBy, strCrtdDt)
                         End If
                     End If
 
-                    ' Here StrLclRet comes from the pending-entry call (or the direct update), and
+                    ' Here StrLclRet comes from the pending-entry call (or the master update when it
+                    ' failed, or the direct update), and
                     ' that result alone decides commit or rollback below.
                     If StrLclRet(0) = "-1" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
@@ -635,7 +637,7 @@ Namespace SAM.OM
                         StrLclRet = objdal.FuncSAM_sUpdScrMst(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, strAppNdRej, strNewHstChkr)
                         ' The pending entry is removed inside the same transaction, so a rollback
                         ' restores it.
-                        objuna.FnDeleteUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
+                        If StrLclRet(0) = "-1" Then StrLclRet = objuna.FnDeleteUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
                         If StrLclRet(0) = "-1" Then
                             strMsgID = "P003"
                         Else
@@ -652,7 +654,7 @@ Namespace SAM.OM
                     ElseIf StrLclRet(0) = "5" Then
                         strMsgID = "P008"
                     End If
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                     If StrLclRet(0) = "-1" Then
                         objtxn.FuncCommitTransaction(struniqueid)
                     Else
