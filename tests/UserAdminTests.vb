@@ -94,6 +94,14 @@ Public Class UserAdminTests
         Assert.Equal("P002", FnMsgCodes(New OM_UserAdmin().FnDeleteFrmDB(FnUsrReq("M_USRADM", "D", "CHECKER", StrUsr & "f"))(1)))
         Assert.Null(FnSql("SELECT ""UsrId"" FROM ""SAM_tUsr"" WHERE ""UsrId"" = $1", StrUsr & "f"))
         Assert.Null(FnPendingPKID("M_USRADM", StrUsr & "f"))
+        Assert.Equal("0", New OM_UserAdmin().FnDeleteFrmDB(FnUsrReq("M_USRADM", "D", "CHECKER", StrUsr & "f"))(0))
+    End Sub
+
+    <Fact>
+    Public Sub AModificationOfAnUnknownUserFailsAndLeavesNothingPending()
+        Dim StrRet() As String = FnSet("MC", "MAKER", StrUsr & "g", "After")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Null(FnPendingPKID("M_USRADM", StrUsr & "g"))
     End Sub
 End Class
 
@@ -110,6 +118,13 @@ Public Class UserRoleChngTests
         Assert.Equal("P003", FnMsgCodes(New OM_UserRoleChng().FnSetToDB(FnUsrReq("M_USRROLE", "A", "CHECKER", StrUsr), "false")(1)))
         Assert.Equal("ADMIN", FnUsr("DefaultRoleId", StrUsr))
         Assert.Equal("ADMIN|", FnUsr("UsrGroups", StrUsr))
+    End Sub
+
+    <Fact>
+    Public Sub ARoleChangeOfAnUnknownUserFailsAndLeavesNothingPending()
+        Dim StrRet() As String = New OM_UserRoleChng().FnSetToDB(FnUsrReq("M_USRROLE", "MC", "MAKER", StrUsr & "x", "Role user", "ADMIN"), "false")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Null(FnPendingPKID("M_USRROLE", StrUsr & "x"))
     End Sub
 End Class
 
@@ -131,6 +146,15 @@ Public Class ForceLogoutTests
     <Fact>
     Public Sub AnUnknownUserHasNoSessionToEnd()
         Dim StrRet() As String = New OM_ForceLogout().FnSetToDB(FnUsrReq("M_FLOGOUT", "E", "CHECKER", StrUsr & "x"), "false")
+        Assert.Equal({"0", "V031"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
+
+    <Fact>
+    Public Sub AnUnknownUserIsRefusedOnAScreenThatShowedAnotherUser()
+        FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""LogInStatus"") VALUES ($1, 'Logged in', 'Y')", StrUsr & "y")
+        Dim objOM As New OM_ForceLogout()
+        Assert.Equal("-1", objOM.FnFetchFrmDB(FnUsrReq("M_FLOGOUT", "M", "CHECKER", StrUsr & "y"), False)(0))
+        Dim StrRet() As String = objOM.FnFetchFrmDB(FnUsrReq("M_FLOGOUT", "M", "CHECKER", StrUsr & "z"), False)
         Assert.Equal({"0", "V031"}, {StrRet(0), FnMsgCodes(StrRet(1))})
     End Sub
 End Class

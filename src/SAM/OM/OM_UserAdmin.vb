@@ -182,6 +182,7 @@ Namespace SAM.OM
 
                     If STRkey(0) = "0" Then
                         strerrmsg = STRkey(1)
+                        StrLclRet(0) = "0"
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Return StrLclRet
                     End If
@@ -240,9 +241,9 @@ Namespace SAM.OM
                         'rollback transaction is called here
                         objtxn.FuncRollbackTransaction(struniqueid)
                         objtxn.FuncCloseConnection(struniqueid)
-
+                        Return StrLclRet
                     End If
-                    ' The caller receives "-1" whether the insert was committed or rolled back.
+                    ' After a commit the caller receives "-1".
                     ' Element 1 holds what FuncUserInsert returned.
                     StrLclRet(0) = "-1"
                     Return StrLclRet
@@ -256,9 +257,9 @@ Namespace SAM.OM
                     If StrLclRet(0) = "0" Then
                         strerrmsg = StrLclRet(1)
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                        ' In this branch a validation failure is reported with "-1". The error
-                        ' text travels in the screen XML of element 1.
-                        StrLclRet(0) = "-1"
+                        ' A validation failure is reported with "0". The error text travels in
+                        ' the screen XML of element 1.
+                        StrLclRet(0) = "0"
                         Return StrLclRet
                     End If
 
@@ -299,9 +300,11 @@ Namespace SAM.OM
                             Me.FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
 
                             StrLclRet = objdal.FuncUserUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, dsby, strerrmsg), allowoverride, Approve, Reject)
-                            ' This overwrites the update result, so the commit below is decided by
-                            ' the pending-copy insert alone.
-                            StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, STRBRID, "", strCrtdBy, strCrtdDt, strscreenxml)
+                            ' The pending copy is inserted only when the update succeeded, so a
+                            ' failed update leads to the rollback below.
+                            If StrLclRet(0) = "-1" Then
+                                StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, STRBRID, "", strCrtdBy, strCrtdDt, strscreenxml)
+                            End If
 
                         Else
                             StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strScreen, strScrMnVal, STRBRID, "", strscreenxml, strCrtdBy, strCrtdDt)
@@ -370,8 +373,8 @@ Namespace SAM.OM
                     tranmode1 = objtxn.FuncCreateConnection(struniqueid, strconn)
                     tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
                     strtxnflag = "Y" 'added
-                    ' This result is overwritten by FuncUserUpdate on the next call. Only the
-                    ' update result decides commit or rollback.
+                    ' The update below runs only when this succeeds with "-1". Otherwise this
+                    ' result decides the rollback.
                     StrLclRet = objuna.FnReject(struniqueid, strScreen, strScrMnVal, STRBRID)
 
                     Dim Reject As String = "R"
@@ -379,7 +382,9 @@ Namespace SAM.OM
 
                     ' This call passes Reject ("R") in the fourth argument, where the other calls
                     ' pass Approve, and Approve ("N") in the fifth.
-                    StrLclRet = objdal.FuncUserUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, Reject, Approve)
+                    If StrLclRet(0) = "-1" Then
+                        StrLclRet = objdal.FuncUserUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, Reject, Approve)
+                    End If
 
                     If StrLclRet(0) = "-1" Then 'if true commit the transaction 
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "Process", objTDll.FNReadResource("P004", strlang, "MSG"), "")
@@ -461,9 +466,8 @@ Namespace SAM.OM
                         strMsgID = "P008"
                     End If
 
-                    ' Unlike the other branches, this message text is always read with "en-US"
-                    ' rather than strlang.
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                    ' As in the other branches, this message text is read with strlang.
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                     If StrLclRet(0) = "-1" Then
                         objtxn.FuncCommitTransaction(struniqueid)
                     Else
@@ -525,11 +529,12 @@ Namespace SAM.OM
                     STRkey = objBL.VerifyExistingUser(strXml, struniqueid)
                     If STRkey(0) = "0" Then
                         strerrmsg = STRkey(1)
+                        StrLclRet(0) = "0"
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Return StrLclRet
                     End If
-                    If StrLclRet(0) = "0" Then
-                        strerrmsg = StrLclRet(1)
+                    If STRkey(0) = "0" Then
+                        strerrmsg = STRkey(1)
                         StrLclRet(0) = "0"
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Return StrLclRet
@@ -613,6 +618,7 @@ Namespace SAM.OM
                     STRkey = objBL.VerifyNewUser(strXml, struniqueid)
                     If STRkey(0) = "0" Then
                         strerrmsg = STRkey(1)
+                        StrLclRet(0) = "0"
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Return StrLclRet
                     End If
@@ -626,8 +632,7 @@ Namespace SAM.OM
 
                     StrLclRet = objdraft.FnGetDraft(struniqueid, strPKID)
                     dsdraft = objTDll.FnXMLToDS(StrLclRet(1), "")
-                    ' When the draft table has no rows, no Return is reached and the function
-                    ' returns Nothing.
+                    ' When the draft table has no rows, the screen data is returned with status "0".
                     If dsdraft.Tables(0).Rows.Count > 0 Then
                         dsdraft = objTDll.FnXMLToDS(dsdraft.Tables(0).Rows(0).Item(0), "")
                         ' The draft values are copied by position. The stored draft must have its
@@ -642,6 +647,9 @@ Namespace SAM.OM
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         Return StrLclRet
                     End If
+                    StrLclRet(0) = "0"
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    Return StrLclRet
 
                 ElseIf strOperation = "U" Then
 
@@ -676,6 +684,9 @@ Namespace SAM.OM
                         objtxn.FuncCloseConnection(struniqueid)
                         Return StrLclRet
                     End If
+                    StrLclRet(0) = "-1"
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    Return StrLclRet
 
                 ElseIf strOperation = "V" Then '*for verification
 
@@ -757,7 +768,7 @@ Namespace SAM.OM
                 strCrtdBy = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evUsrId")
                 strCrtdDt = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evLogDt")
                 sparecol = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evBrId")
-                DateNow = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
+                DateNow = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evDateTime")
                 strscrId = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evScrId")
                 strUniqueID = strScreen & strCrtdBy & DateNow
                 strlang = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evUsrBrwLang")
@@ -775,11 +786,12 @@ Namespace SAM.OM
                 ret = objuna.FnDelUnAuthRecs(strUniqueID, strScreen, strUserID, sparecol)
                 If ret(0) = "-1" Then
 
-                    objDAL.FnDeleteUser(strUniqueID, strUserID)
+                    ret = objDAL.FnDeleteUser(strUniqueID, strUserID)
 
 
-                    ret(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                    If ret(0) = "-1" Then
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                    End If
                     ret(1) = objXMLMsg.FuncSetXMLString(LclColnEntVar, ds, strerrmsg)
 
                 Else
@@ -788,8 +800,11 @@ Namespace SAM.OM
                     ret(1) = objXMLMsg.FuncSetXMLString(LclColnEntVar, ds, strerrmsg)
                 End If
 
-                ' The commit runs on both outcomes. Only an exception rolls back.
-                TtTran.FuncCommitTransaction(strUniqueID)
+                If ret(0) = "-1" Then
+                    TtTran.FuncCommitTransaction(strUniqueID)
+                Else
+                    TtTran.FuncRollbackTransaction(strUniqueID)
+                End If
 
                 Return ret
             Catch ex As Exception
@@ -817,7 +832,7 @@ Namespace SAM.OM
                 strScreen = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evMnuId")
                 strCrtdBy = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evUsrId")
                 strCrtdDt = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evLogDt")
-                DateNow = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
+                DateNow = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evDateTime")
                 strscrId = objWELNONOGEN.FnRtnEntColValue(LclColnEntVar, "evScrId")
                 struniqueid = strScreen & strCrtdBy & DateNow
                 ' The parsed screen data is discarded. The response is only the list returned for
