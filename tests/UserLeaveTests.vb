@@ -9,7 +9,7 @@ Public Class UserLeaveTests
     End Function
 
     Public Sub New()
-        For Each StrSfx As String In {"a", "b", "c", "d", "e"}
+        For Each StrSfx As String In {"a", "b", "c", "d", "e", "f", "g"}
             FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""BrId"") VALUES ($1, 'On leave', 'BR01') ON CONFLICT DO NOTHING", StrUsr & StrSfx)
         Next
     End Sub
@@ -61,5 +61,21 @@ Public Class UserLeaveTests
         Assert.Equal(1, FnBlocks(StrUsr & "e", "U"))
         Assert.Equal("N", FnUsr("Blocked", StrUsr & "e"))
         Assert.Null(FnPendingPKID("M_LVUNBLK", StrUsr & "e"))
+    End Sub
+
+    <Fact>
+    Public Sub ASecondLeaveForABlockedUserFails()
+        Call New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "f"), "false")
+        Assert.Equal("0", New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "f", "2027-02-01", "2027-02-10"), "false")(0))
+        Assert.Equal(1, FnBlocks(StrUsr & "f", "B"))
+    End Sub
+
+    <Fact>
+    Public Sub APendingUnblockIsShownWithItsMaker()
+        Call New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "g"), "false")
+        Call New OM_UserLeaveUnBlock().FnSetToDB(FnLvReq("M_LVUNBLK", "MZ", "MAKER", StrUsr & "g"), "false")
+        Dim StrRet() As String = New OM_UserLeaveUnBlock().FnFetchFrmDB(FnLvReq("M_LVUNBLK", "Z", "CHECKER", StrUsr & "g"))
+        Assert.Equal("-1", StrRet(0))
+        Assert.Contains("<evModifiedBy>MAKER</evModifiedBy>", StrRet(1))
     End Sub
 End Class

@@ -159,7 +159,7 @@ Public Class OM_UserLeaveBlock
                     objtxn.FuncCommitTransaction(struniqueid)
 
                 Else
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(struniqueid)
@@ -182,7 +182,7 @@ Public Class OM_UserLeaveBlock
                 objBL.ScrXmlSchema = _ScrXmlSchema
                 objBL.ScrXmlCaption = _ScrXmlCaption
                 ' Validation runs before any transaction is begun. On "0", StrLclRet(1) holds the
-                ' error text, which is rendered into the screen XML and returned with status "-1".
+                ' error text, which is rendered into the screen XML and returned with status "0".
                 StrLclRet = objBL.VerifyFields(strXml, struniqueid)
 
                 If StrLclRet(0) = "0" Then
@@ -192,7 +192,7 @@ Public Class OM_UserLeaveBlock
                     ' for error display
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
-                    StrLclRet(0) = "-1"
+                    StrLclRet(0) = "0"
 
                     Return StrLclRet
 
@@ -379,8 +379,8 @@ Public Class OM_UserLeaveBlock
                     End If
                 End If
 
-                ' Unlike the other branches, the text is read in en-US regardless of evUsrBrwLang.
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                ' As in the other branches, the text is read in the language of evUsrBrwLang.
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
 
                 If StrLclRet(0) = "-1" Then objtxn.FuncCommitTransaction(struniqueid) Else objtxn.FuncRollbackTransaction(struniqueid)
                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
@@ -442,13 +442,14 @@ Public Class OM_UserLeaveBlock
 
                 If StrLclRetval(0) = "0" Then
                     strerrmsg = StrLclRetval(1)
+                    StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
                     Return StrLclRet
 
                 End If
 
-                If StrLclRet(0) = "0" Then
+                If StrLclRetval(0) = "0" Then
                     strerrmsg = StrLclRet(1)
                     StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
@@ -461,12 +462,12 @@ Public Class OM_UserLeaveBlock
                     ' means no pending record exists, so the screen is built from DsSel.
                     StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strLoc)
 
-                    If StrRet1(0) = "-1" Then
+                    If StrLclRet(0) = "-1" Then
                         Dim dsSEd As New DataSet
-                        dsSEd = objTDll.FnXMLToDS(StrRet1(1), "")
-                        objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evRecModifiedStatus", dsSEd.Tables(0).Rows(0)("SendToEdit"))
-                        objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedBy", dsSEd.Tables(0).Rows(0)("LstModBy"))
-                        objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedDate", dsSEd.Tables(0).Rows(0)("LstModDt"))
+                        dsSEd = objTDll.FnXMLToDS(StrLclRet(1), "")
+                        objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evRecModifiedStatus", "Y")
+                        objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedBy", dsSEd.Tables(0).Rows(0)("CrtdBy"))
+                        objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedDate", dsSEd.Tables(0).Rows(0)("CrtdDt"))
                         dsSEd = Nothing
                     End If
                     If StrLclRet(0) = "6" Then
@@ -730,9 +731,9 @@ Public Class OM_UserLeaveBlock
                 StrArr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
             End If
-            ' Commit runs on both outcomes. On a result other than "-1", the callee's text in
-            ' StrArr(1) becomes the message and status "0" is returned.
-            objtx.FuncCommitTransaction(struniqueid1)
+            ' Only "-1" commits; any other result rolls back. On a result other than "-1", the
+            ' callee's text in StrArr(1) becomes the message and status "0" is returned.
+            If StrArr(0) = "-1" Then objtx.FuncCommitTransaction(struniqueid1) Else objtx.FuncRollbackTransaction(struniqueid1)
 
             Return StrArr
 
