@@ -153,8 +153,7 @@ Public Class OM_UserLeaveUnBlock
                 ' Catch below then rolls back and rethrows.
                 StrLclRet = objdal.FuncModifyLeaveBlock(strScrnXml, struniqueid, ds, strCrtdBy, CDate(strCrtdDtTime))
 
-                ' Both outcomes return status "-1". Only the appended message (P020 or P006) and
-                ' the commit or rollback differ.
+                ' A failure returns status "0" with message P006 and rolls back.
                 If StrLclRet(0) = "-1" Then
                     ''Set the success return string
                     StrRet(0) = "-1"
@@ -163,7 +162,7 @@ Public Class OM_UserLeaveUnBlock
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else
                     ''Set the error return string
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     ''To get the common error message.
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "Process", objTDll.FNReadResource("P006", strlang, "MSG"), "")
                     objtxn.FuncRollbackTransaction(struniqueid)
@@ -186,7 +185,7 @@ Public Class OM_UserLeaveUnBlock
                 If StrLclRet(0) = "0" Then
                     strerrmsg = StrLclRet(1)
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
+                    StrLclRet(0) = "0"
                     Return StrLclRet
                 End If
                 ' The transaction is begun only after validation has passed, at the UdtRcCommitted
@@ -351,9 +350,9 @@ Public Class OM_UserLeaveUnBlock
                 ElseIf StrLclRet(0) = "5" Then
                     strMsgID = "P008"
                 End If
-                ' Unlike the other branches, the message text here is read for "en-US" rather than
-                ' the user's browser language.
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                ' As in the other branches, the message text here is read for the user's browser
+                ' language.
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                 ' Only "-1" commits; every other approval code rolls back everything done since
                 ' the transaction began.
                 If StrLclRet(0) = "-1" Then
@@ -415,10 +414,11 @@ Public Class OM_UserLeaveUnBlock
                 strRetVal = objBL.VerifyExistingUser(strXml, struniqueid)
                 If strRetVal(0) = "0" Then
                     strerrmsg = strRetVal(1)
+                    StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
-                ElseIf StrLclRet(0) = "0" Then
-                    strerrmsg = StrLclRet(1)
+                ElseIf strRetVal(0) = "0" Then
+                    strerrmsg = strRetVal(1)
                     StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
@@ -426,12 +426,12 @@ Public Class OM_UserLeaveUnBlock
 
                 Dim dsXML As New DataSet
                 StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strKeyVal)
-                If strBrnRet(0) = "-1" Then
+                If StrLclRet(0) = "-1" Then
                     Dim dsUnAuth As New DataSet
-                    dsUnAuth = objTDll.FnXMLToDS(strBrnRet(1), "")
-                    objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evRecModifiedStatus", dsUnAuth.Tables(0).Rows(0).Item("SendToEdit"))
-                    objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedBy", dsUnAuth.Tables(0).Rows(0).Item("LstModBy"))
-                    objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedDate", dsUnAuth.Tables(0).Rows(0).Item("LstModDt"))
+                    dsUnAuth = objTDll.FnXMLToDS(StrLclRet(1), "")
+                    objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evRecModifiedStatus", "Y")
+                    objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedBy", dsUnAuth.Tables(0).Rows(0).Item("CrtdBy"))
+                    objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evModifiedDate", dsUnAuth.Tables(0).Rows(0).Item("CrtdDt"))
                     dsUnAuth = Nothing
                 End If
 
@@ -626,7 +626,7 @@ Public Class OM_UserLeaveUnBlock
             strCrtdBy = objWELNONOGEN.FnRtnEntColValue(colEvParam, "evUsrId")
             strCrtdDt = objWELNONOGEN.FnRtnEntColValue(colEvParam, "evLogDt")
             strBrnCode = objWELNONOGEN.FnRtnEntColValue(colEvParam, "evBrId")
-            strDateTim = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
+            strDateTim = objWELNONOGEN.FnRtnEntColValue(colEvParam, "evDateTime")
             strscrId = objWELNONOGEN.FnRtnEntColValue(colEvParam, "evScrId")
             struniqueid = strMnuid & strCrtdBy & strDateTim
             strlang = objWELNONOGEN.FnRtnEntColValue(colEvParam, "evUsrBrwLang")
