@@ -51,4 +51,14 @@ Public Class UserPrivilagesTests
         Assert.Equal("V", FnOprtns(StrHolder("e")))
         Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrHolder("e") & "|M_BANK"))
     End Sub
+
+    <Fact>
+    Public Sub AnApprovalAppliesThePendingChangeNotTheApproversScreen()
+        FnAddHolder(StrHolder("f"))
+        FnSql("INSERT INTO ""SAM_tUsrPrvlg"" (""UserId"", ""MnuId"", ""Approve"") VALUES ($1, 'M_BANK', 'Y')", StrHolder("f"))
+        FnSql("INSERT INTO ""SAM_tUsrMnuOprtn"" VALUES ($1, 'M_BANK', 'V')", StrHolder("f"))
+        Assert.Equal("P001", FnSet("MC", "MAKER", StrHolder("f"), "N~New"))
+        Assert.Equal("P003", FnSet("A", "CHECKER", StrHolder("f"), "D~Delete"))
+        Assert.Equal("N", FnOprtns(StrHolder("f")))
+    End Sub
 End Class

@@ -279,11 +279,10 @@ Partial Public Class OM_UserPrivilages
                 DetailXML = DetailDs.Tables(0).Rows(0).Item("HDU_PK_ID")
                 ReturnString = objDrft.FnGetDraft(UniqueId, DetailXML)
                 ds = objTDll.FnXMLToDS(ReturnString(1), "")
-                ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
-
-                ds.Tables(0).Rows(0)("HDU_PK_ID") = DetailXML
+                If ds.Tables(0).Rows.Count > 0 Then ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item("XmlStr"), "")
 
                 If ds.Tables(0).Rows.Count > 0 Then
+                    ds.Tables(0).Rows(0)("HDU_PK_ID") = DetailXML
                     ReturnString(0) = "-1"
                     ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
                 Else
@@ -462,6 +461,7 @@ Partial Public Class OM_UserPrivilages
             Return ReturnString
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -495,13 +495,7 @@ Partial Public Class OM_UserPrivilages
                         ReturnString1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, DetailXML, StrBrId)
                         If ReturnString1(0) = "0" Then
                             ReturnString1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, DetailXML, StrBrId, "", StrCtdBy, StrCtdDt, XMLStr)
-                            If ReturnString1(0) = "-1" Then
-                                ReturnString1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, DetailXML, StrBrId, "", StrCtdBy, StrCtdDt, XMLStr)
-                                If ReturnString1(0) <> "-1" Then
-                                    RetVal = "0"
-                                    ErrorFlag = 1
-                                End If
-                            Else
+                            If ReturnString1(0) <> "-1" Then
                                 RetVal = "0"
                                 ErrorFlag = 1
                             End If
@@ -674,7 +668,7 @@ Partial Public Class OM_UserPrivilages
             If ReturnString(0) = "1" Then
                 ds = objTDll.FnXMLToDS(ReturnString(1), "")
                 ds = objTDll.FnXMLToDS(ds.Tables(0).Rows(0).Item(0), "")
-                ReturnString = ObjDAL.FunUpdatePrivilages(UniqueId, XMLString, StrScrId, History, StrCtdBy, StrCtdDt, Operation)
+                ReturnString = ObjDAL.FunUpdatePrivilages(UniqueId, objXMLMsg.FuncSetXMLString(HeaderCol, ds, strerrmsg), StrScrId, History, StrCtdBy, StrCtdDt, Operation)
                 '=======================================================================
                 If ReturnString(0) = "0" Then
                     ErrorFlag = 1
@@ -698,7 +692,7 @@ Partial Public Class OM_UserPrivilages
             ElseIf ReturnString(0) = "5" Then
                 StrMsgId = "P008"
             End If
-            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrMsgId, "PROCESS", objTDll.FNReadResource(StrMsgId, "en-US", "MSG"))
+            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrMsgId, "PROCESS", objTDll.FNReadResource(StrMsgId, StrLang, "MSG"))
         Catch ex As Exception
             Throw
         End Try
