@@ -141,6 +141,7 @@ Public Property ScrXmlSchema As String
                 strVerify = objBL.VerifyFields(strXml, struniqueid)
                 If strVerify(0) = "0" Then
                     strerrmsg = strVerify(1)
+                    StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
@@ -173,11 +174,11 @@ Public Property ScrXmlSchema As String
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
                     objtxn.FuncCloseConnection(struniqueid)
+                    StrLclRet(0) = "-1"
                 Else
                     objtxn.FuncRollbackTransaction(struniqueid)
                     objtxn.FuncCloseConnection(struniqueid)
                 End If
-                StrLclRet(0) = "-1"
                 Return StrLclRet
 
                 ''''Modification Condition
@@ -194,7 +195,7 @@ Public Property ScrXmlSchema As String
                 If StrLclRet(0) = "0" Then
                     strerrmsg = StrLclRet(1)
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
+                    StrLclRet(0) = "0"
                     Return StrLclRet
 
                 End If
@@ -224,7 +225,9 @@ Public Property ScrXmlSchema As String
                         FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                         FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
                         StrLclRet = objdal.FuncUserUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, dsby, strerrmsg), allowoverride, nw, history) ''First Time
-                        StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strScrBrId, "", strCrtdBy, strCrtdDt, strscreenxml)
+                        If StrLclRet(0) = "-1" Then
+                            StrLclRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, strScrBrId, "", strCrtdBy, strCrtdDt, strscreenxml)
+                        End If
 
                     Else
                         StrLclRet = objuna.FnUpdateUnAuth(struniqueid, strScreen, strScrMnVal, strScrBrId, "", strscreenxml, strCrtdBy, strCrtdDt)
@@ -286,7 +289,9 @@ Public Property ScrXmlSchema As String
 
                 Dim nw As String = "N"
 
-                StrLclRet = objdal.FuncUserUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, history, nw)
+                If StrLclRet(0) = "-1" Then
+                    StrLclRet = objdal.FuncUserUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, history, nw)
+                End If
 
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "Process", objTDll.FNReadResource("P004", strlang, "MSG"), "")
@@ -348,9 +353,11 @@ Public Property ScrXmlSchema As String
                     ElseIf StrLclRet(0) = "5" Then
                         strMsgID = "P008"
 
+                    Else
+                        strMsgID = "Err014"
                     End If
                 End If
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else
@@ -401,12 +408,13 @@ Public Property ScrXmlSchema As String
                 strValidateRole = objBL.VerifyExistingUser(strXml, struniqueid)
                 If strValidateRole(0) = "0" Then
                     strerrmsg = strValidateRole(1)
+                    StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
-                If StrLclRet(0) = "0" Then
+                If strValidateRole(0) = "0" Then
 
-                    strerrmsg = StrLclRet(1)
+                    strerrmsg = strValidateRole(1)
                     StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
@@ -474,6 +482,7 @@ Public Property ScrXmlSchema As String
                 strValidateRole = objBL.VerifyNewUser(strXml, struniqueid)
                 If strValidateRole(0) = "0" Then
                     strerrmsg = strValidateRole(1)
+                    StrLclRet(0) = "0"
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
@@ -495,6 +504,9 @@ Public Property ScrXmlSchema As String
                         ds.Tables(0).Rows(0).Item(intcols) = dsdraft.Tables(0).Rows(0).Item(intcols)
                     Next
                     ds.Tables(0).Rows(0).Item("HDU_PK_ID") = strPKID
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    Return StrLclRet
+                Else
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
@@ -524,6 +536,10 @@ Public Property ScrXmlSchema As String
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dss, strerrmsg)
                     StrLclRet(0) = "-1"
                     objtxn.FuncCloseConnection(struniqueid)
+                    Return StrLclRet
+                Else
+                    StrLclRet(0) = "-1"
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 End If
             ElseIf strDcsn = "V" Then
