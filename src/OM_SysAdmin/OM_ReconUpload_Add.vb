@@ -88,7 +88,7 @@ Public Class OM_ReconUpload_Add
             strscreenxml = objTheDll.FnDSToXML(DSSCR)
             strscreenxml = Replace(strscreenxml, "&gt;", ">")
             strscreenxml = Replace(strscreenxml, "&lt;", "<")
-            strScrMVal = DSSCR.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + DSSCR.Tables("SAM_tPurpose").Rows(0)("FilePath")
+            strScrMVal = DSSCR.Tables("SAM_tPurpose").Rows(0)("Purpose") + "|" + DSSCR.Tables("SAM_tPurpose").Rows(0)("DPurpose")
             Select Case strOPRTN
                 Case "U"
                     strPkid = DSSCR.Tables("TBLCONTROLDEF").Rows(0)("HDU_PK_ID")
@@ -102,6 +102,8 @@ Public Class OM_ReconUpload_Add
 
             End Select
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
@@ -139,6 +141,7 @@ Public Class OM_ReconUpload_Add
                 Case "A"
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     unval = objuna.FnApprove(strUnqID, strMnuID, strScrMVal, StrOprBrId, strUsrID, strDtTime)
+                    StrRet(0) = unval(0)
                     If unval(0) = "1" Then
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strpurpose, valuedt, strpurposeDesc, strtotrows, strtotamt, strOPRTN)
                         If StrRet(0) = "-1" Then
@@ -164,18 +167,23 @@ Public Class OM_ReconUpload_Add
                     ElseIf unval(0) = "5" Then
                         strerMsg = "P007"
                     End If
+                    If unval(0) = "2" Then objDATxn.FuncCommitTransaction(strUnqID)
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, strerMsg, "PROCESS", objTheDll.FNReadResource(strerMsg, strLang, "MSG"), "")
                   
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strpurpose, valuedt, strpurposeDesc, strtotrows, strtotamt, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strpurpose, valuedt, strpurposeDesc, strtotrows, strtotamt, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
                     If StrRet(0) = "-1" Then
                         objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
                     Else
                         objDATxn.FuncRollbackTransaction(strUnqID)
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V082", "PROCESS", objTheDll.FNReadResource("V082", strLang, "MSG"), "")
                     End If
             End Select
             StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSSCR, StrErrMsg)
@@ -183,8 +191,9 @@ Public Class OM_ReconUpload_Add
         Catch ex As Exception
 
             objDATxn.FuncRollbackTransaction(strUnqID)
-            objDATxn.FuncCloseConnection(strUnqID)
+            Throw
         Finally
+            objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
 
@@ -254,6 +263,7 @@ Public Class OM_ReconUpload_Add
                     End If
                 Case "BTNBtnUpload"
                     StrDispFld = ""
+                    objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     If Not _ParentMnuId = "" Then
                         strreturn = objuna.FnFetchFrmUnAuth(strUnqID, _ParentMnuId, strScrMVal, StrOprBrId)
                         If strreturn(0) = "0" Then
@@ -281,11 +291,18 @@ Public Class OM_ReconUpload_Add
                             StrEdit = "0"
                         End If
                     End If
+                    If StrEdit = "0" Then
+                        objDATxn.FuncRollbackTransaction(strUnqID)
+                    Else
+                        objDATxn.FuncCommitTransaction(strUnqID)
+                    End If
                     strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DSScr, StrErrMsg)
 
             End Select
             Return strreturn
         Catch ex As Exception
+            Throw
+        Finally
             objDATxn.FuncCloseConnection(strUnqID)
         End Try
     End Function
