@@ -408,9 +408,10 @@ Partial Public Class OM_ReceiptNoModification
             ' "-1". Otherwise the message returned by that call is passed back.
             RetStr = objAuth.FnDelUnAuthRecs(strUniqueId, strMnuID, strBrdPrdAcct, strBrID)
             If RetStr(0) = "-1" Then
-                objDAL.FnDelete(strUniqueId, BrdID, PrdID, AcctID)
-                RetStr(0) = "-1"
-                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", objthedll.FNReadResource("P002", StrLang, "MSG"))
+                RetStr = objDAL.FnDelete(strUniqueId, BrdID, PrdID, AcctID)
+                If RetStr(0) = "-1" Then
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", objthedll.FNReadResource("P002", StrLang, "MSG"))
+                End If
                 RetStr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             Else
                 RetStr(0) = "0"
@@ -418,8 +419,11 @@ Partial Public Class OM_ReceiptNoModification
                 RetStr(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
             End If
 
-            ' Commit runs on both branches. Only an exception rolls back.
-            objDATxn.FuncCommitTransaction(strUniqueId)
+            If RetStr(0) = "-1" Then
+                objDATxn.FuncCommitTransaction(strUniqueId)
+            Else
+                objDATxn.FuncRollbackTransaction(strUniqueId)
+            End If
             Return RetStr
 
         Catch ex As Exception

@@ -85,6 +85,7 @@ Public Class FMarkingTests
         Dim StrHist As String = CStr(FnSql("SELECT max(""HistPKID"") FROM ""DEP_tDupCertDetl_H"" WHERE ""AcctID"" = $1", StrAcct & "r"))
         Assert.Contains("<RcptNo>R1</RcptNo>", New OM_ReceiptNoModification().FnFetchFrmDB(FnRcptReq("H", "MAKER", "", StrHist), False)(1))
         Assert.Equal("P002", FnMsgCodes(New OM_ReceiptNoModification().FnDeleteFrmDB(FnRcptReq("D", "MAKER", ""), False)(1)))
+        Assert.Equal("0", New OM_ReceiptNoModification().FnDeleteFrmDB(FnRcptReq("D", "MAKER", ""), False)(0))
     End Sub
 
     <Fact>
