@@ -60,6 +60,7 @@ Public Class AutoPostDetailsTests
     Public Sub ADeleteOfAMissingPurposeIsNotToldDone()
         Dim StrRet() As String = New OM_AutoPostDetails().FnDeleteFrmDB(FnApReq("D", "MAKER", "none" & StrRun), False)
         Assert.Equal({"0", ""}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal("0", CStr(New OM_SysAdmin.OM_GLAutoPostDetails().FnDeleteFrmDB(FnGlReq("D", "MAKER", "none" & StrRun, ""), False)(0)))
     End Sub
 
     <Fact>

@@ -335,9 +335,10 @@ Public Class OM_GLAutoPostDetails
             objtxn.FuncBeginTransaction(strUniqId, UdtTransactionLevel.ReadCommitted)
             StrLclRet = objuna.FnDelUnAuthRecs(strUniqId, strMenuId, strMainval, strlang)
             If StrLclRet(0) = "-1" Then
-                ObjDAl.FnDelete(strUniqId, strMainval)
-                StrLclRet(0) = "-1"
-                strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                StrLclRet = ObjDAl.FnDelete(strUniqId, strMainval)
+                If StrLclRet(0) = "-1" Then
+                    strErrMsg = objXMLMsg.FuncAppendMessage(strErrMsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                End If
                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strErrMsg)
             Else
                 StrLclRet(0) = "0"
