@@ -23,7 +23,7 @@ Public Class UploadPart2Tests
         Return {FnUi(objOM, StrXml, "BTNBtnView", StrFile)(0)}.Concat(IO.File.ReadAllLines(StrFile)).ToArray
     End Function
 
-    ''' <summary>The batch uploaded by MAKER (none for no rows), refused to MAKER (whose open transaction is then ended) and approved by CHECKER: the approval's message codes.</summary>
+    ''' <summary>The batch uploaded by MAKER (none for no rows), refused to MAKER (whose key is then ended) and approved by CHECKER: the approval's message codes.</summary>
     Private Shared Function FnUploadApprove(ByVal objNew As Func(Of Object), ByVal StrMnu As String, ByVal StrPurpose As String, ByVal StrFile As String, ByVal StrRows As String) As String
         If StrRows <> "" Then FnUi(objNew(), FnUpReq(StrMnu, StrPurpose, StrFile, StrRows, "U", "MAKER"), "BTNBtnUpload")
         Assert.Equal("P010", FnMsgCodes(objNew().FnSetToDB(FnUpReq(StrMnu, StrPurpose, StrFile, "", "A", "MAKER"), False)(1)))

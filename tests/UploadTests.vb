@@ -19,8 +19,7 @@ Public Class UploadTests
     End Function
 
     ''' <summary>
-    ''' Ends the user's key: a handler that leaves a refused approval's transaction open on it holds
-    ''' the pending row's lock until then; the start's process ends there.
+    ''' Ends the user's key, as the start's process ends there.
     ''' </summary>
     Friend Shared Sub FnEndKey(ByVal StrUsr As String)
         Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection(StrUsr & "S_UP" & StrRun)

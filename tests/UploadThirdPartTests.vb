@@ -65,7 +65,7 @@ Public Class UploadThirdPartTests
         Return CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrTblVal))
     End Function
 
-    ''' <summary>A refused approval leaves its transaction, and the pending row's lock, open on the user's key.</summary>
+    ''' <summary>Ends the user's key, as the start's process ends there.</summary>
     Private Shared Sub FnEndKey(ByVal StrUsr As String)
         Call New TTDataAccess.FRW.TTDataAccess.DAComCon().FuncCloseConnection(StrUsr & "S13" & StrRun)
     End Sub

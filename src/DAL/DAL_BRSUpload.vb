@@ -26,8 +26,8 @@ Namespace DAL_SysAdmin
     ''' </list>
     ''' The Purpose names the upload (list BSOPR), so "Purpose|DPurpose" finds one screen's batch. An
     ''' upload screen's DAL inherits this class and names its tables and checks in the protected
-    ''' constructor. A refused approval (FnApprove "2" to "5") leaves the handler's transaction open on
-    ''' its key, holding the pending row's lock until the process ends.
+    ''' constructor. After an approval that does not post (FnApprove "2" to "5") the handler keeps
+    ''' the approval that "2" records and closes its key.
     ''' </summary>
     Public Class DAL_BRSUpload
         Protected objtxn As New DAComCon
