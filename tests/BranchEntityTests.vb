@@ -33,12 +33,15 @@ Public Class BranchEntityTests
         Dim StrRet() As String = FnSet("R", "CHECKER", StrBr & "a")
         Assert.Equal({"0", "P004"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("Y", FnBr("Reject", StrBr & "a"))
+        Assert.Equal("E001", FnMsgCodes(FnSet("R", "CHECKER", StrBr & "a")(1)))
     End Sub
 
     <Fact>
     Public Sub ADirectChangeKeepsHistoryAndTheViewShowsTheAddress()
         FnSet("NC", "MAKER", StrBr & "b", "M_BRANCH_AUTO")
         Assert.Equal("AUTO", FnBr("LstApprvdBy", StrBr & "b"))
+        Assert.Equal("E001", FnMsgCodes(New OM_BranchEntity().FnSetToDB(FnBrReq("MC", "MAKER", StrBr & "b", "<ADDS><ADD ADDTYPE=""R"" ADDR1=""7 New road""/></ADDS>", StrMnu:="M_BRANCH_AUTO"), "false")(1)))
+        Assert.Equal("Camp NC", FnBr("BrName", StrBr & "b"))
         Dim StrAdd As String = "<ADDS><ADD PURPOSE=""BRAN"" ID=""" & StrBr & "b"" ADDTYPE=""R"" ADDR1=""7 New road""/></ADDS>"
         Assert.Equal("P001", FnMsgCodes(New OM_BranchEntity().FnSetToDB(FnBrReq("MC", "MAKER", StrBr & "b", StrAdd, StrMnu:="M_BRANCH_AUTO"), "false")(1)))
         Assert.Equal("Camp MC", FnBr("BrName", StrBr & "b"))
@@ -52,7 +55,9 @@ Public Class BranchEntityTests
     <Fact>
     Public Sub ASavedBranchIsCheckedForAddressGLHeadParentAndKey()
         Assert.Equal("V013", FnMsgCodes(New OM_BranchEntity().FnSetToDB(FnBrReq("NC", "MAKER", StrBr & "c", ""), "false")(1)))
-        Assert.Equal("V002", FnMsgCodes(New OM_BranchEntity().FnSetToDB(FnBrReq("NC", "MAKER", StrBr & "c", StrParent:="BR02", StrLevel:="1"), "false")(1)))
+        Dim StrRet() As String = New OM_BranchEntity().FnSetToDB(FnBrReq("NC", "MAKER", StrBr & "c", StrParent:="BR02", StrLevel:="1"), "false")
+        Assert.Equal("V002", FnMsgCodes(StrRet(1)))
+        Assert.Contains("<BrId>" & StrBr & "c</BrId>", StrRet(1))
         FnSql("UPDATE ""SAM_tBrMst"" SET ""GLHeadId"" = $1 WHERE ""BrId"" = 'BR02'", "GL" & StrBr & "c")
         Assert.Equal("V018", FnMsgCodes(FnSet("NC", "MAKER", StrBr & "c")(1)).Split(","c).Last)
         Assert.Null(FnSql("SELECT ""BrId"" FROM ""SAM_tBrMst"" WHERE ""BrId"" = $1", StrBr & "c"))

@@ -184,10 +184,10 @@ Public Class OM_BranchEntity
                 ' adds V018 and leads to a rollback.
                 StrGLvalidation = objdal.FuncSAM_sValidGL(struniqueid, allowoverride, GLHeadId)
                 If StrLclRet(0) = "0" Then
-                    strerrmsg = StrRet(1)
+                    strerrmsg = StrLclRet(1)
                     StrRet(1) = "-1"
                     objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evTASKNAME", "LowLevel")
-                    StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 ElseIf StrLclRet(0) = "-1" And StrGLvalidation(0) = "-1" Then
 
@@ -211,6 +211,9 @@ Public Class OM_BranchEntity
                         StrLclRet = objdal.FuncSAM_sBranchInsert(objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), addstatus1, struniqueid, allowoverride)
                         strScrChangXML = objTDll.FnDSToXML(ds)
                         StrRet = objuna.FnInsertUnAuth(struniqueid, strScreen, strScrMnVal, BrId, "", strCrtdBy, strCrtdDt, strScrChangXML)
+                        If StrRet(0) <> "-1" Then
+                            StrLclRet = StrRet
+                        End If
 
                     End If
                     dsobj = ds.Copy
@@ -328,6 +331,9 @@ Public Class OM_BranchEntity
                         For count1 = 0 To count1 - 1
                             strXml = FnAssignAddsToDS("BRAN", strScrMnVal, "", straddress1, strCrtdDt, strCrtdBy, Mode)
                             StrRet = objadd.FuncSetToDB(struniqueid, strXml, "Y", "")
+                            If StrRet(0) <> "-1" Then
+                                StrLclRet(0) = StrRet(0)
+                            End If
                         Next
                     End If
                     If StrLclRet(0) = "-1" Then
@@ -346,8 +352,7 @@ Public Class OM_BranchEntity
 
                 End If
 
-                ' Commit rests on slot 0 only; the address write results in StrRet do not take
-                ' part.
+                ' Commit rests on slot 0, which also carries a failed address write.
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else
@@ -417,14 +422,17 @@ Public Class OM_BranchEntity
 
                 Dim addstatus1r, addstatus2r As String
                 strtxnflag = "Y"
-                ' The result of FnReject is replaced by the branch update result on the next call.
-                ' Only the update decides commit or rollback.
-                StrLclRet = objuna.FnReject(struniqueid, strScreen, strScrMnVal, BrId)
+                ' The result of FnReject is kept in StrRet. A failed rejection or update rolls
+                ' back.
+                StrRet = objuna.FnReject(struniqueid, strScreen, strScrMnVal, BrId)
                 addstatus1r = "R"
                 addstatus2r = "N"
                 ' A rejection passes flags "R" and "N" to the update. Approval passes "N" and "Y",
                 ' and direct modification passes "Y" and "N".
                 StrLclRet = objdal.FuncSAM_SBranchUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, addstatus1r, addstatus2r)
+                If StrRet(0) <> "-1" Then
+                    StrLclRet(0) = StrRet(0)
+                End If
 
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "Process", objTDll.FNReadResource("P004", strlang, "MSG"), "")
@@ -491,8 +499,8 @@ Public Class OM_BranchEntity
                     strMsgID = "P008"
                 End If
 
-                ' The message text is read in en-US, not in the user's language strlang.
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                ' The message text is read in the user's language strlang.
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
 
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
