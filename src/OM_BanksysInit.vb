@@ -327,12 +327,14 @@ Public Class OM_BanksysInit
             ElseIf Mode = "R" Then
                 Dim strunauth As String
                 strtxnflag = "Y"
-                StrLclRet = objuna.FnReject(struniqueid, strScreen, strScrMnVal, strBrchId)
+                StrRet = objuna.FnReject(struniqueid, strScreen, strScrMnVal, strBrchId)
                 strunauth = "R"
                 Dim strsuth As String = "N"
-                ' FnReject's status is overwritten here, so only this update decides commit or
-                ' rollback.
+                ' FnReject's status is kept in StrRet. A failed rejection or update rolls back.
                 StrLclRet = objdal.FuncSAM_SBranchUpdate(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, strunauth, strsuth)
+                If StrRet(0) <> "-1" Then
+                    StrLclRet(0) = StrRet(0)
+                End If
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "Process", objTDll.FNReadResource("P004", strlang, "MSG"), "")
                     StrLclRet(1) = strerrmsg
@@ -389,8 +391,7 @@ Public Class OM_BanksysInit
                         strMsgID = "P008"
                     End If
                 End If
-                ' The message text is always read in en-US, not in the user's browser language.
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, "en-US", "MSG"), "")
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, strMsgID, "Process", objTDll.FNReadResource(strMsgID, strlang, "MSG"), "")
                 If StrLclRet(0) = "-1" Then
                     objtxn.FuncCommitTransaction(struniqueid)
                 Else

@@ -41,6 +41,7 @@ Public Class BanksysInitTests
         Dim StrRet() As String = FnSet("R", "CHECKER", StrBnk & "c")
         Assert.Equal({"0", "P004"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("Y", FnDetl("Reject", StrBnk & "c"))
+        Assert.Equal("E001", FnMsgCodes(FnSet("R", "CHECKER", StrBnk & "c")(1)))
     End Sub
 
     <Fact>
