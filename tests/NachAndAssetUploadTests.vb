@@ -1,6 +1,6 @@
 Imports WELNONO.OM_SysAdmin
 ''' <summary>The fixed asset, future marking, higher education, LS want, MICR, NHB claim and NACH upload screens, each call as the start makes it.</summary>
-Public Class UploadPart2Tests
+Public Class NachAndAssetUploadTests
     ''' <summary>A request of an upload screen: its SAM_tPurpose row (file name made unique to the run), the rows, and the entity variables.</summary>
     Private Shared Function FnUpReq(ByVal StrMnu As String, ByVal StrPurpose As String, ByVal StrFile As String, ByVal StrRows As String, ByVal StrTag As String, ByVal StrUsr As String, Optional ByVal StrPKID As String = "", Optional ByVal StrValueDt As String = "2026-12-14") As String
         Return FnReq("<SAM_tPurpose><Purpose>" & StrPurpose & "</Purpose><Valuedt>" & StrValueDt & "</Valuedt><Totrows>2</Totrows><Totamt>30</Totamt><TotDrAmt>15</TotDrAmt>" &

@@ -1,6 +1,6 @@
 Imports WELNONO.OM_SysAdmin
 ''' <summary>The upload screens of rates of interest, reconciliation, refinance, service tax, sweeps, TDS, take-overs, bulk and data, each call as the start makes it.</summary>
-Public Class UploadThirdPartTests
+Public Class InterestTaxAndSweepUploadTests
     ''' <summary>
     ''' A screen: its handler, menu, upload purpose, whether its pending key is Purpose|DPurpose (else
     ''' DPurpose alone), two good rows, rows its View reports, the lines it writes for them, and the
