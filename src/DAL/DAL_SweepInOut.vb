@@ -14,7 +14,7 @@ Namespace DAL_SysAdmin
 
         ''' <summary>"0" when the upload holds no row to sweep; else "-1" and the bad rows of DAL_ROIUpload's check, none when all pass.</summary>
         Public Overrides Function FnValidationchk(ByVal StrXml As String, ByVal StrUnqId As String) As String()
-            If Not objTDll.FnXMLToDS(StrXml).Tables.Contains("SAM_tBrMst") Then Return {"0", ""}
+            If Not objTDll.FnXMLToDS(StrXml).Tables.Contains(StrRowTbl) Then Return {"0", ""}
             Return {"-1", MyBase.FnValidationchk(StrXml, StrUnqId)(1)}
         End Function
 
@@ -25,7 +25,7 @@ Namespace DAL_SysAdmin
         Public Function FnValidationData(ByVal StrXml As String, ByVal StrUnqId As String) As String()
             If MyBase.FnValidationchk(StrXml, StrUnqId)(0) <> "-1" Then Return {"0", ""}
             Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT p.""Totrows"" FROM XMLTABLE('/*/SAM_tPurpose' PASSING CAST($1 AS xml) COLUMNS ""Totrows"" text PATH 'Totrows', ""Totamt"" text PATH 'Totamt') p, " &
-                                                     "(SELECT count(*) AS ""RowCnt"", sum(""Amount"") AS ""AmtSum"" FROM XMLTABLE('/*/SAM_tBrMst' PASSING CAST($1 AS xml) COLUMNS ""Amount"" numeric PATH 'Amount') r) t " &
+                                                     "(SELECT count(*) AS ""RowCnt"", sum(""Amount"") AS ""AmtSum"" FROM XMLTABLE('/*/" & StrRowTbl & "' PASSING CAST($1 AS xml) COLUMNS ""Amount"" numeric PATH 'Amount') r) t " &
                                                      "WHERE p.""Totrows"" = t.""RowCnt""::text AND CASE WHEN p.""Totamt"" ~ '^[0-9]{1,15}(\.[0-9]{1,2})?$' THEN p.""Totamt""::numeric = t.""AmtSum"" ELSE false END", StrXml)
             Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), ""}
         End Function
