@@ -92,8 +92,7 @@ Namespace SAM.DAL
 
         ''' <summary>The time windows kept in the history under the HistPKID given, or "" when there are none.</summary>
         Public Function FuncSAM_sSelSTRest_H(ByVal StrUnqId As String, ByVal StrPKID As String) As String
-            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""FromTime"", ""ToTime"" FROM """ & StrHist & """ WHERE ""HistPKID""::text = $1 ORDER BY ""FromTime""", StrPKID)
-            Return FnRtnDtl(ds)
+            Return FnRtnDtl(objtxn.FuncExecuteDS(StrUnqId, "SELECT ""FromTime"", ""ToTime"" FROM """ & StrHist & """ WHERE ""HistPKID""::text = $1 ORDER BY ""FromTime""", StrPKID))
         End Function
 
         ''' <summary>"-1" and the record's SendToEdit, LstModBy and LstModDt, or "0" when it is not there.</summary>
