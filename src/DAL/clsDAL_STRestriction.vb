@@ -108,7 +108,7 @@ Namespace SAM.DAL
             Return {If(ds.Tables(0).Rows.Count > 0, "-1", "0"), objTDll.FnDSToXML(ds)}
         End Function
 
-        ''' <summary>The header row of a record as XML (table "Table"), empty when it is not there.</summary>
+        ''' <summary>The header row of a record as a DataSet (table "Table"), empty when it is not there.</summary>
         Public Function FnSelHdr(ByVal StrUnqId As String, ByVal StrKeyVal As String) As DataSet
             Return objtxn.FuncExecuteDS(StrUnqId, "SELECT * FROM """ & StrHdr & """ WHERE """ & StrKey & """ = $1", StrKeyVal)
         End Function
