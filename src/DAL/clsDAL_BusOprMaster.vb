@@ -37,8 +37,7 @@ Namespace SAM.DAL
         ''' </summary>
         Public Function FuncSAM_sBusMaster_Upd(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrEdit As String, ByVal StrHist As String) As String()
             Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim IntRows As Integer = FnUpdRecord(StrUnqId, ds, ColnEntVar, StrEdit = "R", StrEdit = "Y", StrEdit = "N", StrHist = "Y")
+            Dim IntRows As Integer = FnUpdRecord(StrUnqId, FnScrDS(StrXml, ColnEntVar), ColnEntVar, StrEdit = "R", StrEdit = "Y", StrEdit = "N", StrHist = "Y")
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
 

@@ -62,8 +62,7 @@ Namespace SAM.DAL
         ''' </summary>
         Public Function FuncSAM_sUpdScrMst(ByVal StrUnqId As String, ByVal StrXml As String, ByVal StrAllowOverride As String, ByVal StrAppNdRej As String, ByVal StrHist As String) As String()
             Dim ColnEntVar() As Collection = Nothing
-            Dim ds As DataSet = FnScrDS(StrXml, ColnEntVar)
-            Dim IntRows As Integer = FnUpdRecord(StrUnqId, ds, ColnEntVar, StrAppNdRej = "R", StrAppNdRej = "Y", StrAppNdRej = "N",
+            Dim IntRows As Integer = FnUpdRecord(StrUnqId, FnScrDS(StrXml, ColnEntVar), ColnEntVar, StrAppNdRej = "R", StrAppNdRej = "Y", StrAppNdRej = "N",
                                                  FnIsHistory(StrUnqId, "", objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")) = "Y")
             Return {If(IntRows > 0, "-1", "0"), ""}
         End Function
