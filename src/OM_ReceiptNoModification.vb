@@ -440,8 +440,8 @@ Partial Public Class OM_ReceiptNoModification
             StrRet(0) = "-1"
             Dim strRetVal As String = "-1"
             ' ErrorFlag is a String, so this stores "0", and the later ErrorFlag = 0 test converts
-            ' it back to a number. Of the shown helpers, only FnInsert sets it to 1, and only
-            ' FnInsert makes the transaction roll back.
+            ' it back to a number. FnInsert, FnUpdate, FnReject and FnApprove set it to 1 on a
+            ' failed write, which makes the transaction roll back.
             ErrorFlag = 0
             objXMLMsg.FuncGetXMLString(strXmlMsg, HeaderCol, Detailds, StrErrMsg, _ScrXmlSchema)
             'Getting The Value from the XML Message
@@ -475,9 +475,7 @@ Partial Public Class OM_ReceiptNoModification
             ' commit or rollback below.
             ObjDB.FuncBeginTransaction(UniqueId, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.RepeatableRead)        '05-Apr-2011
 
-            ' ReturnString(0) is "-1" on every path that returns normally, including after a
-            ' rollback. The caller can tell outcomes apart only through the messages in the
-            ' returned XML.
+            ' ReturnString(0) is "-1" unless a failed write sets it to "0" and rolls back.
             ReturnString(0) = "-1"
 
             ObjBL.ScrXmlCaption = _ScrXmlCaption
@@ -488,18 +486,33 @@ Partial Public Class OM_ReceiptNoModification
             Select Case Operation
                 Case "NC" 'To Insert A Record After Confirmation
                     Call FnInsert()
-                    ReturnString(0) = "-1"
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"))
+                    If ErrorFlag = 0 Then
+                        ReturnString(0) = "-1"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"))
+                    Else
+                        ReturnString(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"))
+                    End If
 
                 Case "MC"
                     Call FnUpdate()
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"))
-                    ReturnString(0) = "-1"
+                    If ErrorFlag = 0 Then
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"))
+                        ReturnString(0) = "-1"
+                    Else
+                        ReturnString(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"))
+                    End If
 
                 Case "GC"
                     Call FnDraftConfirm()
-                    ReturnString(0) = "-1"
-                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"))
+                    If ErrorFlag = 0 Then
+                        ReturnString(0) = "-1"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"))
+                    Else
+                        ReturnString(0) = "0"
+                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"))
+                    End If
 
                 Case "NF"
                     Call FnInsertDraft()
@@ -518,9 +531,8 @@ Partial Public Class OM_ReceiptNoModification
 
             End Select
 
-            ' Only the "NC" and "GC" paths can reach a rollback here, through FnInsert. "MC",
-            ' "NF", "GF", "R" and "A" commit whatever their helpers wrote, whatever status those
-            ' helpers got back.
+            ' A failed write in "NC", "GC", "MC", "R" or "A" rolls back here. "NF" and "GF" commit
+            ' whatever their helpers wrote, whatever status those helpers got back.
             If ErrorFlag = 0 Then
                 ObjDB.FuncCommitTransaction(UniqueId)      '05-Apr-2011
             Else
@@ -534,7 +546,7 @@ Partial Public Class OM_ReceiptNoModification
 
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
-            Exit Function
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)         '05-Apr-2011
         End Try
@@ -850,14 +862,13 @@ Partial Public Class OM_ReceiptNoModification
                 Exit Function
             End If
 
-            objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strKey, StrBrId, "", StrCtdBy, StrCtdDt, StrXMl)
+            If _ParentMnuId = "" Then StrValRet1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strKey, StrBrId, "", StrCtdBy, StrCtdDt, StrXMl)
 
             If _ParentMnuId <> "" Then
                 StrValRet1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, strKey, StrBrId)
                 If StrValRet1(0) = "0" Then
                     StrValRet1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strKey, StrBrId, "", StrCtdBy, StrCtdDt, StrXMl)
                     If StrValRet1(0) = "-1" Then
-                        StrValRet1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, strKey, StrBrId, "", StrCtdBy, StrCtdDt, StrXMl)
                         If StrValRet1(0) <> "-1" Then Fnum = "0"
                     Else
                         Fnum = "0"
@@ -898,10 +909,11 @@ Partial Public Class OM_ReceiptNoModification
                 End If
 
                 StrIsHistorical = "N"
-                objDAL.FnUpdate(UniqueId, StrXMl, StrScrId, StrIsHistorical, StrCtdBy, StrCtdDt, Operation, "Y")
+                StrValRet = objDAL.FnUpdate(UniqueId, StrXMl, StrScrId, StrIsHistorical, StrCtdBy, StrCtdDt, Operation, "Y")
             Else
-                objDAL.FnUpdate(UniqueId, StrXMl, StrScrId, StrIsHistorical, StrCtdBy, StrCtdDt, Operation, "N")
+                StrValRet = objDAL.FnUpdate(UniqueId, StrXMl, StrScrId, StrIsHistorical, StrCtdBy, StrCtdDt, Operation, "N")
             End If
+            If StrValRet(0) <> "-1" Then ErrorFlag = 1
 
         Catch ex As Exception
             Throw
@@ -909,10 +921,10 @@ Partial Public Class OM_ReceiptNoModification
 
     End Function
     Public Function FnDraftConfirm() As String
-        ' The insert runs before the draft is removed. If FnInsert fails and sets ErrorFlag, this
-        ' method still deletes the draft whose id came from HDU_PK_ID.
+        ' The insert runs before the draft is removed. If FnInsert fails and sets ErrorFlag, the
+        ' draft whose id came from HDU_PK_ID is kept.
         Call FnInsert()
-        objDraft.FnDeleteDraft(UniqueId, strPKID)
+        If ErrorFlag = 0 Then objDraft.FnDeleteDraft(UniqueId, strPKID)
     End Function
     Public Function FnInsertDraft() As String
         Dim StrValRet(3) As String
@@ -949,6 +961,8 @@ Partial Public Class OM_ReceiptNoModification
             StrMsgId = "P004"
         Else
             StrMsgId = "E001"
+            ErrorFlag = 1
+            ReturnString(0) = "0"
         End If
 
         ' The message text is always read in "en-US", whatever StrLang holds. The same applies to
@@ -979,6 +993,8 @@ Partial Public Class OM_ReceiptNoModification
                     StrMsgId = "P003" 'Approved  Successfully
                 Else
                     StrMsgId = "E014"
+                    ErrorFlag = 1
+                    ReturnString(0) = "0"
                 End If
             ElseIf StrValRet(0) = "2" Then
                 StrMsgId = "P003"

@@ -16,8 +16,8 @@ Public Class FMarkingTests
                      "evUsrId", StrUsr, "evMnuId", "M_FMARK", "evScrId", "SCR_FMARK", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
     End Function
 
-    Private Function FnRcptReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrRcptNo As String, Optional ByVal StrPKID As String = "") As String
-        Dim StrKey As String = "<CustID>C02</CustID><BrID>BR01</BrID><BrName/><PrdID>FD01</PrdID><PrdName/><AcctID>" & StrAcct & "r</AcctID>"
+    Private Function FnRcptReq(ByVal StrTag As String, ByVal StrUsr As String, ByVal StrRcptNo As String, Optional ByVal StrPKID As String = "", Optional ByVal StrSfx As String = "r") As String
+        Dim StrKey As String = "<CustID>C02</CustID><BrID>BR01</BrID><BrName/><PrdID>FD01</PrdID><PrdName/><AcctID>" & StrAcct & StrSfx & "</AcctID>"
         Return FnReq("<DEP_tDupCertDetl>" & StrKey & "<CertType>FDR</CertType><CertIssDt>2026-12-14</CertIssDt><RcptNo>" & StrRcptNo & "</RcptNo><TXTold_micrno>400002001</TXTold_micrno><TXTOLD_IFICCODE/><TXTOLD_BANKNAME>Old Bank</TXTOLD_BANKNAME><TXTOLD_IFSCACCTID/><TXTOLD_BRNAME/></DEP_tDupCertDetl>" &
                      "<ARC_tFileDetl>" & StrKey & "</ARC_tFileDetl><TBLCONTROL><OprBrID/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID>" & StrPKID & "</HDU_PK_ID></TBLCONTROLDEF>",
                      "evUsrId", StrUsr, "evMnuId", "M_RCPTMOD", "evScrId", "SCR_RCPT", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", StrTag)
@@ -86,6 +86,26 @@ Public Class FMarkingTests
         Assert.Contains("<RcptNo>R1</RcptNo>", New OM_ReceiptNoModification().FnFetchFrmDB(FnRcptReq("H", "MAKER", "", StrHist), False)(1))
         Assert.Equal("P002", FnMsgCodes(New OM_ReceiptNoModification().FnDeleteFrmDB(FnRcptReq("D", "MAKER", ""), False)(1)))
         Assert.Equal("0", New OM_ReceiptNoModification().FnDeleteFrmDB(FnRcptReq("D", "MAKER", ""), False)(0))
+        Dim StrRet() As String = New OM_ReceiptNoModification().FnSetToDB(FnRcptReq("MC", "MAKER", "R3"), False)
+        Assert.Equal({"0", "E001", "0"}, {StrRet(0), FnMsgCodes(StrRet(1)), CStr(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", "BR01|FD01|" & StrAcct & "r"))})
+        StrRet = New OM_ReceiptNoModification().FnSetToDB(FnRcptReq("R", "CHECKER", "R3"), False)
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Call New OM_ReceiptNoModification().FnSetToDB(FnRcptReq("NC", "MAKER", "R4"), False)
+        FnSql("DELETE FROM ""DEP_tDupCertDetl"" WHERE ""AcctID"" = $1", StrAcct & "r")
+        StrRet = New OM_ReceiptNoModification().FnSetToDB(FnRcptReq("A", "CHECKER", "R4"), False)
+        Assert.Equal({"0", "E014", "1"}, {StrRet(0), FnMsgCodes(StrRet(1)), CStr(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", "BR01|FD01|" & StrAcct & "r"))})
+    End Sub
+
+    <Fact>
+    Public Sub AReceiptNumberIsQueuedOnceAndASecondOneOfTheAccountIsRefused()
+        Dim objRcpt As New OM_ReceiptNoModification With {.ParentMnuId = "M_PARENT"}
+        Assert.Equal("P006", FnMsgCodes(objRcpt.FnSetToDB(FnRcptReq("NC", "MAKER", "R1", StrSfx:="q"), False)(1)))
+        Assert.Equal(1L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", "BR01|FD01|" & StrAcct & "q"))
+        For Each StrTag As String In {"NC", "GC"}
+            Dim StrRet() As String = New OM_ReceiptNoModification().FnSetToDB(FnRcptReq(StrTag, "MAKER", "R1", StrSfx:="q"), False)
+            Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Next
+        Assert.ThrowsAny(Of Exception)(Function() New OM_ReceiptNoModification().FnSetToDB(FnRcptReq("NC", "MAKER", "R1", StrSfx:="q").Replace("<TBLCONTROLDEF><HDU_PK_ID></HDU_PK_ID></TBLCONTROLDEF>", ""), False))
     End Sub
 
     <Fact>
