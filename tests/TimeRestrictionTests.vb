@@ -43,6 +43,8 @@ Public Class TimeRestrictionTests
         Assert.Equal("V002", FnSet("NC", "MAKER", StrMnu & "b", "&lt;GRID&gt;&lt;W FromTime=""19:00"" ToTime=""08:00""/&gt;&lt;/GRID&gt;"))
         Assert.Equal("V013", FnSet("NC", "MAKER", StrMnu & "b", "&lt;GRID&gt;&lt;W FromTime=""19:00""/&gt;&lt;/GRID&gt;"))
         Assert.Equal("V031", FnSet("NC", "MAKER", "NO" & StrMnu))
+        Assert.Equal("E001", FnSet("MC", "MAKER", StrMnu & "b"))
+        Assert.Equal("E001", FnMsgCodes(New SAM.OM.OM_STRestriction().FnSetToDB(FnStReq("GC", "MAKER", StrMnu & "b", StrDay, "0"), "false")(1)))
         Assert.Equal("P006", FnSet("NC", "MAKER", StrMnu & "b"))
         Assert.Equal("V027", FnSet("NC", "MAKER", StrMnu & "b"))
     End Sub
@@ -54,6 +56,7 @@ Public Class TimeRestrictionTests
         Assert.Equal("P001", FnSet("MC", "MAKER", StrMnu & "c", StrEve))
         Assert.Equal("Y", FnHdr("SendToEdit", StrMnu & "c"))
         Assert.Equal("P004", FnSet("R", "CHECKER", StrMnu & "c", StrEve))
+        Assert.Equal("E001", FnSet("R", "CHECKER", StrMnu & "c", StrEve))
         Assert.Equal("N", FnHdr("SendToEdit", StrMnu & "c"))
         Assert.Equal("09:00", CStr(FnSql("SELECT ""FromTime"" FROM ""SAM_tScrTimeRstrctDtl"" WHERE ""Menu_Id"" = $1", StrMnu & "c")))
         FnSet("MC", "MAKER", StrMnu & "c", StrEve)
@@ -61,10 +64,14 @@ Public Class TimeRestrictionTests
         Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrMnu & "c")))
         Dim StrPKID As String = CStr(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrMnu & "c"))
         Assert.Contains("14:00", New SAM.OM.OM_STRestriction().FnFetchFrmDB(FnStReq("U", "CHECKER", StrMnu & "c", "", StrPKID))(1))
-        Assert.Equal("P003", FnSet("A", "CHECKER", StrMnu & "c", StrEve))
+        Assert.Equal("P003", FnSet("A", "CHECKER", StrMnu & "c"))
         Assert.Equal("14:00", CStr(FnSql("SELECT ""FromTime"" FROM ""SAM_tScrTimeRstrctDtl"" WHERE ""Menu_Id"" = $1", StrMnu & "c")))
         Dim StrHist As String = CStr(FnSql("SELECT max(""HistPKID"") FROM ""SAM_tScrTimeRstrctHist"" WHERE ""Menu_Id"" = $1", StrMnu & "c"))
         Assert.Contains("09:00", New SAM.OM.OM_STRestriction().FnFetchFrmDB(FnStReq("H", "CHECKER", StrMnu & "c", "", StrHist))(1))
+        FnSet("MC", "MAKER", StrMnu & "c")
+        FnSql("DELETE FROM ""SAM_tScrTimeRstrctDtl"" WHERE ""Menu_Id"" = $1", StrMnu & "c")
+        FnSql("DELETE FROM ""SAM_tScrTimeRstrctHdr"" WHERE ""Menu_Id"" = $1", StrMnu & "c")
+        Assert.Equal("E001", FnSet("A", "CHECKER", StrMnu & "c"))
     End Sub
 
     <Fact>

@@ -264,20 +264,22 @@ Public Class OM_STRestriction
                         StrRet = objdraft.FnDeleteDraft(struniqueid, strPKID)
                         If StrRet(0) = "0" Then
                             EFlag = True
+                            strerrmsg = objXMLMsg.FuncAppendMessage(StrRet(1), "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), vbNullString)
                         End If
                     End If
 
 
                     ' Every step that returns "0" sets EFlag, so one failure rolls back the whole
-                    ' unit instead of committing part of it.
+                    ' unit instead of committing part of it, and "0" is answered.
                     If EFlag Then
                         objtxn.FuncRollbackTransaction(struniqueid)
+                        StrLclRet(0) = "0"
                     Else
                         objtxn.FuncCommitTransaction(struniqueid)
+                        StrLclRet(0) = "-1"
                     End If
 
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                    StrLclRet(0) = "-1"
                     Return StrLclRet
 
                 End If
@@ -358,8 +360,12 @@ Public Class OM_STRestriction
                     End If
                 End If
 
-                ' The reply message follows the status of the last step, P001 for "-1" and E001
-                ' otherwise, read in the user's browser language.
+                ' A step that returned "0" has set EFlag and fails the reply even when a later step
+                ' succeeded. The message is P001 for "-1" and E001 otherwise, read in the user's
+                ' browser language.
+                If EFlag Then
+                    StrLclRet(0) = "0"
+                End If
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), vbNullString)
                     StrLclRet(1) = strerrmsg
@@ -440,13 +446,16 @@ Public Class OM_STRestriction
                 tranmode2 = objtxn.FuncBeginTransaction(struniqueid, UdtTransactionLevel.ReadCommitted)
                 ' Reject clears the pending entry and then updates the table in the same
                 ' transaction.
-                StrLclRet = objuna.FnReject(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
-                If StrLclRet(0) = "0" Then
+                StrRet = objuna.FnReject(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
+                If StrRet(0) = "0" Then
                     EFlag = True
                 End If
-                ' This overwrites the reject result, so the message reflects only the update.
-                ' EFlag still reflects both steps.
+                ' The reject result is kept in StrRet, so a failed reject or update fails the
+                ' message and the status.
                 StrLclRet = objDAL.FuncSAM_sUPDSTRest(struniqueid, strXml, allowoverride)
+                If StrRet(0) <> "-1" Then
+                    StrLclRet(0) = StrRet(0)
+                End If
                 If StrLclRet(0) = "0" Then
                     EFlag = True
                 End If
@@ -498,19 +507,23 @@ Public Class OM_STRestriction
 
                     objDAL.ScrXmlSchema = _ScrXmlSchema
 
-                    StrLclRet = objDAL.FuncSAM_sUPDSTRest(struniqueid, strXml, allowoverride)
+                    StrLclRet = objDAL.FuncSAM_sUPDSTRest(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride)
                     If StrLclRet(0) = "0" Then
                         EFlag = True
                     End If
                     ' The pending entry is deleted only inside the same transaction as the table
                     ' update, so the approval is either applied and dequeued together or not at
-                    ' all.
-                    StrLclRet = objuna.FnDeleteUnAuth(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
-                    If StrLclRet(0) = "0" Then
+                    ' all. The delete result is kept in StrRet, so a failed update still fails the
+                    ' reply.
+                    StrRet = objuna.FnDeleteUnAuth(struniqueid, strMnuid, strScrMnVal, StrOprBrID)
+                    If StrRet(0) = "0" Then
                         EFlag = True
+                        StrLclRet(0) = "0"
                     End If
                     If StrLclRet(0) = "-1" Then
                         strMsgID = "P003"
+                    Else
+                        strMsgID = "E001"
                     End If
                 ElseIf StrLclRet(0) = "2" Then
                     strMsgID = "P014"
