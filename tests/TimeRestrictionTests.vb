@@ -93,18 +93,20 @@ Public Class TimeRestrictionTests
         Assert.Contains("<Menu_Id>DRAFT" & StrRun & "</Menu_Id>", StrRet(1))
     End Sub
 
-    Private Function FnUtReq(ByVal StrTag As String, ByVal StrUser As String, ByVal StrKey As String) As String
-        Return FnReq("<SAM_tUsrTimeRstrct_h><UsrId>" & StrKey & "</UsrId><DUsrId/><AllowHolidayAccess>Y</AllowHolidayAccess></SAM_tUsrTimeRstrct_h><SAM_tUsrTimeRstrctGrd><Address_GrdXml>" & StrDay & "</Address_GrdXml></SAM_tUsrTimeRstrctGrd>" &
+    Private Function FnUtReq(ByVal StrTag As String, ByVal StrUser As String, ByVal StrKey As String, Optional ByVal StrHol As String = "Y") As String
+        Return FnReq("<SAM_tUsrTimeRstrct_h><UsrId>" & StrKey & "</UsrId><DUsrId/><AllowHolidayAccess>" & StrHol & "</AllowHolidayAccess></SAM_tUsrTimeRstrct_h><SAM_tUsrTimeRstrctGrd><Address_GrdXml>" & StrDay & "</Address_GrdXml></SAM_tUsrTimeRstrctGrd>" &
                      "<TBLCONTROL><HdnOprBrId/></TBLCONTROL><TBLCONTROLDEF><HDU_PK_ID/></TBLCONTROLDEF>", "evUsrId", StrUser, "evMnuId", "M_UTREST", "evScrId", "S_UTREST", "evLogDt", "2026-12-14", "evBrId", "BR01", "evDateTime", StrRun, "evOprtnTag", StrTag)
     End Function
 
-    Private Function FnUtSet(ByVal StrTag As String, ByVal StrUser As String, ByVal StrKey As String) As String
-        Return FnMsgCodes(New SAM.OM.OMUTRestriction().FnSetToDB(FnUtReq(StrTag, StrUser, StrKey), "false")(1))
+    Private Function FnUtSet(ByVal StrTag As String, ByVal StrUser As String, ByVal StrKey As String, Optional ByVal StrHol As String = "Y") As String
+        Return FnMsgCodes(New SAM.OM.OMUTRestriction().FnSetToDB(FnUtReq(StrTag, StrUser, StrKey, StrHol), "false")(1))
     End Function
 
     <Fact>
     Public Sub AUserRestrictionNeedsAKnownUserAndIsApproved()
         Assert.Equal("V031", FnUtSet("NC", "MAKER", "NO" & StrUsr))
+        Assert.Equal("E001", FnUtSet("MC", "MAKER", StrUsr))
+        Assert.Equal("E001", FnUtSet("GC", "MAKER", StrUsr))
         Assert.Equal("P006", FnUtSet("NC", "MAKER", StrUsr))
         Assert.Equal("P003", FnUtSet("A", "CHECKER", StrUsr))
         Assert.Equal("YY", CStr(FnSql("SELECT ""Approve"" || ""AllowHolidayAccess"" FROM ""SAM_tUsrTimeRstrct_h"" WHERE ""UsrId"" = $1", StrUsr)))
@@ -115,9 +117,18 @@ Public Class TimeRestrictionTests
     Public Sub AUserRestrictionChangeWaitsOnceForApproval()
         FnUtSet("NC", "MAKER", StrUsr & "m")
         FnUtSet("A", "CHECKER", StrUsr & "m")
-        Assert.Equal("P001", FnUtSet("MC", "MAKER", StrUsr & "m"))
-        FnUtSet("MC", "MAKER", StrUsr & "m")
+        Assert.Equal("P001", FnUtSet("MC", "MAKER", StrUsr & "m", "N"))
+        FnUtSet("MC", "MAKER", StrUsr & "m", "N")
         Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_UTREST' AND ""TblVal"" = $1", StrUsr & "m")))
         Assert.Equal("P003", FnUtSet("A", "CHECKER", StrUsr & "m"))
+        Assert.Equal("N", CStr(FnSql("SELECT ""AllowHolidayAccess"" FROM ""SAM_tUsrTimeRstrct_h"" WHERE ""UsrId"" = $1", StrUsr & "m")))
+        FnUtSet("MC", "MAKER", StrUsr & "m")
+        FnUtSet("R", "CHECKER", StrUsr & "m")
+        Assert.Equal("E001", FnUtSet("R", "CHECKER", StrUsr & "m"))
+        FnUtSet("MC", "MAKER", StrUsr & "m")
+        FnSql("DELETE FROM ""SAM_tUsrTimeRstrctDtl"" WHERE ""UsrId"" = $1", StrUsr & "m")
+        FnSql("DELETE FROM ""SAM_tUsrTimeRstrct_h"" WHERE ""UsrId"" = $1", StrUsr & "m")
+        FnUtSet("R", "CHECKER", StrUsr & "m")
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_UTREST' AND ""TblVal"" = $1", StrUsr & "m")))
     End Sub
 End Class

@@ -168,21 +168,23 @@ Public Class OMUTRestriction
                 If mode = "GC" Then
 
                     StrRet = objdraft.FnDeleteDraft(struniqueid, strPKID)
-                    If StrRet(0) = "0" Then EFlag = True
+                    If StrRet(0) = "0" Then
+                        EFlag = True
+                        strerrmsg = objXMLMsg.FuncAppendMessage(StrRet(1), "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    End If
 
                 End If
                 ' Any step that reported "0" has set EFlag. The record, the queue entries and the
-                ' draft deletion are then undone together.
+                ' draft deletion are then undone together, and "0" is answered.
                 If EFlag = True Then
                     objtxn.FuncRollbackTransaction(struniqueid)
-
+                    StrLclRet(0) = "0"
                 Else
 
                     objtxn.FuncCommitTransaction(struniqueid)
-
+                    StrLclRet(0) = "-1"
                 End If
                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                StrLclRet(0) = "-1"
                 Return StrLclRet
 
             ElseIf mode = "MC" Then
@@ -243,8 +245,9 @@ Public Class OMUTRestriction
                         If StrLclRet(0) = "0" Then EFlag = True
                     End If
                 End If
-                ' The message depends only on the result of the last step: P001 for "-1",
-                ' otherwise E001.
+                ' A step that reported "0" has set EFlag, and fails the answer even when a later
+                ' step succeeded: P001 for "-1", otherwise E001.
+                If EFlag = True Then StrLclRet(0) = "0"
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "Process", objTDll.FNReadResource("P001", strlang, "MSG"), "")
                     StrLclRet(1) = strerrmsg
@@ -317,11 +320,15 @@ Public Class OMUTRestriction
             ElseIf mode = "R" Then
 
                 strtxnflag = "Y"
-                ' Reject removes the pending entry and then updates the restriction row. A "0"
-                ' from either call marks the work for rollback.
-                StrLclRet = objuna.FnReject(struniqueid, strmnuid, strScrMnVal, StrOprBrID)
-                If StrLclRet(0) = "0" Then EFlag = True
+                tranmode2 = objtxn.FuncBeginTransaction(struniqueid, DAComCon.UdtTransactionLevel.ReadCommitted)
+                ' Reject removes the pending entry and then updates the restriction row in one
+                ' transaction. A "0" from either call fails the answer and rolls both back.
+                StrRet = objuna.FnReject(struniqueid, strmnuid, strScrMnVal, StrOprBrID)
+                If StrRet(0) = "0" Then EFlag = True
                 StrLclRet = objDAL.FuncSAM_sUPDUTRest(struniqueid, strXml, allowoverride)
+                If StrRet(0) <> "-1" Then
+                    StrLclRet(0) = StrRet(0)
+                End If
                 If StrLclRet(0) = "0" Then EFlag = True
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "Process", objTDll.FNReadResource("P004", strlang, "MSG"), "")
@@ -368,19 +375,22 @@ Public Class OMUTRestriction
                     Next
                     objDAL.ScrXmlSchema = _ScrXmlSchema
 
-                    StrLclRet = objDAL.FuncSAM_sUPDUTRest(struniqueid, strXml, allowoverride)
+                    StrLclRet = objDAL.FuncSAM_sUPDUTRest(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride)
 
                     If StrLclRet(0) = "0" Then
                         EFlag = True
                     End If
-                    objuna.FnDeleteUnAuth(struniqueid, strmnuid, strScrMnVal, StrOprBrID)
-                    If StrLclRet(0) = "0" Then
+                    StrRet = objuna.FnDeleteUnAuth(struniqueid, strmnuid, strScrMnVal, StrOprBrID)
+                    If StrRet(0) = "0" Then
                         EFlag = True
+                        StrLclRet(0) = "0"
                     End If
 
                     If StrLclRet(0) = "-1" Then
 
                         strMsgID = "P003"
+                    Else
+                        strMsgID = "E001"
                     End If
                 Else
                     If StrLclRet(0) = "2" Then
