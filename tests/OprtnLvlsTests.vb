@@ -74,9 +74,12 @@ Public Class OprtnLvlsTests
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", StrBr)(1)))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrBr))
         Assert.Contains("<BrID>" & StrBr & "</BrID>", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("G", "MAKER", "", "", StrPKID))(1))
+        Assert.Equal("P006", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnSetToDB(FnOlReq("GC", "MAKER", StrBr & "g", StrPKID:=StrPKID), "false")(1)))
+        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tDraft"" WHERE ""PKID""::text = $1", StrPKID))
         FnSql("INSERT INTO ""CUS_tCusMst"" VALUES ($1, 'Test', 'HO01'), ($2, 'Test', 'HO01')", "LV" & StrRun, "LN" & StrRun)
         FnSql("INSERT INTO ""LON_tDefaultersList"" (""CusID"", ""Approve"") VALUES ($1, 'Y'), ($2, 'N')", "LV" & StrRun, "LN" & StrRun)
         Assert.Equal("V099", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LV" & StrRun))(1)))
+        Assert.Equal("0", New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LV" & StrRun))(0))
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LN" & StrRun))(1)))
         Assert.Null(FnSql("SELECT ""CusID"" FROM ""LON_tDefaultersList"" WHERE ""CusID"" = $1", "LN" & StrRun))
     End Sub

@@ -371,13 +371,13 @@ Namespace SAM.OM
 
                 XMLStr = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                 If strmode = "NC" Or strmode = "GC" Then
-                    tranmode1 = objDATxn.FuncCreateConnection(struniqueid, strconn)
-                    tranmode2 = objDATxn.FuncBeginTransaction(struniqueid, UdtTransactionLevel.ReadCommited)
+                    tranmode1 = objDATxn.FuncCreateConnection(strunqid, strconn)
+                    tranmode2 = objDATxn.FuncBeginTransaction(strunqid, UdtTransactionLevel.ReadCommited)
                     objbl.ScrXmlCaption = _ScrXmlCaption
                     objbl.ScrXmlSchema = _ScrXmlSchema
                     'grid empty validation
 
-                    StrLclRet = objbl.FnGridvalidation(struniqueid, objthedll.FnDSToXML(dsobj))
+                    StrLclRet = objbl.FnGridvalidation(strunqid, objthedll.FnDSToXML(dsobj))
                     ' A status of "0" from grid validation returns at once, before anything is
                     ' written.
                     If StrLclRet(0) = "0" Then
@@ -390,7 +390,7 @@ Namespace SAM.OM
                     ' If the menu needs no approval ("0"), the levels are written straight to the
                     ' approved table. Otherwise they are written and also queued as a pending
                     ' record.
-                    StrLclRet = objuna.FnChkApprv(struniqueid, strMnuID)
+                    StrLclRet = objuna.FnChkApprv(strunqid, strMnuID)
                     If StrLclRet(0) = "0" Then
                         strtempnew = "0"
                         StrLclRet = objdal.FnInsApprvlLvl(strunqid, strMnuID, temp, StrDtTime, strUsrID, strAlwOvrd, strApp, 0, AllowOverride, strmode, strLang)
@@ -405,7 +405,7 @@ Namespace SAM.OM
                     If strmode = "GC" Then
                         ' A save that started from a draft removes that draft, keyed by the
                         ' primary key from TBLCONTROLDEF.
-                        StrRet = objdraft.FnDeleteDraft(struniqueid, strPKID)
+                        StrRet = objdraft.FnDeleteDraft(strunqid, strPKID)
                     End If
                     strscreenxml = objthedll.FnDSToXML(dsobj)
                     ' On success, P020 reports a direct save and P006 reports a record queued for
@@ -428,7 +428,7 @@ Namespace SAM.OM
                         StrLclRet(1) = StrErrMsg
                         StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                     End If
-                    If strtempnew = "-1" Then
+                    If StrLclRet(0) = "-1" Then
                         objDATxn.FuncCommitTransaction(strunqid)
                         StrRet(0) = "-1"
                         TxnFlag = False
@@ -885,8 +885,8 @@ Namespace SAM.OM
         Public Function FnDeleteFrmDB(ByVal XMLStr As String, Optional ByVal AllowOverride As Boolean = False) As String()
             Dim CusID As Object
             Try
-                ' The returned status is always "-1" when no exception occurs. Success or failure
-                ' is carried only in the message XML.
+                ' The returned status is "-1" unless a D delete fails and is rolled back, which
+                ' answers "0".
                 StrRet(0) = "-1"
                 FnAssgnEvToStr(XMLStr, colnEntVar, dsobj)
                 objDATxn.FuncCreateConnection(strunqid, strconn)
@@ -944,6 +944,7 @@ Namespace SAM.OM
                             TxnFlag = False
                         Else
                             objDATxn.FuncRollbackTransaction(strunqid)
+                            StrRet(0) = "0"
                             TxnFlag = False
                         End If
 
