@@ -47,6 +47,8 @@ Public Class SAMSequenceCreatorTests
         Assert.Contains("Prefix=""AC""", FnFetch("H", StrPur)(1))
         FnSet("NC", "MAKER", StrPur & "r")
         Assert.Equal("P004", FnSet("R", "CHECKER", StrPur & "r"))
+        Dim StrRej() As String = New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnSetToDB(FnSqReq("R", "CHECKER", StrPur & "r"), "false")
+        Assert.Equal({"0", "E001"}, {StrRej(0), FnMsgCodes(StrRej(1))})
         Assert.Equal("AC995:NY", FnSeq(StrPur & "r"))
     End Sub
 
@@ -58,6 +60,8 @@ Public Class SAMSequenceCreatorTests
         Assert.Contains("<Purpose>" & StrPur & "</Purpose>", FnFetch("G", "", StrPKID)(1))
         Assert.Equal("P006", FnSet("GC", "MAKER", StrPur, "AC", StrPKID))
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnDeleteFrmDB(FnSqReq("D", "MAKER", StrPur), "false")(1)))
+        Dim StrDel() As String = New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnDeleteFrmDB(FnSqReq("D", "MAKER", StrPur), "false")
+        Assert.Equal({"0", "E001"}, {StrDel(0), FnMsgCodes(StrDel(1))})
         Assert.Equal("", FnSeq(StrPur))
     End Sub
 

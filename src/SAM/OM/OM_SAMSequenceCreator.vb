@@ -378,6 +378,7 @@ Partial Public Class OM_SAMSequenceCreator
                 ObjDB.FuncCommitTransaction(UniqueId)
             Else
                 ObjDB.FuncRollbackTransaction(UniqueId)
+                ReturnString(0) = "0"
             End If
             ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Detailds, strerrmsg)
             Return ReturnString
@@ -424,16 +425,23 @@ Partial Public Class OM_SAMSequenceCreator
             ObjDal.ScrXmlSchema = ScrXmlSchema
             StrSuccess = objAuth.FnDelUnAuthRecs(UniqueId, StrMnuId, UnActLst, strBrId)
             If StrSuccess(0) = "-1" Then
-                ObjDal.FnDelete(UniqueId, UnActLst)
-                StrSuccess(0) = "-1"
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", Strlang, "MSG"), "")
+                StrSuccess = ObjDal.FnDelete(UniqueId, UnActLst)
+                If StrSuccess(0) = "-1" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", ObjtDll.FNReadResource("P002", Strlang, "MSG"), "")
+                Else
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", ObjtDll.FNReadResource("E001", Strlang, "MSG"), "")
+                End If
                 StrSuccess(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
             Else
                 StrSuccess(0) = "0"
                 strerrmsg = StrSuccess(1)
                 StrSuccess(1) = objXMLMsg.FuncSetXMLString(HeaderCol, Ds, strerrmsg)
             End If
-            ObjDB.FuncCommitTransaction(UniqueId)
+            If StrSuccess(0) = "-1" Then
+                ObjDB.FuncCommitTransaction(UniqueId)
+            Else
+                ObjDB.FuncRollbackTransaction(UniqueId)
+            End If
             Return StrSuccess
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
@@ -657,13 +665,17 @@ Partial Public Class OM_SAMSequenceCreator
 
         UnActLst = Detailds.Tables(0).Rows(0).Item("Purpose")
         StrIsHistory = FnIsHistory(UniqueId, StrScrId, StrMnuId)
-        StrSuccess = objAuth.FnReject(UniqueId, StrMnuId, UnActLst, StrBrId)
+        success1 = objAuth.FnReject(UniqueId, StrMnuId, UnActLst, StrBrId)
         StrSuccess = ObjDal.FnUpdate(UniqueId, ObjtDll.FnDSToXML(Detailds), StrScrId, StrIsHistory, StrCtdBy, StrCtdDt, Operation, "N")
+        If success1(0) <> "-1" Then
+            StrSuccess(0) = success1(0)
+        End If
         objAuth.FnDeleteUnAuth(UniqueId, StrMnuId, UnActLst, StrBrId)
         If StrSuccess(0) = "-1" Then
             StrMsgId = "P004"
         Else
             StrMsgId = "E001"
+            ErrorFlag = 1
         End If
         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrMsgId, "PROCESS", ObjtDll.FNReadResource(StrMsgId, "en-US", "MSG"), "")
     End Function
