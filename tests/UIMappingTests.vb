@@ -40,18 +40,27 @@ Public Class UIMappingTests
         Assert.Equal("V031", FnSet("NC", "MAKER", "NOSCR" & StrRun))
         Assert.Equal("V031", FnSet("NC", "MAKER", StrScr & "b", "&lt;ROOT&gt;&lt;ITEMDET OprtnId=""NOOP""/&gt;&lt;/ROOT&gt;"))
         Assert.Equal("V013", FnSet("NC", "MAKER", ""))
+        For Each StrTag As String In {"M", "V", "N"}
+            Dim StrAns As String = New OM_UIMapping().FnFetchFrmDB(FnMapReq(StrTag, "MAKER", "NOSCR" & StrRun))(1)
+            Assert.Equal("V031", FnMsgCodes(StrAns))
+            Assert.Contains("<ScrID>NOSCR" & StrRun & "</ScrID>", StrAns)
+        Next
     End Sub
 
     <Fact>
     Public Sub AChangeWaitsIsRejectedThenApprovedIntoHistory()
+        Dim StrRet() As String = New OM_UIMapping().FnSetToDB(FnMapReq("MC", "MAKER", StrScr & "c"), "false")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrScr & "c"))
         FnSet("NC", "MAKER", StrScr & "c")
         FnSet("A", "CHECKER", StrScr & "c")
         Assert.Equal("P001", FnSet("MC", "MAKER", StrScr & "c", StrOne))
         Assert.Contains("<evRecStatus>U</evRecStatus>", New OM_UIMapping().FnFetchFrmDB(FnMapReq("M", "MAKER", StrScr & "c"))(1))
         Assert.Equal("P004", FnSet("R", "CHECKER", StrScr & "c", StrOne))
+        Assert.Equal("E001", FnSet("R", "CHECKER", StrScr & "c", StrOne))
         Assert.Equal("OP01|OP02", FnOprtns(StrScr & "c"))
         FnSet("MC", "MAKER", StrScr & "c", StrOne)
-        FnSet("A", "CHECKER", StrScr & "c", StrOne)
+        FnSet("A", "CHECKER", StrScr & "c")
         Assert.Equal("OP02", FnOprtns(StrScr & "c"))
         Dim StrHist As String = CStr(FnSql("SELECT max(""HistPKID"")::text FROM ""SAM_tBusnsOprtnUIMapng_H"" WHERE ""ScrID"" = $1", StrScr & "c"))
         Assert.Contains("OprtnId=""OP01""", New OM_UIMapping().FnFetchFrmDB(FnMapReq("H", "MAKER", StrScr & "c", "", StrHist))(1).Replace("&quot;", """"))

@@ -127,7 +127,7 @@ Public Class OM_UIMapping
                 End If
                 ' FnChkApprv returning "0" takes the direct path: the mapping is written to the
                 ' main table and P020 is shown. Any other value also queues the screen XML in the
-                ' unauthorized store for a checker, and P006 is shown.
+                ' unauthorized store for a checker once the mapping is saved, and P006 is shown.
                 StrLclRet = objuna.FnChkApprv(struniqueid, strScreen)
                 If StrLclRet(0) = "0" Then
                     strapprove = "0"
@@ -171,7 +171,8 @@ Public Class OM_UIMapping
                     StrRetVal = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
                     ' StrRetVal(0) is "0" when no pending record exists, which leads to an insert;
                     ' an existing entry is overwritten.
-                    If StrRetVal(0) <> "0" Then
+                    If StrLclRet(0) <> "-1" Then
+                    ElseIf StrRetVal(0) <> "0" Then
                         dsReturn1 = objTDll.FnXMLToDS(StrRetVal(1))
 
                         If dsReturn1.Tables.Count > 0 Then
@@ -185,10 +186,10 @@ Public Class OM_UIMapping
                     End If
                 End If
 
-                ' In GC mode the draft is deleted inside the same transaction, and its result
-                ' replaces StrLclRet, so the commit below follows the draft delete rather than the
-                ' save.
-                If mode = "GC" Then
+                ' In GC mode a successful save is followed by the draft delete inside the same
+                ' transaction, and its result replaces StrLclRet, so a failed delete also rolls back
+                ' the save.
+                If mode = "GC" And StrLclRet(0) = "-1" Then
                     StrLclRet = objdraft.FnDeleteDraft(struniqueid, strPKID)
                 End If
                 ' "-1" is the success code throughout; any other value rolls back the whole save,
@@ -262,10 +263,11 @@ Public Class OM_UIMapping
                     Dim strAuth = "M"
                     Dim strurec = "N"
                     ' With approval required, the mapping is updated with action "M" before the
-                    ' queue entry is written.
+                    ' queue entry is written, and the entry only when the update succeeds.
                     StrLclRet = objDAL.FuncSAM_sUPDUIMapping(objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, strAuth, strurec)
                     StrRetVal = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
-                    If StrRetVal(0) <> "0" Then
+                    If StrLclRet(0) <> "-1" Then
+                    ElseIf StrRetVal(0) <> "0" Then
                         dsReturn1 = objTDll.FnXMLToDS(StrRetVal(1))
 
                         If dsReturn1.Tables.Count > 0 Then
@@ -289,9 +291,12 @@ Public Class OM_UIMapping
                     strtxnflag = False
                 End If
                 objtxn.FuncCloseConnection(struniqueid)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTDll.FNReadResource("P001", strlang, "MSG"))
+                If StrLclRet(0) = "-1" Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTDll.FNReadResource("P001", strlang, "MSG"))
+                Else
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"))
+                End If
                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                StrLclRet(0) = "-1"
                 objtxn.FuncCloseConnection(struniqueid)
                 Return StrLclRet
             ElseIf mode = "NF" Or mode = "GF" Then
@@ -333,9 +338,9 @@ Public Class OM_UIMapping
                 Dim straction As String = "R"
                 Dim MainTabDBField As Integer = 0
                 Dim strURec As String = "N"
-                ' The reject clears the pending entry, then updates the mapping with action "R";
-                ' the update's result decides the commit.
-                StrLclRet = objDAL.FuncSAM_sUPDUIMapping(strXml, allowoverride, straction, strURec)
+                ' The reject clears the pending entry, then, when there was one, updates the
+                ' mapping with action "R"; the update's result decides the commit.
+                If StrLclRet(0) = "-1" Then StrLclRet = objDAL.FuncSAM_sUPDUIMapping(strXml, allowoverride, straction, strURec)
                 If StrLclRet(0) = "-1" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P004", "PROCESS", objTDll.FNReadResource("P004", strlang, "MSG"))
                     StrLclRet(1) = strerrmsg
@@ -366,7 +371,7 @@ Public Class OM_UIMapping
                 If StrLclRet(0) = "1" Then
                     dssupd = objTDll.FnXMLToDS(StrLclRet(1))
                     ' Row 0, column 0 holds the queued screen XML, and ds is replaced by it so the
-                    ' response shows the approved values.
+                    ' update applies and the response shows the approved values.
                     ds1 = objTDll.FnXMLToDS(CStr(dssupd.Tables(0).Rows(0)(0)))
                     ds = ds1.Copy
                     Dim i As Integer
@@ -379,7 +384,7 @@ Public Class OM_UIMapping
                     Dim straction As String = "A"
                     Dim MainTabDBField As Integer = 1
                     Dim strURec As String = "Y"
-                    StrLclRet = objDAL.FuncSAM_sUPDUIMapping(strXml, allowoverride, straction, strURec)
+                    StrLclRet = objDAL.FuncSAM_sUPDUIMapping(objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg), allowoverride, straction, strURec)
                     ' Only the mapping update's result decides commit or rollback below; this
                     ' delete carries the same struniqueid as the open transaction.
                     objuna.FnDeleteUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
@@ -461,9 +466,9 @@ Public Class OM_UIMapping
                 objBL.ScrXmlCaption = _ScrXmlCaption
                 StrLclRet = objBL.FnKeyvaldtn(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
                 If StrLclRet(0) = "0" Then
-                    strerrmsg = StrRet(1)
+                    strerrmsg = StrLclRet(1)
                     StrRet(1) = "-1"
-                    StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 ElseIf StrLclRet(0) = "-1" Then
                     Dim dstempunauth As New DataSet
@@ -531,7 +536,7 @@ Public Class OM_UIMapping
                 If StrLclRet(0) = "0" Then
                     strerrmsg = StrLclRet(1)
                     StrRet(1) = "-1"
-                    StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 ElseIf StrLclRet(0) = "-1" Then
                     Dim dsReturn As New DataSet
@@ -614,9 +619,9 @@ Public Class OM_UIMapping
                 objBL.ScrXmlCaption = _ScrXmlCaption
                 StrLclRet = objBL.FnKeyvaldtn(struniqueid, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
                 If StrLclRet(0) = "0" Then
-                    strerrmsg = StrRet(1)
+                    strerrmsg = StrLclRet(1)
                     StrRet(1) = "-1"
-                    StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
                 ElseIf StrLclRet(0) = "-1" Then
                     Dim dstempnext As New DataSet
