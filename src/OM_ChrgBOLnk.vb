@@ -205,6 +205,7 @@ Partial Public Class OM_ChrgBOLnk
                         StrErrMsg = strHDUStatusDraft(1)
                         strHDUStatusDraft(0) = "0"
                         strHDUStatusDraft(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, StrErrMsg)
+                        Return strHDUStatusDraft
                     Else
                         strHDUStatusDraft = objAuth.FnFetchFrmUnAuth(StrUniqueId, StrTlrId, StrRecPKID, StrBrId)
 
@@ -300,6 +301,7 @@ Partial Public Class OM_ChrgBOLnk
                         StrErrMsg = strHDUStatusDraft(1)
                         strHDUStatusDraft(0) = "0"
                         strHDUStatusDraft(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, StrErrMsg)
+                        Return strHDUStatusDraft
                     Else
                         strHDUStatusDraft = ObjBL.FnChkPrd(StrUniqueId, strPrdID, strHDUPkID, StrErrMsg, StrLang, True)
                         If strHDUStatusDraft(0) = "0" Then
@@ -456,17 +458,24 @@ Partial Public Class OM_ChrgBOLnk
 
             StrRtnVal = objAuth.FnDelUnAuthRecs(StrUnqId, StrTlrId, strPKID, StrBrId)
             If StrRtnVal(0) = "-1" Then
-                objDAL.FnDelete(StrUnqId, ds.Tables(0).Rows(0).Item(1), StrVrsnNum)
-                StrRtnVal(0) = "-1"
-                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", _
-               objthedll.FNReadResource("P002", StrLang, "MSG"), "")
+                StrRtnVal = objDAL.FnDelete(StrUnqId, ds.Tables(0).Rows(0).Item(1), StrVrsnNum)
+                If StrRtnVal(0) = "-1" Then
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P002", "Process", _
+                   objthedll.FNReadResource("P002", StrLang, "MSG"), "")
+                Else
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "Process", objthedll.FNReadResource("E001", StrLang, "MSG"), "")
+                End If
                 StrRtnVal(1) = objXMLMsg.FuncSetXMLString(ColEntVar, ds, StrErrMsg)
             Else
                 StrRtnVal(0) = "0"
                 StrErrMsg = StrRtnVal(1)
                 StrRtnVal(1) = objXMLMsg.FuncSetXMLString(ColEntVar, ds, StrErrMsg)
             End If
-            objTxn.FuncCommitTransaction(StrUnqId)
+            If StrRtnVal(0) = "-1" Then
+                objTxn.FuncCommitTransaction(StrUnqId)
+            Else
+                objTxn.FuncRollbackTransaction(StrUnqId)
+            End If
 
             Return StrRtnVal
         Catch ex As Exception
@@ -557,8 +566,13 @@ Partial Public Class OM_ChrgBOLnk
                                 Return ReturnString
                             End If
                             FnInsert()
-                            ReturnString(0) = "-1"
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")
+                            If ErrorFlag = 0 Then
+                                ReturnString(0) = "-1"
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")
+                            Else
+                                ReturnString(0) = "0"
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"), "")
+                            End If
 
                         End If
                     End If
@@ -603,8 +617,13 @@ Partial Public Class OM_ChrgBOLnk
                         Return ReturnString
                     ElseIf ReturnString(0) = "-1" Then
                         FnDraftConfirm()
-                        ReturnString(0) = "-1"
-                        StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")
+                        If ErrorFlag = 0 Then
+                            ReturnString(0) = "-1"
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P006", "PROCESS", objthedll.FNReadResource("P006", StrLang, "MSG"), "")
+                        Else
+                            ReturnString(0) = "0"
+                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"), "")
+                        End If
                     End If
                 Case "NF"
                     FnInsertDraft()
@@ -629,6 +648,7 @@ Partial Public Class OM_ChrgBOLnk
             Return ReturnString
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -950,12 +970,7 @@ Partial Public Class OM_ChrgBOLnk
                         RtnMsg1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId)
                         If RtnMsg1(0) = "0" Then
                             RtnMsg1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", StrCtdBy, StrCtdDt, dsXml)
-                            If RtnMsg1(0) = "-1" Then
-                                RtnMsg1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", StrCtdBy, StrCtdDt, dsXml)
-                                If RtnMsg1(0) <> "-1" Then
-                                    StrUnAuthStat = "0"
-                                End If
-                            Else
+                            If RtnMsg1(0) <> "-1" Then
                                 StrUnAuthStat = "0"
                             End If
                         Else
@@ -1052,18 +1067,21 @@ Partial Public Class OM_ChrgBOLnk
     End Function
     Public Function FnReject() As String
         Dim RtMsg() As String = New String(3) {}
+        Dim RtMsg1() As String
         Dim HistoryStat As String
         Dim StrScrTblVal As String
 
         StrScrTblVal = Detailds.Tables(0).Rows(0).Item(1) + "|" + Detailds.Tables(0).Rows(0).Item(3)
         HistoryStat = FnIsHistory(UniqueId, StrScrId, StrMnuId)
-        RtMsg = objAuth.FnReject(UniqueId, StrMnuId, StrScrTblVal, StrBrId)
+        RtMsg1 = objAuth.FnReject(UniqueId, StrMnuId, StrScrTblVal, StrBrId)
         RtMsg = objDAL.FnUpdate(UniqueId, objthedll.FnDSToXML(Detailds), StrScrId, HistoryStat, StrCtdBy, StrCtdDt, Operation, "N")
         objAuth.FnDeleteUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId)
-        If RtMsg(0) = "-1" Then
+        If RtMsg(0) = "-1" And RtMsg1(0) = "-1" Then
             StrMsgId = "P004"
         Else
             StrMsgId = "E001"
+            ErrorFlag = 1
+            ReturnString(0) = "0"
         End If
         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objthedll.FNReadResource(StrMsgId, "en-US", "MSG"), "")
     End Function

@@ -31,6 +31,15 @@ Public Class ChrgBOLnkTests
         Assert.Equal("N", FnLnk("Approve", "1"))
         Assert.Equal(2L, CLng(FnSql("SELECT count(*) FROM ""SAM_tChrgBOLnkDtl"" WHERE ""OprtnId"" = $1 AND ""VrsnNo"" = '1'", StrOp)))
         Assert.Equal("V027", FnSet("NC", "MAKER", "1"))
+        Dim StrRet() As String = New OM_ChrgBOLnk().FnFetchFrmDB(FnChReq("M", "MAKER", "9"), False)
+        Assert.Equal({"0", "V017"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.ThrowsAny(Of Exception)(Function() New OM_ChrgBOLnk().FnSetToDB(FnChReq("NC", "MAKER", New String("9"c, 21)), False))
+    End Sub
+
+    <Fact>
+    Public Sub ALinkUnderAParentMenuIsQueuedOnce()
+        Assert.Equal("P006", FnMsgCodes(New OM_ChrgBOLnk() With {.ParentMnuId = "M_PARENT"}.FnSetToDB(FnChReq("NC", "MAKER", "5"), False)(1)))
+        Assert.Equal(1L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrOp & "|5"))
     End Sub
 
     <Fact>
@@ -47,6 +56,7 @@ Public Class ChrgBOLnkTests
         Assert.Equal("N", FnLnk("SendToEdit", "2"))
         FnSet("MC", "MAKER", "2", StrOne)
         Assert.Equal("P003", FnSet("A", "CHECKER", "2", StrOne))
+        Assert.Equal("E001", FnSet("R", "CHECKER", "2", StrOne))
         Assert.Equal("75", CStr(FnSql("SELECT ""ChrgAmt"" FROM ""SAM_tChrgBOLnkDtl"" WHERE ""OprtnId"" = $1 AND ""VrsnNo"" = '2'", StrOp)))
         StrRet = New OM_ChrgBOLnk().FnFetchFrmDB(FnChReq("V", "CHECKER", "2"), False)
         Assert.Contains("ChrgAmt=""75""", StrRet(1))
@@ -60,9 +70,14 @@ Public Class ChrgBOLnkTests
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrOp & "|3"))
         Assert.Equal("P006", FnSet("GC", "MAKER", "3", StrTwo, StrPKID))
         Assert.Null(FnSql("SELECT 1 FROM ""SAM_tDraft"" WHERE ""PKID""::text = $1", StrPKID))
+        FnSet("NF", "MAKER", "3")
+        StrPKID = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrOp & "|3"))
+        Dim StrRet() As String = New OM_ChrgBOLnk().FnSetToDB(FnChReq("GC", "MAKER", "3", StrTwo, StrPKID), False)
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("N", FnLnk("Approve", "3"))
         Assert.Equal("P002", FnMsgCodes(New OM_ChrgBOLnk().FnDeleteFrmDB(FnChReq("D", "MAKER", "3"), False)(1)))
         Assert.Null(FnSql("SELECT 1 FROM ""SAM_tChrgBOLnk"" WHERE ""OprtnId"" = $1 AND ""VrsnNo"" = '3'", StrOp))
+        Assert.Equal("0", New OM_ChrgBOLnk().FnDeleteFrmDB(FnChReq("D", "MAKER", "3"), False)(0))
         Assert.Null(FnSql("SELECT 1 FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrOp & "|3"))
     End Sub
 
