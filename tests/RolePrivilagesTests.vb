@@ -113,4 +113,39 @@ Public Class RolePrivilagesTests
         Assert.Equal("P002", FnMsgCodes(FnDeleteFrmDB(FnPrvReq("D", "MAKER", StrHolder("d")))(1)))
         Assert.Null(FnSql("SELECT ""OprtnId"" FROM """ & StrOprtnTbl & """ WHERE """ & StrHolderCol & """ = $1", StrHolder("d")))
     End Sub
+
+    <Fact>
+    Public Sub ASaveThatTheDatabaseRefusesThrows()
+        Assert.ThrowsAny(Of Exception)(Function() FnSetToDB(FnPrvReq("NC", "MAKER", StrHolder("b"), "TOOLONGOPRTN~X", "", "M_MENU")))
+    End Sub
+
+    ' The facts below are the role rights screen's own; the user rights screen skips them.
+    <Fact>
+    Public Sub ANewRecordUnderAParentMenuWaitsOnce()
+        If Me.GetType IsNot GetType(RolePrivilagesTests) Then Return
+        Assert.Equal("-1", New OM_RolePrivilages With {.ParentMnuId = "M_SAM"}.FnSetToDB(FnPrvReq("NC", "MAKER", StrHolder("a"), "V", "", "M_MENU"), False)(0))
+        Assert.Equal(1L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrHolder("a") & "|M_MENU"))
+    End Sub
+
+    <Fact>
+    Public Sub AFailedSaveAnswersFailureAndAnApprovalAppliesThePendingChange()
+        If Me.GetType IsNot GetType(RolePrivilagesTests) Then Return
+        Assert.Equal("E001", FnSet("MC", "MAKER", StrHolder("e")))
+        Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrHolder("e") & "|M_BANK"))
+        FnSet("NC", "MAKER", StrHolder("e"), "N~New")
+        Dim StrRet() As String = FnSetToDB(FnPrvReq("NC", "MAKER", StrHolder("e")))
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal("P003", FnSet("A", "CHECKER", StrHolder("e"), "D~Delete"))
+        Assert.Equal("N", FnOprtns(StrHolder("e")))
+    End Sub
+
+    <Fact>
+    Public Sub APendingChangeWhoseRightsAreGoneIsNeitherRejectedNorApproved()
+        If Me.GetType IsNot GetType(RolePrivilagesTests) Then Return
+        FnSql("INSERT INTO ""SAM_tUnAuth"" (""MnuId"", ""TblVal"", ""ScreenXml"", ""CrtdBy"") VALUES ('M_ROLEPRV', $1, $2, 'MAKER')", StrHolder("c") & "|M_MENU", FnPrvReq("MC", "MAKER", StrHolder("c"), "V", "", "M_MENU"))
+        Dim StrRet() As String = FnSetToDB(FnPrvReq("R", "CHECKER", StrHolder("c"), "V", "", "M_MENU"))
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        StrRet = FnSetToDB(FnPrvReq("A", "CHECKER", StrHolder("c"), "V", "", "M_MENU"))
+        Assert.Equal({"0", "E014"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
 End Class

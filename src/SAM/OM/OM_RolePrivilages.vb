@@ -378,15 +378,27 @@ Partial Public Class OM_RolePrivilages
             ' reject, A approve.
             If Operation = "NC" Then
                 FnInsert()
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P006", StrLang, "MSG"), "")
+                If ErrorFlag = 0 Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P006", StrLang, "MSG"), "")
+                Else
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", objTDll.FNReadResource("E001", StrLang, "MSG"), "")
+                End If
 
             ElseIf Operation = "MC" Then
                 FnUpdate()
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTDll.FNReadResource("P001", StrLang, "MSG"), "")
+                If ErrorFlag = 0 Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTDll.FNReadResource("P001", StrLang, "MSG"), "")
+                Else
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", objTDll.FNReadResource("E001", StrLang, "MSG"), "")
+                End If
 
             ElseIf Operation = "GC" Then
                 FnDraftConfirm()
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P006", StrLang, "MSG"), "")
+                If ErrorFlag = 0 Then
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P006", "PROCESS", objTDll.FNReadResource("P006", StrLang, "MSG"), "")
+                Else
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "PROCESS", objTDll.FNReadResource("E001", StrLang, "MSG"), "")
+                End If
 
             ElseIf Operation = "NF" Then
                 FnInsertDraft()
@@ -405,11 +417,12 @@ Partial Public Class OM_RolePrivilages
 
             ' Each handler begins its own transaction and only sets ErrorFlag on failure, often
             ' leaving early with the transaction still open. This single commit or rollback is
-            ' what ends it.
+            ' what ends it, and a rollback answers "0".
             If ErrorFlag = 0 Then
                 ObjDB.FuncCommitTransaction(UniqueId)
             Else
                 ObjDB.FuncRollbackTransaction(UniqueId)
+                ReturnString(0) = "0"
             End If
 
             ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, DetailDs, strerrmsg)
@@ -417,7 +430,7 @@ Partial Public Class OM_RolePrivilages
 
         Catch ex As Exception
             ObjDB.FuncRollbackTransaction(UniqueId)
-
+            Throw
         Finally
             ObjDB.FuncCloseConnection(UniqueId)
         End Try
@@ -475,14 +488,7 @@ Partial Public Class OM_RolePrivilages
                         StatusStr = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, CmdStrgQry, StrBrId)
                         If StatusStr(0) = "0" Then
                             StatusStr = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, CmdStrgQry, StrBrId, "", StrCtdBy, StrCtdDt, DSXml)
-                            If StatusStr(0) = "-1" Then
-                                StatusStr = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, CmdStrgQry, StrBrId, "", StrCtdBy, StrCtdDt, DSXml)
-                                If StatusStr(0) <> "-1" Then
-                                    StrStatus = "0"
-                                    ErrorFlag = 1
-                                    Exit Function
-                                End If
-                            Else
+                            If StatusStr(0) <> "-1" Then
                                 StrStatus = "0"
                                 ErrorFlag = 1
                                 Exit Function
@@ -551,6 +557,9 @@ Partial Public Class OM_RolePrivilages
                 ohistory = "N"
                 Operation = "M"
                 StatusStr = ObjDAL.FunUpdatePrivilages(UniqueId, XMLString, StrMnuId, ohistory, StrCtdBy, StrCtdDt, Operation)
+                If StatusStr(0) = 0 Then
+                    ErrorFlag = 1
+                End If
             Else
                 StatusStr = ObjDAL.FunUpdatePrivilages(UniqueId, XMLString, StrMnuId, ohistory, StrCtdBy, StrCtdDt, Operation)
                 If StatusStr(0) = 0 Then
@@ -637,7 +646,7 @@ Partial Public Class OM_RolePrivilages
                 ErrorFlag = 1
             End If
             ' The message reports the outcome of the reject itself. Failures in the later update
-            ' or queue delete only set ErrorFlag.
+            ' or queue delete set ErrorFlag and turn it into E001 below.
             If StatusStr(0) = "-1" Then
                 StrMsgId = "P004"
             Else
@@ -652,6 +661,9 @@ Partial Public Class OM_RolePrivilages
             StatusStr = objAuth.FnDeleteUnAuth(UniqueId, StrMnuId, CmdStrgQry, StrBrId)
             If StatusStr(0) = 0 Then
                 ErrorFlag = 1
+            End If
+            If ErrorFlag = 1 Then
+                StrMsgId = "E001"
             End If
             strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, StrMsgId, "PROCESS", objTDll.FNReadResource(StrMsgId, "en-US", "MSG"), "")
 
@@ -680,12 +692,12 @@ Partial Public Class OM_RolePrivilages
                 ErrorFlag = 1
             End If
 
-            ' Code 1 applies the approved change: the live rows are updated, then the pending
-            ' record is removed from the queue, all in one transaction.
+            ' Code 1 applies the approved change: the live rows are updated from the pending
+            ' record, then it is removed from the queue, all in one transaction.
             If StatusStr(0) = "1" Then
                 ds = objTDll.FnXMLToDS(StatusStr(1), "")
                 ds = objTDll.FnXMLToDS(CType(ds.Tables(0).Rows(0)(0), String), "")
-                StatusStr = ObjDAL.FunUpdatePrivilages(UniqueId, XMLString, StrScrId, ohistory, StrCtdBy, StrCtdDt, Operation)
+                StatusStr = ObjDAL.FunUpdatePrivilages(UniqueId, objXMLMsg.FuncSetXMLString(HeaderCol, ds, strerrmsg), StrScrId, ohistory, StrCtdBy, StrCtdDt, Operation)
                 If StatusStr(0) = 0 Then
                     ErrorFlag = 1
                 End If
@@ -693,9 +705,8 @@ Partial Public Class OM_RolePrivilages
                 If StatusStr(0) = 0 Then
                     ErrorFlag = 1
                 End If
-                ' The message chosen here depends only on the queue delete result, not on the live
-                ' update above it.
-                If StatusStr(0) = "-1" Then
+                ' The message chosen here depends on both the live update and the queue delete.
+                If ErrorFlag = 0 Then
                     StrMsgId = "P003"
                 Else
                     StrMsgId = "E014"
