@@ -233,6 +233,10 @@ Public Class OM_BranchEntity
                             For count = 0 To count - 1
                                 strXml = FnAssignAddsToDS("BRAN", strScrMnVal, "", straddress, strCrtdDt, strCrtdBy, Mode)
                                 StrRet = objadd.FuncSetToDB(struniqueid, strXml, "Y", "")
+                                If StrRet(0) <> "-1" And StrLclRet(0) = "-1" Then
+                                    StrLclRet(0) = StrRet(0)
+                                    StrLclRet(1) = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                                End If
                             Next
                         End If
                     End If
@@ -243,7 +247,7 @@ Public Class OM_BranchEntity
                 If StrGLvalidation(0) = "0" Then
 
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V018", "VALIDATION", objSys.FNReadResource("V018", strlang, "MSG"), "")
-                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                    StrLclRet(1) = strerrmsg
 
                 End If
 
@@ -263,15 +267,13 @@ Public Class OM_BranchEntity
                 Else
                     objtxn.FuncRollbackTransaction(struniqueid)
                     objtxn.FuncCloseConnection(struniqueid)
+                    StrLclRet(0) = "0"
 
                 End If
 
                 strerrmsg = StrLclRet(1)
                 objWELNONOGEN.FnChngEntColValues(ColnEntVar, "evTASKNAME", "LowLevel")
                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
-                ' Slot 0 is set to "-1" after commit and rollback alike, so the caller learns the
-                ' outcome from the messages in slot 1.
-                StrLclRet(0) = "-1"
                 Return StrLclRet
 
 
