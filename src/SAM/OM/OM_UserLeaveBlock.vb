@@ -215,6 +215,7 @@ Public Class OM_UserLeaveBlock
                     ' Assign Last Modified By
                     FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                     FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
+                    StrLclRet = objdal.FuncUpdateLeaveBlock(struniqueid, dsby)
                 Else
                     ' The pending record stores the request XML as it stands here, before any
                     ' stamping.
