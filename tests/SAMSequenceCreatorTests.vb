@@ -74,4 +74,14 @@ Public Class SAMSequenceCreatorTests
         Assert.Equal("0", StrRet(0))
         Assert.Equal("V013", FnMsgCodes(StrRet(1)))
     End Sub
+
+    <Fact>
+    Public Sub AChangedHeadIdBringsItsNameAndAnUnknownOneIsRefused()
+        Dim StrReq As String = FnSqReq("", "MAKER", "SH" & StrRun)
+        Dim StrRet() As String = New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnCallFrmUIEvent(StrReq.Replace("<GLHeadId/>", "<GLHeadId>GL200</GLHeadId><HeadName/><CyId/>"), "TXTGLHeadId", "TextChanged", "false")
+        Assert.Equal("-1", StrRet(0))
+        Assert.Contains("<HeadName>Savings deposits</HeadName>", StrRet(1))
+        StrRet = New WELNONO.SAM.OM.OM_SAMSequenceCreator().FnCallFrmUIEvent(StrReq.Replace("<GLHeadId/>", "<GLHeadId>GLX</GLHeadId><HeadName/><CyId/>"), "TXTGLHeadId", "TextChanged", "false")
+        Assert.Equal({"0", "V002"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
 End Class

@@ -108,6 +108,13 @@ Namespace SAM.DAL
             Return FnDeleteRec(StrUnqId, {StrOprtnId})
         End Function
 
+        ''' <summary>"-1" and the GL head's HeadName and CyId; "0" and the message block with V002 when it is unknown.</summary>
+        Public Function FnGetHeadDetails(ByVal StrUnqId As String, ByVal StrGLHeadId As String, ByVal StrErrMsg As String, ByVal StrLang As String) As String()
+            Dim ds As DataSet = objtxn.FuncExecuteDS(StrUnqId, "SELECT ""HeadName"", ""CyId"" FROM ""SAM_tGLHeadMst"" WHERE ""GLHeadId"" = $1", StrGLHeadId)
+            If ds.Tables(0).Rows.Count = 0 Then Return {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "Validation", objXMLMsg.FnGetMsg("V002", StrLang, "GL head " & StrGLHeadId, "", ""), "")}
+            Return {"-1", objTDll.FnDSToXML(ds)}
+        End Function
+
         ''' <summary>The rows of the grid XML that the screen's TBLCONTROL column StrGrid holds (none: an empty table).</summary>
         Friend Function FnGridRows(ByVal ds As DataSet) As DataTable
             Dim dsGrid As DataSet = objTDll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)(StrGrid) & "")

@@ -490,6 +490,7 @@ Partial Public Class OM_SAMSequenceCreator
 
             ''Used to get headname
             If ctrlname = "TXTGLHeadId" And Eventname = "TextChanged" Then
+                Strsuccess = ObjDal.FnGetHeadDetails(Unique_Id, StrGLHeadId, strerrmsg, strlang)
                 'String To Dataset
                 If Strsuccess(0) = "-1" Then
                     ds1 = ObjtDll.FnXMLToDS(Strsuccess(1), "")
