@@ -170,7 +170,7 @@ Public Class OM_UIMapping
                     Dim StrRetVal() As String
                     StrRetVal = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strBrId)
                     ' StrRetVal(0) is "0" when no pending record exists, which leads to an insert;
-                    ' an existing entry is overwritten.
+                    ' an existing entry is overwritten. A failed save queues nothing.
                     If StrLclRet(0) <> "-1" Then
                     ElseIf StrRetVal(0) <> "0" Then
                         dsReturn1 = objTDll.FnXMLToDS(StrRetVal(1))
