@@ -121,6 +121,12 @@ Public Class NachAndAssetUploadTests
     End Sub
 
     <Fact>
+    Public Sub FAAndNHBRejectWithNothingPendingFails()
+        Dim StrRet() As String = New OM_NHBClaim().FnSetToDB(FnUpReq("M_NHBCLM", "NHB", "nhbr", "", "R", "CHECKER"), False)
+        Assert.Equal({"0", "V082"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
+
+    <Fact>
     Public Sub FutureMarkingDirectMenuExportViewAndApproval()
         FnUi(New OM_FutureMarkingUpld(), FnUpReq("FUTMRK", "FUTMRK" & StrRun, "fd", FnRows("Acctid", "MarkAmt", "S3"), "U", "MAKER"), "BTNBtnUpload")
         Assert.Equal("P020", FnMsgCodes(New OM_FutureMarkingUpld().FnSetToDB(FnUpReq("FUTMRK", "FUTMRK" & StrRun, "fd", "", "N", "MAKER"), False)(1)))

@@ -213,7 +213,11 @@ Namespace OM_SysAdmin
                         'Begin Transaction
                         objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                         StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strScrMValPurpose, strScrMValValuedt, strScrMValDPurpose, strTotRows, strTotAmt, strOPRTN)
+                        If StrLclRet(0) = "-1" Then
+                            StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, strScrMValPurpose, strScrMValValuedt, strScrMValDPurpose, strTotRows, strTotAmt, strOPRTN)
+                        Else
+                            StrRet = StrLclRet
+                        End If
                         If StrRet(0) = "-1" Then
                             objDATxn.FuncCommitTransaction(strUnqID)
                             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
