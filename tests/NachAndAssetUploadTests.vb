@@ -124,6 +124,8 @@ Public Class NachAndAssetUploadTests
     Public Sub FAAndNHBRejectWithNothingPendingFails()
         Dim StrRet() As String = New OM_NHBClaim().FnSetToDB(FnUpReq("M_NHBCLM", "NHB", "nhbr", "", "R", "CHECKER"), False)
         Assert.Equal({"0", "V082"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        StrRet = New OM_FAUpload().FnSetToDB(FnUpReq("M_FAUPLD", "FA", "far", "", "R", "CHECKER"), False)
+        Assert.Equal({"0", "V082"}, {StrRet(0), FnMsgCodes(StrRet(1))})
     End Sub
 
     <Fact>

@@ -146,7 +146,11 @@ Public Class OM_FAUpload
                 Case "R"
                     objDATxn.FuncBeginTransaction(strUnqID)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, str, dnstDtCol, strValue, strTotrows, strTotamt, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, str, dnstDtCol, strValue, strTotrows, strTotamt, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
                     If StrRet(0) = "-1" Then
                         objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"))
