@@ -26,7 +26,8 @@ Public Class OprtnLvlsTests
         Assert.Equal("V002", FnMsgCodes(FnSet("NC", "MAKER", StrBr, "<ITEMDET ScreenId=""SCR01"" OperationID=""OPX"" ApprvLvls=""1""/>")(1)))
         Assert.Equal("P006", FnMsgCodes(FnSet("NC", "MAKER", StrBr)(1)))
         Assert.Equal("OP01:2NN", FnLvls(StrBr))
-        Assert.Equal("V040", FnMsgCodes(FnSet("A", "MAKER", StrBr)(1)))
+        Dim StrOwn As String() = FnSet("A", "MAKER", StrBr)
+        Assert.Equal({"0", "V040"}, {StrOwn(0), FnMsgCodes(StrOwn(1))})
         Assert.Equal("P003", FnMsgCodes(FnSet("A", "CHECKER", StrBr)(1)))
         Assert.Equal("OP01:2YN", FnLvls(StrBr))
         Assert.Contains("ApprvLvls=""2""", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("V", "MAKER", StrBr))(1))
@@ -74,6 +75,7 @@ Public Class OprtnLvlsTests
         Assert.Equal("P005", FnMsgCodes(FnSet("NF", "MAKER", StrBr)(1)))
         Dim StrPKID As String = CStr(FnSql("SELECT max(""PKID"") FROM ""SAM_tDraft"" WHERE ""TblVal"" = $1", StrBr))
         Assert.Contains("<BrID>" & StrBr & "</BrID>", New WELNONO.SAM.OM.OM_OprtnLvls().FnFetchFrmDB(FnOlReq("G", "MAKER", "", "", StrPKID))(1))
+        Assert.Contains("<BrID>" & StrBr & "</BrID>", New WELNONO.SAM.OM.OM_OprtnLvls().FnSetToDB(FnOlReq("GF", "MAKER", StrBr, StrPKID:=StrPKID), "false")(1))
         Assert.Equal("P006", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnSetToDB(FnOlReq("GC", "MAKER", StrBr & "g", StrPKID:=StrPKID), "false")(1)))
         Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tDraft"" WHERE ""PKID""::text = $1", StrPKID))
         FnSql("INSERT INTO ""CUS_tCusMst"" VALUES ($1, 'Test', 'HO01'), ($2, 'Test', 'HO01')", "LV" & StrRun, "LN" & StrRun)
@@ -82,5 +84,12 @@ Public Class OprtnLvlsTests
         Assert.Equal("0", New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LV" & StrRun))(0))
         Assert.Equal("P002", FnMsgCodes(New WELNONO.SAM.OM.OM_OprtnLvls().FnDeleteFrmDB(FnOlReq("D", "MAKER", StrBr, "", "", "LN" & StrRun))(1)))
         Assert.Null(FnSql("SELECT ""CusID"" FROM ""LON_tDefaultersList"" WHERE ""CusID"" = $1", "LN" & StrRun))
+    End Sub
+
+    <Fact>
+    Public Sub TheCustomersNameIsFilledIn()
+        Dim StrXml As String = FnReq("<LON_tDefaultersList><CusID>C001</CusID></LON_tDefaultersList><SAM_tBusnsOprtnLvls><BrID>HO01</BrID></SAM_tBusnsOprtnLvls><CUS_tCusMst><MemFName/></CUS_tCusMst><SAM_tAddDetl><AddXml/></SAM_tAddDetl><TBLCONTROLDEF><HDU_PK_ID/></TBLCONTROLDEF>",
+                                     "evUsrId", "MAKER", "evMnuId", "M_OPRLVL", "evScrId", "SCR_OL", "evBrId", "HO01", "evDateTime", StrRun, "evUsrBrwLang", "en-US", "evOprtnTag", "N")
+        Assert.Contains("<MemFName>Asha Rao</MemFName>", New WELNONO.SAM.OM.OM_OprtnLvls().FnFillCusDetl(StrXml)(1))
     End Sub
 End Class

@@ -595,8 +595,9 @@ Namespace SAM.OM
                     objDATxn.FuncBeginTransaction(strunqid, UdtTransactionLevel.ReadCommited)
                     TxnFlag = True
                     ' FnApprove status "1" returns the pending record. Statuses "2" to "5" only
-                    ' choose the message.
+                    ' choose the message; "3" to "5" answer "0".
                     strAprvRet = objuna.FnApprove(strunqid, strMnuID, strScrMVal, stropbrid, strUsrID, StrDtTime)
+                    StrLclRet(0) = "0"
                     If strAprvRet(0) = "1" Then
                         dsTempRec = objthedll.FnXMLToDS(strAprvRet(1), "")
                         ' The first column holds the nested screen XML. The remaining columns of
@@ -682,7 +683,7 @@ Namespace SAM.OM
                     Return StrRet
 
                 ElseIf strmode = "GF" Then
-                    Dim dsnew1 As New DataSet
+                    Dim dsnew1 As DataSet = dsnew
                     ' Updates the existing draft identified by HDU_PK_ID, the key that G put back
                     ' into TBLCONTROLDEF.
                     strPKID = dsobj.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
@@ -828,7 +829,7 @@ Namespace SAM.OM
                     strAddr = ""
                 End If
 
-                StrRet = objdal.FnFetchCusDetl(strunqid, strScrMVal)
+                StrRet = objdal.FnFetchCusDetl(strunqid, strCusid)
                 dsMemName = objthedll.FnXMLToDS(StrRet(1), "")
                 ' The address XML goes into the first column of the first SAM_tAddDetl row.
                 ds.Tables("SAM_tAddDetl").Rows(0).Item(0) = strAddr
