@@ -58,5 +58,7 @@ Public Class ScreenMasterTests
         Assert.Equal("P002", FnMsgCodes(New OM_ScreenMaster().FnDeleteFrmDB(FnScrReq("D", "MAKER", StrScr & "c"))(1)))
         Assert.Null(FnScreen("ScrID", StrScr & "c"))
         Assert.Equal("V017", FnMsgCodes(FnFetch("M", StrScr & "c")(1)))
+        Dim StrRet() As String = New OM_ScreenMaster().FnDeleteFrmDB(FnScrReq("D", "MAKER", StrScr & "c"))
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
     End Sub
 End Class

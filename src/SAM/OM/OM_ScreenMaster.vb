@@ -721,17 +721,24 @@ Namespace SAM.OM
                 ' when that returns "-1".
                 StrRetLcl = objuna.FnDelUnAuthRecs(struniqueid, strMnuId, strpkval, strBrId)
                 If StrRetLcl(0) = "-1" Then
-                    objdal.FnDelete(struniqueid, strpkval)
-                    StrRetLcl(0) = "-1"
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                    StrRetLcl = objdal.FnDelete(struniqueid, strpkval)
+                    If StrRetLcl(0) = "-1" Then
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", strlang, "MSG"), "")
+                    Else
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    End If
                     StrRetLcl(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                 Else
                     StrRetLcl(0) = "0"
                     strerrmsg = StrRetLcl(1)
                     StrRetLcl(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                 End If
-                ' Commit runs in both branches. Only an exception rolls back.
-                objtxn.FuncCommitTransaction(struniqueid)
+                ' Only a delete of the master row commits; a failed step rolls back.
+                If StrRetLcl(0) = "-1" Then
+                    objtxn.FuncCommitTransaction(struniqueid)
+                Else
+                    objtxn.FuncRollbackTransaction(struniqueid)
+                End If
                 Return StrRetLcl
             Catch ex As Exception
                 objtxn.FuncRollbackTransaction(struniqueid)
