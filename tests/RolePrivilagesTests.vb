@@ -130,10 +130,12 @@ Public Class RolePrivilagesTests
     <Fact>
     Public Sub AFailedSaveAnswersFailureAndAnApprovalAppliesThePendingChange()
         If Me.GetType IsNot GetType(RolePrivilagesTests) Then Return
+        Dim StrRet() As String = FnDeleteFrmDB(FnPrvReq("D", "MAKER", StrHolder("e")))
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("E001", FnSet("MC", "MAKER", StrHolder("e")))
         Assert.Null(FnSql("SELECT ""PKID"" FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrHolder("e") & "|M_BANK"))
         FnSet("NC", "MAKER", StrHolder("e"), "N~New")
-        Dim StrRet() As String = FnSetToDB(FnPrvReq("NC", "MAKER", StrHolder("e")))
+        StrRet = FnSetToDB(FnPrvReq("NC", "MAKER", StrHolder("e")))
         Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("P003", FnSet("A", "CHECKER", StrHolder("e"), "D~Delete"))
         Assert.Equal("N", FnOprtns(StrHolder("e")))

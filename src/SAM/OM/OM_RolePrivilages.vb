@@ -818,9 +818,11 @@ Partial Public Class OM_RolePrivilages
                 ReturnString = ObjDAL.FnDelete(UniqueId, CType(ds.Tables(0).Rows(0).Item(KeyField1), String), CType(ds.Tables(0).Rows(0).Item(KeyField2), String))
                 If ReturnString(0) = "0" Then
                     Status = True
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "Process", objTDll.FNReadResource("E001", StrLang, "MSG"), "")
+                Else
+                    ReturnString(0) = "-1"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", StrLang, "MSG"), "")
                 End If
-                ReturnString(0) = "-1"
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "Process", objTDll.FNReadResource("P002", StrLang, "MSG"), "")
                 ReturnString(1) = objXMLMsg.FuncSetXMLString(HeaderCol, ds, strerrmsg)
             Else
                 ReturnString(0) = "0"
@@ -829,7 +831,7 @@ Partial Public Class OM_RolePrivilages
             End If
 
             ' Status is True when any delete step returned "0". In that case the whole
-            ' transaction, including the queue delete, is rolled back.
+            ' transaction, including the queue delete, is rolled back and "0" is answered.
             If Status = True Then
                 ObjDB.FuncRollbackTransaction(UniqueId)
             Else
