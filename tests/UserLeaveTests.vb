@@ -9,7 +9,7 @@ Public Class UserLeaveTests
     End Function
 
     Public Sub New()
-        For Each StrSfx As String In {"a", "b", "c", "d", "e", "f", "g", "h"}
+        For Each StrSfx As String In {"a", "b", "c", "d", "e", "f", "g", "h", "i"}
             FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"", ""BrId"") VALUES ($1, 'On leave', 'BR01') ON CONFLICT DO NOTHING", StrUsr & StrSfx)
         Next
     End Sub
@@ -76,6 +76,15 @@ Public Class UserLeaveTests
         Call New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "h"), "false")
         Assert.Equal("P001", FnMsgCodes(New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M0" & StrUsr, "MC", "MAKER", StrUsr & "h", "2027-01-05", "2027-01-10"), "false")(1)))
         Assert.Equal("2027-01-05|2027-01-10", CStr(FnSql("SELECT ""FromDate"" || '|' || ""ToDate"" FROM ""SAM_tUsrLeaveBlock"" WHERE ""UsrId"" = $1 AND ""BlockStatus"" = 'B'", StrUsr & "h")))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnblockOnAMenuWithoutApprovalLiftsTheBlock()
+        FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"", ""ApprvLvls"") VALUES ($1, 0)", "MU" & StrUsr)
+        Call New OM_UserLeaveBlock().FnSetToDB(FnLvReq("M_LVBLK", "NC", "MAKER", StrUsr & "i"), "false")
+        Assert.Equal("P001", FnMsgCodes(New OM_UserLeaveUnBlock().FnSetToDB(FnLvReq("MU" & StrUsr, "MZ", "MAKER", StrUsr & "i"), "false")(1)))
+        Assert.Equal(1, FnBlocks(StrUsr & "i", "U"))
+        Assert.Equal("N", FnUsr("Blocked", StrUsr & "i"))
     End Sub
 
     <Fact>

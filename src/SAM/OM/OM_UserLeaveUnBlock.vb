@@ -194,8 +194,8 @@ Public Class OM_UserLeaveUnBlock
                 strtxnflag = "Y"
 
                 StrLclRet = objuna.FnChkApprv(struniqueid, strScreen)
-                ' When FnChkApprv returns "0", no pending row is written and StrLclRet(0) stays
-                ' "0". The call then ends with E001 and a rollback.
+                ' When FnChkApprv returns "0", no pending row is written and the block is lifted
+                ' at once; the call ends with P001, or with E001 and a rollback when it fails.
                 If StrLclRet(0) = "0" Then
                     Dim strApprv, strReject, strScrEdit As String
                     strApprv = "N"
@@ -203,6 +203,7 @@ Public Class OM_UserLeaveUnBlock
                     dsby = ds.Copy
                     FnAssignToDS(dsby, "LSTMODDT", strCrtdDt)
                     FnAssignToDS(dsby, "LSTMODBY", strCrtdBy)
+                    StrLclRet = objdal.FuncModifyLeaveBlock(objTDll.FnDSToXML(dsby), struniqueid, dsby, strCrtdBy, CDate(strCrtdDtTime))
                 Else
                     Dim strScrEdit, strApprv, strReject As String
                     strscreenxml = objTDll.FnDSToXML(ds)
