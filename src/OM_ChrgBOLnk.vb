@@ -1114,6 +1114,10 @@ Partial Public Class OM_ChrgBOLnk
             ElseIf RtMsg(0) = "5" Then
                 StrMsgId = "P007"
             End If
+            If RtMsg(0) <> "-1" Then
+                ErrorFlag = 1
+                ReturnString(0) = "0"
+            End If
             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, StrMsgId, "PROCESS", objthedll.FNReadResource(StrMsgId, "en-US", "MSG"), "")
         Catch
             Throw

@@ -45,8 +45,9 @@ Public Class ChrgBOLnkTests
     <Fact>
     Public Sub ApprovalModificationRejectionAndHistory()
         FnSet("NC", "MAKER", "2")
-        Assert.Equal("P008", FnSet("A", "MAKER", "2"))
-        Dim StrRet() As String = New OM_ChrgBOLnk().FnFetchFrmDB(FnChReq("V", "CHECKER", "2"), False)
+        Dim StrRet() As String = New OM_ChrgBOLnk().FnSetToDB(FnChReq("A", "MAKER", "2"), False)
+        Assert.Equal({"0", "P008"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        StrRet = New OM_ChrgBOLnk().FnFetchFrmDB(FnChReq("V", "CHECKER", "2"), False)
         Assert.Equal({"0", "P019"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal("P003", FnSet("A", "CHECKER", "2"))
         Assert.Equal("Y", FnLnk("Approve", "2"))
