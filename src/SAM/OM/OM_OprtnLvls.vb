@@ -399,7 +399,7 @@ Namespace SAM.OM
                         StrLclRet = objdal.FnInsApprvlLvl(strunqid, strMnuID, temp, StrDtTime, strUsrID, strAlwOvrd, strApp, 0, AllowOverride, strmode, strLang)
                         strScrChangXML = objthedll.FnDSToXML(dsobj)
                         'inserting into unauth table
-                        StrLclRet = objuna.FnInsertUnAuth(strunqid, strMnuID, strScrMVal, stropbrid, "", strUsrID, StrDtTime, temp)
+                        If StrLclRet(0) = "-1" Then StrLclRet = objuna.FnInsertUnAuth(strunqid, strMnuID, strScrMVal, stropbrid, "", strUsrID, StrDtTime, temp)
                     End If
                     'to delete the draft record which already added
                     If strmode = "GC" Then
@@ -560,6 +560,12 @@ Namespace SAM.OM
                             If strmode = "MC" Then StrErrMsg = objxmlmsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", "en-US", "MSG"), "")
                         End If
                     End If
+                    ' A failed write recorded in strtempnew answers "0" with E001, even when a later
+                    ' write succeeded.
+                    If strtempnew = "0" Then
+                        StrLclRet(0) = "0"
+                        StrErrMsg = objxmlmsg.FuncAppendMessage(StrErrMsg, "E001", "ERROR", objthedll.FNReadResource("E001", "en-US", "MSG"), "")
+                    End If
                     StrLclRet(1) = objxmlmsg.FuncSetXMLString(colnEntVar, dsobj, StrErrMsg)
                     Return StrLclRet
                 ElseIf strmode = "GC" Then
@@ -689,7 +695,7 @@ Namespace SAM.OM
                     strPKID = dsobj.Tables("TBLCONTROLDEF").Rows(0).Item("HDU_PK_ID")
                     objDATxn.FuncBeginTransaction(strunqid, UdtTransactionLevel.ReadCommited)
                     TxnFlag = True
-                    StrRet = objdraft.FnUpdateDraft(strunqid, strPKID, strdispfld, strscreenxml, strUsrID, StrDtTime)
+                    StrRet = objdraft.FnUpdateDraft(strunqid, strPKID, strScrMVal, strscreenxml, strUsrID, StrDtTime)
                     If StrRet(0) = "-1" Then
                         StrErrMsg = objxmlmsg.FuncAppendMessage(StrErrMsg, "P005", "PROCESS", objthedll.FNReadResource("P005", "en-US", "MSG"), "")
                         StrRet(1) = StrErrMsg
