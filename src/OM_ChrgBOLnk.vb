@@ -602,8 +602,13 @@ Partial Public Class OM_ChrgBOLnk
                             End If
 
                             FnUpdate()
-                            StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"), "")
-                            ReturnString(0) = "-1"
+                            If ErrorFlag = 0 Then
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P001", "PROCESS", objthedll.FNReadResource("P001", StrLang, "MSG"), "")
+                                ReturnString(0) = "-1"
+                            Else
+                                ReturnString(0) = "0"
+                                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "E001", "PROCESS", objthedll.FNReadResource("E001", StrLang, "MSG"), "")
+                            End If
                         End If
                     End If
 
@@ -706,9 +711,9 @@ Partial Public Class OM_ChrgBOLnk
     Public Function FnAppenMsgSet(ByRef StrXML As String, ByVal StrBtnType As String, _
                                   ByVal StrDefFocus As String, ByVal StrDefEvent As String)
         Try
-            StrXML = Replace(StrXML, "</ERRMSG>", "")
             ' Add the Message Box Display Related Valued in error XML 
             If StrBtnType <> "" Then
+                StrXML = Replace(StrXML, "</ERRMSG>", "")
                 StrXML = StrXML & "<MSGBOXSET><BTNTYPE>" & StrBtnType & "</BTNTYPE><DEFFOCUS>" & StrDefFocus & _
                              "</DEFFOCUS><DEFEVENT>" & StrDefEvent & "</DEFEVENT></MSGBOXSET></ERRMSG>"
             End If
@@ -987,6 +992,9 @@ Partial Public Class OM_ChrgBOLnk
                     End If
                 End If
             End If
+            If StrUnAuthStat = "0" Then
+                ErrorFlag = 1
+            End If
             '--------------------------------------------------------------------------
         Catch
             Throw
@@ -1023,20 +1031,23 @@ Partial Public Class OM_ChrgBOLnk
                 'If Approval Set Then Insert a record in UnAuthorize  as History is false at this state
                 RtnMsg1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId)
                 If RtnMsg1(0) = "0" Then
-                    objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", StrCtdBy, StrCtdDt, dsXml)
+                    RtnMsg1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", StrCtdBy, StrCtdDt, dsXml)
                 Else
-                    objAuth.FnUpdateUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", dsXml, StrCtdBy, StrCtdDt)
+                    RtnMsg1 = objAuth.FnUpdateUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", dsXml, StrCtdBy, StrCtdDt)
                 End If
                 HistoryStat = "N"
-                objDAL.FnUpdate(UniqueId, dsXml, StrScrId, HistoryStat, StrCtdBy, StrCtdDt, Operation, "Y")
+                RtnMsg = objDAL.FnUpdate(UniqueId, dsXml, StrScrId, HistoryStat, StrCtdBy, StrCtdDt, Operation, "Y")
             Else
                 RtnMsg1 = objAuth.FnFetchFrmUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId)
                 If RtnMsg1(0) = "0" Then
-                    objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", StrCtdBy, StrCtdDt, dsXml)
+                    RtnMsg1 = objAuth.FnInsertUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", StrCtdBy, StrCtdDt, dsXml)
                 Else
-                    objAuth.FnUpdateUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", dsXml, StrCtdBy, StrCtdDt)
+                    RtnMsg1 = objAuth.FnUpdateUnAuth(UniqueId, StrMnuId, StrScrTblVal, StrBrId, "", dsXml, StrCtdBy, StrCtdDt)
                 End If
-                objDAL.FnUpdate(UniqueId, dsXml, StrScrId, HistoryStat, StrCtdBy, StrCtdDt, Operation, "N")
+                RtnMsg = objDAL.FnUpdate(UniqueId, dsXml, StrScrId, HistoryStat, StrCtdBy, StrCtdDt, Operation, "N")
+            End If
+            If RtnMsg1(0) <> "-1" Or RtnMsg(0) <> "-1" Then
+                ErrorFlag = 1
             End If
             '---------------------------------------------------------------------------------------------------------------------------------------
         Catch ex As Exception

@@ -83,6 +83,16 @@ Public Class ChrgBOLnkTests
     End Sub
 
     <Fact>
+    Public Sub AMessageSetWithoutAButtonKeepsTheMessageBlockWhole()
+        Dim objOM As New OM_ChrgBOLnk
+        Dim StrXml As String = "<ERRMSG><MSG><CODE>P001</CODE></MSG></ERRMSG>"
+        objOM.FnAppenMsgSet(StrXml, "", "", "")
+        Assert.Equal("<ERRMSG><MSG><CODE>P001</CODE></MSG></ERRMSG>", StrXml)
+        objOM.FnAppenMsgSet(StrXml, "OK", "BTNOk", "Click")
+        Assert.Equal("<ERRMSG><MSG><CODE>P001</CODE></MSG><MSGBOXSET><BTNTYPE>OK</BTNTYPE><DEFFOCUS>BTNOk</DEFFOCUS><DEFEVENT>Click</DEFEVENT></MSGBOXSET></ERRMSG>", StrXml)
+    End Sub
+
+    <Fact>
     Public Sub TheGLHeadEventChecksTheHeadTyped()
         Dim StrRet() As String = New OM_ChrgBOLnk().FnCallFrmUIEvent(FnChReq("", "MAKER", "4"), "TXTGLHeadId", "TextChanged", "GL999")
         Assert.Equal({"0", "V031"}, {StrRet(0), FnMsgCodes(StrRet(1))})
