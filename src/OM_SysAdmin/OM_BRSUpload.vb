@@ -131,7 +131,12 @@ Public Class OM_BRSUpload
                         StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, Purpose, Valuedt, FilePath, Totrows, Totamt, strOPRTN)
                         If StrRet(0) = "-1" Then
                             strUnAuthRet = objuna.FnDeleteUnAuth(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                            objDATxn.FuncCommitTransaction(strUnqID)
+                            If strUnAuthRet(0) = "-1" Then
+                                objDATxn.FuncCommitTransaction(strUnqID)
+                            Else
+                                objDATxn.FuncRollbackTransaction(strUnqID)
+                                StrRet(0) = "0"
+                            End If
                             TxnFlag = False
                         Else
                             objDATxn.FuncRollbackTransaction(strUnqID)
