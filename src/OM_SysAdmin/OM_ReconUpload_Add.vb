@@ -147,7 +147,12 @@ Public Class OM_ReconUpload_Add
                         If StrRet(0) = "-1" Then
                             unval = objdal.FnInsertBankrecon(strUnqID, strMnuID, strScrMVal, StrOprBrId, StrDispFld, strUsrID, strDtTime, strscreenxml)
                             retstr = objuna.FnDeleteUnAuth(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                            objDATxn.FuncCommitTransaction(strUnqID)
+                            If unval(0) = "-1" And retstr(0) = "-1" Then
+                                objDATxn.FuncCommitTransaction(strUnqID)
+                            Else
+                                objDATxn.FuncRollbackTransaction(strUnqID)
+                                StrRet(0) = "0"
+                            End If
                             TxnFlag = False
                         Else
                             objDATxn.FuncRollbackTransaction(strUnqID)
