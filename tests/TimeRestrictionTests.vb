@@ -9,7 +9,7 @@ Public Class TimeRestrictionTests
         For Each StrSfx As String In {"a", "b", "c", "d"}
             FnSql("INSERT INTO ""SAM_tMenu"" (""MnuId"", ""MnuName"") VALUES ($1, 'Test menu') ON CONFLICT DO NOTHING", StrMnu & StrSfx)
         Next
-        For Each StrSfx As String In {"", "m"}
+        For Each StrSfx As String In {"", "m", "s"}
             FnSql("INSERT INTO ""SAM_tUsr"" (""UsrId"", ""UsrName"") VALUES ($1, 'Test user') ON CONFLICT DO NOTHING", StrUsr & StrSfx)
         Next
     End Sub
@@ -130,5 +130,22 @@ Public Class TimeRestrictionTests
         FnSql("DELETE FROM ""SAM_tUsrTimeRstrct_h"" WHERE ""UsrId"" = $1", StrUsr & "m")
         FnUtSet("R", "CHECKER", StrUsr & "m")
         Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_UTREST' AND ""TblVal"" = $1", StrUsr & "m")))
+    End Sub
+
+    <Fact>
+    Public Sub AUserRestrictionScreenSavesAChangeAfterAFailedOne()
+        FnUtSet("NC", "MAKER", StrUsr & "s")
+        FnUtSet("A", "CHECKER", StrUsr & "s")
+        Dim objOM As New SAM.OM.OMUTRestriction()
+        Assert.Equal("E001", FnMsgCodes(objOM.FnSetToDB(FnUtReq("MC", "MAKER", "NO" & StrUsr), "false")(1)))
+        Dim StrRet() As String = objOM.FnSetToDB(FnUtReq("MC", "MAKER", StrUsr & "s", "N"), "false")
+        Assert.Equal({"-1", "P001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal(1L, CLng(FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""MnuId"" = 'M_UTREST' AND ""TblVal"" = $1", StrUsr & "s")))
+    End Sub
+
+    <Fact>
+    Public Sub AMissingUserRestrictionDraftIsAnsweredAsAFailure()
+        Dim StrRet() As String = New SAM.OM.OMUTRestriction().FnFetchFrmDB(FnUtReq("G", "MAKER", ""))
+        Assert.Equal("0", StrRet?(0))
     End Sub
 End Class

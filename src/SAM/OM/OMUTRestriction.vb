@@ -61,7 +61,7 @@ Public Class OMUTRestriction
     ''' </summary>
     Public Function FnSetToDB(ByVal strXml As String, ByVal allowoverride As String) As String()
         Try
-
+            EFlag = False
             objXMLMsg.FuncGetXMLString(strXml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strScreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evScrId")
             strCrtdBy = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
@@ -598,7 +598,7 @@ Public Class OMUTRestriction
             ElseIf modestr = "G" Then
                 StrLclRet = objdraft.FnGetDraft(struniqueid, strPKID)
                 dsdraft = objTDll.FnXMLToDS(StrLclRet(1), "")
-                ' With no draft row the branch falls through, and the function returns Nothing.
+                ' With no draft row the screen data is returned with status "0".
                 If dsdraft.Tables(0).Rows.Count > 0 Then
                     dsdraft = objTDll.FnXMLToDS(dsdraft.Tables(0).Rows(0)(0), "")
                     ' The draft XML carries its own TBLCONTROLDEF. The current key is written back
@@ -607,6 +607,9 @@ Public Class OMUTRestriction
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsdraft, strerrmsg)
                     Return StrLclRet
                 End If
+                StrLclRet(0) = "0"
+                StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+                Return StrLclRet
             ElseIf modestr = "U" Then
                 StrLclRet = objuna.FnGETUnAuth(struniqueid, strPKID)
                 dss = objTDll.FnXMLToDS(StrLclRet(1), "")
