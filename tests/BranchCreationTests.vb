@@ -40,4 +40,13 @@ Public Class BranchCreationTests
         Assert.Equal("P003", FnMsgCodes(New OM_BranchCreation().FnSetToDB(FnCrReq("A", "CHECKER", StrBr & "c", StrScr:="SCR_BR"), "false")(1)))
         Assert.Equal(0L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrBr & "c"))
     End Sub
+
+    <Fact>
+    Public Sub AChangeOrApprovalOfABranchNotStoredIsRefusedAndNotQueued()
+        Dim StrRet() As String = New OM_BranchCreation().FnSetToDB(FnCrReq("MC", "MAKER", StrBr & "d"), "false")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal(0L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrBr & "d"))
+        StrRet = New OM_BranchCreation().FnSetToDB(FnCrReq("A", "CHECKER", StrBr & "d"), "false")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
 End Class

@@ -279,14 +279,19 @@ Public Class OM_BranchCreation
                 StRetLcl = objDAL.FuncCRT_smodUser(xmlstr, strUnqID)
                 If StRetLcl(0) = "-1" Then
                     strMsgID = "E001"
+                    StrCommitFld = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "validation", objTDll.FNReadResource("E001", strlang, "MSG"))
+                    StRetLcl(0) = "0"
+                    StRetLcl(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                    Return StRetLcl
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"))
                     StRetLcl(0) = "-1"
                 End If
 
                 strScrChangXML = objTDll.FnDSToXML(ds)
-                ' The pending record is written whatever FuncCRT_smodUser returned. StrRet is
-                ' replaced by FnInsertUnAuth's array here, and only element 1 is overwritten next.
+                ' The pending record is written only when FuncCRT_smodUser marked the branch. StrRet
+                ' is replaced by FnInsertUnAuth's array here, and only element 1 is overwritten next.
                 StrRet = objuna.FnInsertUnAuth(strUnqID, StrMnuId, strScrMnVal, StrBrId, "", strCrtdBy, strLgDt, strScrChangXML)
 
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -303,6 +308,9 @@ Public Class OM_BranchCreation
 
                 If StRetLcl(0) = "-1" Then
                     strMsgID = "E001"
+                    StrCommitFld = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "validation", objTDll.FNReadResource("E001", strlang, "MSG"))
+                    StRetLcl(0) = "0"
                 Else
                     ' The pending record for this menu, screen value and branch is removed only
                     ' when the approval call returns something other than "-1".
@@ -322,8 +330,8 @@ Public Class OM_BranchCreation
             Throw
         Finally
             ' StrCommitFld is set to "-1" at the start of this method and set to "0" when the
-            ' create fails or an exception is thrown. Otherwise this Finally takes the commit
-            ' branch, including after the early Return statements.
+            ' create, change or approval fails or an exception is thrown. Otherwise this Finally
+            ' takes the commit branch, including after the early Return statements.
             If StrCommitFld = "-1" Then
                 objtxn.FuncCommitTransaction(strUnqID)
             Else
