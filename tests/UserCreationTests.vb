@@ -45,4 +45,13 @@ Public Class UserCreationTests
         Assert.Contains("<EmpName>Anita R Rao</EmpName>", New OM_UserCreation().FnFetchFrmDB(FnUsrReq("M", "MAKER", StrEmp & "c", ""), False)(1))
         Assert.Contains("User Not Exist", New OM_UserCreation().FnFetchFrmDB(FnUsrReq("M", "MAKER", StrEmp & "none", ""), False)(1))
     End Sub
+
+    <Fact>
+    Public Sub AChangeOrApprovalOfAnEmployeeNotOnFileIsRefusedAndNotQueued()
+        Dim StrRet() As String = FnSet("MC", "MAKER", StrEmp & "f")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+        Assert.Equal(0L, FnSql("SELECT count(*) FROM ""SAM_tUnAuth"" WHERE ""TblVal"" = $1", StrEmp & "f"))
+        StrRet = FnSet("A", "CHECKER", StrEmp & "f")
+        Assert.Equal({"0", "E001"}, {StrRet(0), FnMsgCodes(StrRet(1))})
+    End Sub
 End Class

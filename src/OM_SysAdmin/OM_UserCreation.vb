@@ -282,13 +282,18 @@ Public Class OM_UserCreation
                 strLclRet = objDAL.FuncCRT_smodUser(strXmlNew2, strUnqID, DsParam)
                 If strLclRet(0) = "-1" Then
                     strMsgID = "E001"
+                    StrCommitFld = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "validation", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    strLclRet(0) = "0"
+                    strLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
+                    Return strLclRet
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P001", "PROCESS", objTheDll.FNReadResource("P001", strlang, "MSG"), "")
                     strLclRet(0) = "-1"
                 End If
                 strScrChangXML = objTDll.FnDSToXML(ds)
-                ' As in the creation branch, the status returned is the queue insert's, so
-                ' strLclRet from the modify call is not what the caller sees.
+                ' As in the creation branch, a change that marks no employee is refused before
+                ' it is queued; otherwise the status returned is the queue insert's.
                 StrRet = objuna.FnInsertUnAuth(strUnqID, StrMnuId, strScrMnVal, StrBrId, "", strCrtdBy, sToChkDt, strScrChangXML)
 
                 StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsRtn, strerrmsg)
@@ -304,6 +309,9 @@ Public Class OM_UserCreation
 
                 If strLclRet(0) = "-1" Then
                     strMsgID = "E001"
+                    StrCommitFld = "0"
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "validation", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    strLclRet(0) = "0"
                 Else
                     ' A successful approval removes the pending unauthorised entry, keyed by menu,
                     ' EmpID and branch, before the P003 message is added.
