@@ -56,8 +56,11 @@ Public Class NachAndAssetUploadTests
     Public Sub NachViewRefusesAWrongValueDateAndAPostedOrRepeatedUmrn()
         Assert.Equal("V002", FnMsgCodes(FnUi(New OM_NachUpload(), FnUpReq("M_NACH", "NACH", "v", FnRows("Umrn", "Amount", "V1"), "U", "MAKER", "", "2027-01-01"), "BTNBtnView", IO.Path.GetTempFileName)(1)))
         FnUploadApprove(Function() New OM_NachUpload(), "M_NACH", "NACH", "v", FnRows("Umrn", "Amount", "V1" & StrRun))
-        Assert.Equal({"0", "-1"}, FnUi(New OM_NachUpload(), FnUpReq("M_NACH", "NACH", "v2", FnRows("Umrn", "Amount", "V1" & StrRun), "U", "MAKER"), "BTNBtnView", IO.Path.GetTempFileName))
-        Assert.Equal({"0"}, FnView(New OM_NachUpload(), FnUpReq("M_NACH", "NACH", "v2", FnRows("Umrn", "Amount", "V2" & StrRun, "V2" & StrRun), "U", "MAKER")))
+        Dim StrFile As String = IO.Path.GetTempFileName
+        Dim StrRet() As String = FnUi(New OM_NachUpload(), FnUpReq("M_NACH", "NACH", "v2", FnRows("Umrn", "Amount", "V1" & StrRun), "U", "MAKER"), "BTNBtnView", StrFile)
+        Assert.Equal({"0", "V002", "Umrn:V1" & StrRun & "|Row Number:1"}, {StrRet(0), FnMsgCodes(StrRet(1))}.Concat(IO.File.ReadAllLines(StrFile)))
+        Assert.Contains("<Umrn>V1" & StrRun & "</Umrn>", StrRet(1))
+        Assert.Equal({"0", "Umrn:V2" & StrRun & "|Row Number:2"}, FnView(New OM_NachUpload(), FnUpReq("M_NACH", "NACH", "v2", FnRows("Umrn", "Amount", "V2" & StrRun, "V2" & StrRun), "U", "MAKER")))
         Assert.Equal({"-1"}, FnView(New OM_NachUpload(), FnUpReq("M_NACH", "NACH", "v2", FnRows("Umrn", "Amount", "V2" & StrRun), "U", "MAKER")))
     End Sub
 
@@ -68,6 +71,8 @@ Public Class NachAndAssetUploadTests
         Assert.Equal({"-1", "P004"}, {StrRet(0), FnMsgCodes(StrRet(1))})
         Assert.Equal(0L, FnPending("NACH|r"))
         Assert.Equal(0L, FnPosted("SAM_tNachUpldDtl", "r"))
+        StrRet = New OM_NachUpload().FnSetToDB(FnUpReq("M_NACH", "NACH", "r", "", "R", "CHECKER"), False)
+        Assert.Equal({"0", "V082"}, {StrRet(0), FnMsgCodes(StrRet(1))})
     End Sub
 
     <Fact>

@@ -183,7 +183,11 @@ Public Class OM_NachUpload
                 Case Is = "R"
                     objDATxn.FuncBeginTransaction(strUnqID, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadCommitted)
                     StrLclRet = objuna.FnReject(strUnqID, strMnuID, strScrMVal, StrOprBrId)
-                    StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, purpose, valuedt, DPurpose, Totrows, totalamnt, strOPRTN)
+                    If StrLclRet(0) = "-1" Then
+                        StrRet = objdal.FnInsertHdrDetl(strUnqID, strUsrID, strDtTime, purpose, valuedt, DPurpose, Totrows, totalamnt, strOPRTN)
+                    Else
+                        StrRet = StrLclRet
+                    End If
                     If StrRet(0) = "-1" Then
                         objDATxn.FuncCommitTransaction(strUnqID)
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "P004", "PROCESS", objTheDll.FNReadResource("P004", strLang, "MSG"), "")
@@ -262,9 +266,14 @@ Public Class OM_NachUpload
 
                     If IO.File.Exists(filnm) Then
                         For i = 0 To RowCount - 1
+                            strXML = "Umrn:" + ds1.Tables(0).Rows(i)("Umrn") + "|" + "Row Number:" + ds1.Tables(0).Rows(i)("RowNumber")
+                            Dim objWriter As IO.StreamWriter = IO.File.AppendText(filnm)
+                            objWriter.WriteLine(strXML)
+                            objWriter.Close()
                         Next
                     End If
-                    strreturn(1) = -1
+                    StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V002", "Validation", strinfAval, "")
+                    strreturn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, StrErrMsg)
                 End If
             End If
             If ctrlname = "BTNBtnUpload" Then
